@@ -1,0 +1,126 @@
+using System;
+using System.Text;
+using System.Collections;
+
+internal partial class Base64Codec
+{
+    /// <summary>
+    /// 将字节数组转换为Base64编码的字符串
+    /// </summary>
+    /// <param name="e">原始字节数组</param>
+    /// <returns>经过Base64编码的字符串</returns>
+    public string Encode(byte[] e)
+    {
+        StringBuilder st = new StringBuilder();
+        String st1 = "";
+        String st2 = "";
+        StringBuilder st3 = new StringBuilder();
+        for (int i = 0; i <= e.GetUpperBound(0); i++)
+        {
+            st.Append(ToBinaryString(e[i]));
+        }
+        st1 = st.ToString();
+        for (int i = 0; i < st1.Length; i += 6)
+        {
+            // When the bit count is not a multiple of 6, the last chunk holds fewer than 6 bits.
+            if (i + 6 > st1.Length)
+            {
+                st2 = st1.Substring(i, st1.Length - i);
+            }
+            else
+            {
+                st2 = st1.Substring(i, 6);
+            }
+            st3.Append(p(st2));
+        }
+        return st3.ToString();
+    }
+
+    /// <summary>
+    /// 将一个Byte转为8位的二进制数
+    /// </summary>
+    /// <param name="e">要转换的字节</param>
+    /// <returns>8位二进制字符串</returns>
+    private string ToBinaryString(byte e)
+    {
+        string m = "";
+        int x = 0;
+        byte y = 0;
+        // Repeated halving yields the bits lowest first, so each new bit is put in front. For
+        // example, 5 gives "101".
+        while (e > 0)
+        {
+            y = (byte)(e / 2);
+            x = e - y * 2;
+            m = x.ToString() + m;
+            e = y;
+        }
+        // Left-padding makes every byte exactly 8 characters long. 5 becomes "00000101", and 0
+        // skips the loop and becomes "00000000".
+        m = "00000000" + m;
+        return m.Substring(m.Length - 8);
+    }
+
+    /// <summary>
+    /// 将经Base64编码的字符串转换为一个byte[]
+    /// </summary>
+    /// <param name="p">Base64编码的字符串</param>
+    /// <returns>解码后的字节数组</returns>
+    public byte[] Decode(string p)
+    {
+        int n = 0;
+        int i = 0;
+        int k = 0;
+        String st = "";
+        ArrayList br;
+        long size = 0;
+        int ix = 0;
+        int index = 0;
+
+        p = p.Replace("\r\n", "");
+        p = p.Replace("\t", "");
+        p = p.Replace(" ", "");
+
+        n = p.Length;
+        br = new ArrayList(n);
+        for (i = 0; i < n; i += 4)
+        {
+            //4个字为一组
+            for (ix = 0; ix <= 3; ix++)
+            {
+                if (i + ix >= n)
+                {
+                    break;
+                }
+                // Each character maps to a 6-bit value through its position in the Base64
+                // alphabet; '=' is not in it, so padded input throws here.
+                index = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789+/".IndexOf(p[i + ix]);
+                if (index == -1) throw new Exception("Bad character In Base64 string.");
+                // Four characters of 6 bits give 24 bits, or three bytes. For example, "TWFu" has
+                // indices 19, 22, 5 and 46, so k becomes 0x4D616E.
+                k = 64 * k + index;
+            }
+
+            //转为16进制进行处理
+            //6位为1个单位
+            st = "000000" + k.ToString("X");
+            // Six hex digits are kept so every group always yields exactly three bytes. 0x4D616E
+            // gives 4D, 61 and 6E.
+            st = st.Substring(st.Length - 6, 6);
+
+            //每2字符为1字节
+            for (ix = 0; ix < 3; ix++)
+            {
+                br.Add(Convert.ToByte(st.Substring(ix * 2, 2), 16));
+                size++;
+            }
+        }
+        //转为字节数组
+
+        byte[] r = new byte[size];
+        br.TrimToSize();
+        br.CopyTo(r, 0);
+
+        return r;
+    }
+}
