@@ -1,4 +1,4 @@
-using GallaVio.Library;
+using GallaVio.Examples.VB.WinForms.ButtonBar;
 using GallaVio.Windows.Controls;
 using System;
 using System.ComponentModel;

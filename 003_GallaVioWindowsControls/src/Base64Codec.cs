@@ -37,6 +37,17 @@ internal partial class Base64Codec
     }
 
     /// <summary>
+    /// Turns up to six bits into one Base64 character. A short last chunk is padded with zero
+    /// bits and then with "A" characters to a whole group of four, because Decode takes no '='
+    /// and always reads four characters as three bytes.
+    /// </summary>
+    private string p(string bits)
+    {
+        string padding = bits.Length == 2 ? "AA" : (bits.Length == 4 ? "A" : "");
+        return "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789+/"[Convert.ToInt32(bits.PadRight(6, '0'), 2)] + padding;
+    }
+
+    /// <summary>
     /// 将一个Byte转为8位的二进制数
     /// </summary>
     /// <param name="e">要转换的字节</param>

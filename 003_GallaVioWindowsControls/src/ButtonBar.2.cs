@@ -45,10 +45,10 @@ namespace GallaVio.Windows.Controls
                 if (index > previousIndex) //scroll it upwards..
                 {
                     // New bound for the grouped header buttons.
-                    groupBounds = new Rectangle(0, previousGroup.groupBounds.Bottom, this.Width, grp.groupBounds.Bottom - previousGroup.groupBounds.Bottom);
+                    groupBounds = new Rectangle(0, previousGroup.cachedBounds.Bottom, this.Width, grp.cachedBounds.Bottom - previousGroup.cachedBounds.Bottom);
 
                     // Prepare a bitmap which should hold images for the groupheaders.
-                    Bitmap groupsImage = new Bitmap(this.Width, grp.groupBounds.Top + itemsBounds.Height);
+                    Bitmap groupsImage = new Bitmap(this.Width, grp.cachedBounds.Top + itemsBounds.Height);
 
                     // Create a graphics object for the new temporary bitmap.
                     Graphics bg = Graphics.FromImage(groupsImage);
@@ -62,17 +62,17 @@ namespace GallaVio.Windows.Controls
                         bg.DrawImage(backBuffer, 0, 0, groupBounds, GraphicsUnit.Pixel);
 
                         // Draw the hosted control of the previous group if there is one.
-                        if (previousGroup.windowControl != null)
+                        if (previousGroup.childControl != null)
                         {
                             // The hosted control is captured before it is hidden, so the animation
                             // shows its last content and not an empty area.
-                            Bitmap ii = GraphicsHelper.CaptureWindow(previousGroup.windowControl.Handle, new Rectangle(0, 0, previousGroup.windowControl.Width, previousGroup.windowControl.Height));
+                            Bitmap ii = GraphicsHelper.CaptureWindow(previousGroup.childControl.Handle, new Rectangle(0, 0, previousGroup.childControl.Width, previousGroup.childControl.Height));
                             bg.DrawImage(ii, 0, 0);
                             ii.Dispose();
 
                             // The control stays hidden here. RenderButtonBar only makes the hosted
                             // control of the selected group visible again.
-                            previousGroup.windowControl.Visible = false;
+                            previousGroup.childControl.Visible = false;
                         }
 
                         // Draw the header of the group to be selected.
@@ -80,13 +80,13 @@ namespace GallaVio.Windows.Controls
 
                         // In case the to-be-selected group doesn't have a control being responsible for
                         // rendering it's data, then we should draw it manually.
-                        if (grp.windowControl == null)
+                        if (grp.childControl == null)
                         {
                             // Setup the background fill brush.
                             if (grp.BackgroundImage != null)
                                 fillBrush = new TextureBrush(grp.BackgroundImage, WrapMode.Tile);
-                            else if (grp.customGroupBackColor != Color.Empty && grp.customGroupBackColor != Color.Transparent)
-                                GraphicsHelper.FillGradient(bg, new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height), grp.customGroupBackFillStyle, grp.customGroupBackColor, grp.customGroupBackColorTo);
+                            else if (grp.backColor != Color.Empty && grp.backColor != Color.Transparent)
+                                GraphicsHelper.FillGradient(bg, new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height), grp.backFillStyle, grp.backColor, grp.backColorTo);
                             else
                                 GraphicsHelper.FillGradient(bg, new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height), backFillStyle, defaultBackColor, backColorTo);
                             // Draw the background fill brush.
@@ -99,15 +99,15 @@ namespace GallaVio.Windows.Controls
                             // Only the rows visible in the items area are copied from the cached
                             // items image, starting at its top, because scrollBias has just been
                             // reset.
-                            if (grp.itemsImage != null)
-                                bg.DrawImage(grp.itemsImage, 
+                            if (grp.groupImage != null)
+                                bg.DrawImage(grp.groupImage, 
                                     new Rectangle(itemsBounds.X, groupBounds.Height + (itemsBounds.Y - areaBounds.Y), 
-                                        grp.itemsImage.Width, itemsBounds.Height),
-                                        new Rectangle(0,0,grp.itemsImage.Width, itemsBounds.Height), GraphicsUnit.Pixel);
+                                        grp.groupImage.Width, itemsBounds.Height),
+                                        new Rectangle(0,0,grp.groupImage.Width, itemsBounds.Height), GraphicsUnit.Pixel);
 
                         }
                         else
-                            bg.FillRectangle(new SolidBrush(grp.windowControl.BackColor), new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height));
+                            bg.FillRectangle(new SolidBrush(grp.childControl.BackColor), new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height));
 
                         // Clean-up GDI objects.
                         bg.Dispose();
@@ -115,7 +115,7 @@ namespace GallaVio.Windows.Controls
                         // Blit the group buttons
                         DrawScrollAnimation(g, groupBounds,
                             groupsImage, null,
-                            grp.groupBounds.Top - previousGroup.groupBounds.Top, previousGroup.groupBounds.Top,
+                            grp.cachedBounds.Top - previousGroup.cachedBounds.Top, previousGroup.cachedBounds.Top,
                             Rectangle.Empty, null, FillStyle.Solid, Color.Empty, Color.Empty, false);
                     }
                     groupsImage.Dispose();
@@ -133,13 +133,13 @@ namespace GallaVio.Windows.Controls
                     if (nextVisibleGroups.Length == 0)
                         newTop = this.Height;
                     else
-                        newTop = nextVisibleGroups[0].groupBounds.Top;
+                        newTop = nextVisibleGroups[0].cachedBounds.Top;
 
                     groupBounds = new Rectangle(
                         borderDistance, 
-                        grp.groupBounds.Bottom, 
+                        grp.cachedBounds.Bottom, 
                         this.Width - 2 * borderDistance,
-                        newTop - grp.groupBounds.Bottom);
+                        newTop - grp.cachedBounds.Bottom);
 
                     // Unlike the upward case, this strip is inset by the border distance on both
                     // sides.
@@ -155,13 +155,13 @@ namespace GallaVio.Windows.Controls
                         // is drawn one header height below it.
                         PaintGroup(bg, previousGroup, 0, ItemState.Normal, false);
 
-                        if (previousGroup.windowControl != null)
+                        if (previousGroup.childControl != null)
                         {
-                            Bitmap ii = GraphicsHelper.CaptureWindow(previousGroup.windowControl.Handle, new Rectangle(0, 0, previousGroup.windowControl.Width, previousGroup.windowControl.Height));
-                            bg.DrawImage(ii, 0, previousGroup.groupBounds.Height);
+                            Bitmap ii = GraphicsHelper.CaptureWindow(previousGroup.childControl.Handle, new Rectangle(0, 0, previousGroup.childControl.Width, previousGroup.childControl.Height));
+                            bg.DrawImage(ii, 0, previousGroup.cachedBounds.Height);
                             ii.Dispose();
 
-                            previousGroup.windowControl.Visible = false;
+                            previousGroup.childControl.Visible = false;
                         }
 
                         bg.Dispose();
@@ -175,16 +175,16 @@ namespace GallaVio.Windows.Controls
                         // place the cached items image inside the sliding image.
                         Rectangle itemOffset = new Rectangle(
                             itemsBounds.X - areaBounds.X,
-                            itemsBounds.Y - grp.groupBounds.Bottom,
+                            itemsBounds.Y - grp.cachedBounds.Bottom,
                             itemsBounds.Width,
                             itemsBounds.Height);
 
-                        if (grp.windowControl == null)
+                        if (grp.childControl == null)
                         {
                             if (grp.BackgroundImage != null)
                                 fillBrush = new TextureBrush(grp.BackgroundImage, WrapMode.Tile);
-                            else if (grp.customGroupBackColor != Color.Empty && grp.customGroupBackColor != Color.Transparent)
-                                GraphicsHelper.FillGradient(item, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), grp.customGroupBackFillStyle, grp.customGroupBackColor, grp.customGroupBackColorTo);
+                            else if (grp.backColor != Color.Empty && grp.backColor != Color.Transparent)
+                                GraphicsHelper.FillGradient(item, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), grp.backFillStyle, grp.backColor, grp.backColorTo);
                             else
                                 GraphicsHelper.FillGradient(item, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), backFillStyle, defaultBackColor, backColorTo);
 
@@ -194,15 +194,15 @@ namespace GallaVio.Windows.Controls
                                 fillBrush.Dispose();
                             }
 
-                            if (grp.itemsImage != null)
-                                item.DrawImage(grp.itemsImage, 
+                            if (grp.groupImage != null)
+                                item.DrawImage(grp.groupImage, 
                                     itemOffset, 
                                     0, 0, 
                                     itemOffset.Width, itemOffset.Height, 
                                     GraphicsUnit.Pixel);
                         }
                         else
-                            item.FillRectangle(new SolidBrush(grp.windowControl.BackColor), 
+                            item.FillRectangle(new SolidBrush(grp.childControl.BackColor), 
                                 new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height));
 
                         item.Dispose();
@@ -219,9 +219,9 @@ namespace GallaVio.Windows.Controls
                             // the up arrow are moved by the strip height less one header and two
                             // insets. That way they match the new layout before the full repaint.
                             Group[] followingGroups = this.GetVisibleGroupsAfter(index);
-                            int groupsHeight = groupBounds.Height - followingGroups[0].groupBounds.Height - 2 * defaults.DrawingInset;
+                            int groupsHeight = groupBounds.Height - followingGroups[0].cachedBounds.Height - 2 * defaults.DrawingInset;
 
-                            followingGroups[0].groupBounds.Y += groupsHeight;
+                            followingGroups[0].cachedBounds.Y += groupsHeight;
                             upArrowBounds.Y += groupsHeight;
 
                             DrawScrollArrow(g, false, false, false);
@@ -258,21 +258,21 @@ namespace GallaVio.Windows.Controls
                 if(firstVisibleIndex <= 0)
                     return;
 
-                openGroupItem = SelectedGroup.windowItems[firstVisibleIndex-1];
+                openGroupItem = SelectedGroup.items[firstVisibleIndex-1];
             }
             else // scroll downwards...
             {
                 // Scrolling down stops at the last item, or when no items image exists to measure
                 // against.
-                if (firstVisibleIndex >= SelectedGroup.windowItems.Count-1 || SelectedGroup.itemsImage == null)
+                if (firstVisibleIndex >= SelectedGroup.items.Count-1 || SelectedGroup.groupImage == null)
                     return;
 
-                openGroupItem = SelectedGroup.windowItems[firstVisibleIndex+1];
+                openGroupItem = SelectedGroup.items[firstVisibleIndex+1];
 
                 groupSize = GetGroupBounds(selectedGroupIndex, false);
                 // This stops once the visible height plus the current offset already reaches the
                 // bottom of the items image.
-                if (scrollBias + groupSize.Height >= SelectedGroup.itemsImage.Height)
+                if (scrollBias + groupSize.Height >= SelectedGroup.groupImage.Height)
                     return;
             }
 
@@ -308,11 +308,11 @@ namespace GallaVio.Windows.Controls
                 
                 if(grp.BackgroundImage != null)
                     fillBrush = new TextureBrush(grp.BackgroundImage, WrapMode.Tile);
-                else if(grp.customGroupBackColor != Color.Empty && grp.customGroupBackColor != Color.Transparent)
+                else if(grp.backColor != Color.Empty && grp.backColor != Color.Transparent)
                 {
-                    fillStyle = grp.customGroupBackFillStyle;
-                    fillColor1 = grp.customGroupBackColor;
-                    fillColor2 = grp.customGroupBackColorTo;
+                    fillStyle = grp.backFillStyle;
+                    fillColor1 = grp.backColor;
+                    fillColor2 = grp.backColorTo;
                 }
                 else
                 {
@@ -326,7 +326,7 @@ namespace GallaVio.Windows.Controls
                     // The delta is negative when scrolling up. For example, going from offset 80
                     // to 40 moves the image by -40, starting from 80.
                     DrawScrollAnimation(g, GetScrollAreaBounds(false), 
-                        grp.itemsImage, null, 
+                        grp.groupImage, null, 
                         -(oldScrollIndex - scrollBias), 
                         oldScrollIndex, 
                         GetScrollAreaBounds(true), fillBrush, fillStyle, fillColor1, fillColor2, true);
@@ -334,7 +334,7 @@ namespace GallaVio.Windows.Controls
                 else
                 {
                     DrawScrollAnimation(g, GetScrollAreaBounds(false), 
-                        grp.itemsImage, null, 
+                        grp.groupImage, null, 
                         scrollBias - oldScrollIndex, 
                         oldScrollIndex, 
                         GetScrollAreaBounds(true), fillBrush, fillStyle, fillColor1, fillColor2, true);
@@ -345,14 +345,14 @@ namespace GallaVio.Windows.Controls
 
 
                 // A group with a non solid background needs its items image rebuilt.
-                if(grp.BackgroundImage != null || (grp.customGroupBackColor != groupBackColorTo && grp.customGroupBackFillStyle != FillStyle.Solid)
+                if(grp.BackgroundImage != null || (grp.backColor != groupBackColorTo && grp.backFillStyle != FillStyle.Solid)
                     || (grp.Parent.defaultBackColor != grp.Parent.BackColorTo && grp.Parent.backFillStyle != FillStyle.Solid))
                 {
                     // The old image is disposed before being dropped, because it holds a GDI
                     // bitmap that would otherwise stay alive until finalization.
-                    if(grp.itemsImage != null)
-                        grp.itemsImage.Dispose();
-                    grp.itemsImage = null;
+                    if(grp.groupImage != null)
+                        grp.groupImage.Dispose();
+                    grp.groupImage = null;
                     ClearCachedImages(false, true);
                 }
                 else
@@ -360,12 +360,12 @@ namespace GallaVio.Windows.Controls
             }
             else
                 if(grp.BackgroundImage != null
-                    || (grp.customGroupBackColor != groupBackColorTo && grp.customGroupBackFillStyle != FillStyle.Solid)
+                    || (grp.backColor != groupBackColorTo && grp.backFillStyle != FillStyle.Solid)
                     || (grp.Parent.defaultBackColor != grp.Parent.BackColorTo && grp.Parent.backFillStyle != FillStyle.Solid))
                 {
-                    if(grp.itemsImage != null)
-                        grp.itemsImage.Dispose();
-                    grp.itemsImage = null;
+                    if(grp.groupImage != null)
+                        grp.groupImage.Dispose();
+                    grp.groupImage = null;
                     ClearCachedImages(false, true);
                 }
                 else
@@ -382,8 +382,8 @@ namespace GallaVio.Windows.Controls
             }
 
             // Raise the scrolled event
-            if (GroupScrolled != null)
-                GroupScrolled(this, new GroupScrollEventArgs(grp, up));
+            if (groupScrolled != null)
+                groupScrolled(this, new GroupScrollEventArgs(grp, up));
             
             g.Dispose();
         }
@@ -501,7 +501,7 @@ namespace GallaVio.Windows.Controls
 
             // If there are no items in the group, we should just
             // return a zero sized group bounds.
-            if (group.windowItems.Count > 0)
+            if (group.items.Count > 0)
             {
                 // Get the number of text lines.
                 if (group.View == ButtonBarView.LargeIcons)
@@ -517,7 +517,7 @@ namespace GallaVio.Windows.Controls
                 defaults.GetItemDistances(group, out itemMargin, out itemPadding, out itemsPadding);
 
                 // set item margins.
-                currentItem = group.windowItems.Count;
+                currentItem = group.items.Count;
 
                 // Set the calculated height, by
                 // The number of text rows.
@@ -708,8 +708,8 @@ namespace GallaVio.Windows.Controls
                 g.FillRectangle(fillBrush, rect);
                 fillBrush.Dispose();
             }
-            else if (grp.customGroupBackColor != Color.Empty && grp.customGroupBackColor != Color.Transparent)
-                GraphicsHelper.FillGradient(g, rect, grp.customGroupBackFillStyle, grp.customGroupBackColor, grp.customGroupBackColorTo);
+            else if (grp.backColor != Color.Empty && grp.backColor != Color.Transparent)
+                GraphicsHelper.FillGradient(g, rect, grp.backFillStyle, grp.backColor, grp.backColorTo);
             else
                 GraphicsHelper.FillGradient(g, rect, backFillStyle, defaultBackColor, backColorTo);
 
@@ -725,8 +725,8 @@ namespace GallaVio.Windows.Controls
             {
                 if (groupToBlit != null)
                 {
-                    if (groupToBlit.windowControl != null)
-                        groupToBlit.windowControl.Visible = false;
+                    if (groupToBlit.childControl != null)
+                        groupToBlit.childControl.Visible = false;
 
                     PaintGroup(g, groupToBlit, top, ItemState.Normal, forceUpdate);
                     top += groupHeight + defaults.DrawingInset;
@@ -740,14 +740,14 @@ namespace GallaVio.Windows.Controls
             {
                 PaintGroup(g, grp, top, ItemState.Normal, forceUpdate);
 
-                if (grp.windowControl != null)
+                if (grp.childControl != null)
                 {
                     Rectangle itemBounds = GetScrollAreaBounds(true);
                     // The hosted control is fitted to the area below the header, including the
                     // header strip space.
-                    grp.windowControl.Location = new Point(itemBounds.X, itemBounds.Y);
-                    grp.windowControl.Size = new Size(itemBounds.Width, itemBounds.Height);
-                    grp.windowControl.Visible = true;
+                    grp.childControl.Location = new Point(itemBounds.X, itemBounds.Y);
+                    grp.childControl.Size = new Size(itemBounds.Width, itemBounds.Height);
+                    grp.childControl.Visible = true;
                 }
 
                 // The headers after the selected group start below the selected group's area.
@@ -763,8 +763,8 @@ namespace GallaVio.Windows.Controls
             {
                 if (groupToBlit != null)
                 {
-                    if (groupToBlit.windowControl != null)
-                        groupToBlit.windowControl.Visible = false;
+                    if (groupToBlit.childControl != null)
+                        groupToBlit.childControl.Visible = false;
 
                     PaintGroup(g, groupToBlit, top, ItemState.Normal, forceUpdate);
                     top += (groupHeight + defaults.DrawingInset);
@@ -773,15 +773,15 @@ namespace GallaVio.Windows.Controls
 
             // The items image is built lazily here, after the headers. A failed or empty build
             // leaves it null and RenderGroup is skipped.
-            if (grp.itemsImage == null)
+            if (grp.groupImage == null)
                 BuildGroupImage(grp, true);
 
-            if (grp.itemsImage != null)
+            if (grp.groupImage != null)
                 RenderGroup(grp);
 
             // An empty group draws no items, so both always-visible arrows are drawn here in their
             // inactive state.
-            if (grp.windowItems.Count == 0 && defaults.GetScrollArrowAlwaysVisible())
+            if (grp.items.Count == 0 && defaults.GetScrollArrowAlwaysVisible())
             {
                 upArrowBounds = Rectangle.Empty;
                 downArrowBounds = Rectangle.Empty;
@@ -809,9 +809,9 @@ namespace GallaVio.Windows.Controls
         /// <param name="doForceUpdate">Draw even if the state has not changed</param>
         internal void PaintGroup(Graphics graphicsObj, Group group, int y, ItemState renderStyle, bool doForceUpdate)
         {
-            // group.updated records the last drawn state. Forcing is required after the buffer was
+            // group.state records the last drawn state. Forcing is required after the buffer was
             // recreated or cleared.
-            if (group.updated == renderStyle && !doForceUpdate)
+            if (group.state == renderStyle && !doForceUpdate)
                 return; // no need for redundant updating..
 
             int borderDistance = defaults.PrimaryDrawingDistance;
@@ -874,12 +874,12 @@ namespace GallaVio.Windows.Controls
 
             // The header bounds are stored here. MoveGroup and RedrawGroup later use them to find
             // the header's position.
-            group.groupBounds = itemBounds;
+            group.cachedBounds = itemBounds;
             SolidBrush textColorBrush;
 
             // A flashing group overrides the hover and pressed colours. With a theme, it is filled
             // inside the themed button.
-            if(group.isFlashing)
+            if(group.flashOn)
             {
                 fillColor1 = groupFlashBackColor;
                 fillColor2 = groupFlashBackColorTo;
@@ -918,12 +918,12 @@ namespace GallaVio.Windows.Controls
             {
                 // A disabled group is drawn in the theme's disabled state regardless of the hover
                 // or pressed state.
-                if(!group.isEnabled)
+                if(!group.enabled)
                     mode = ThemeRenderer.ButtonPart.Disabled;
 
                 ThemeRenderer.DrawButtonPart(graphicsObj, this.Handle, mode, itemBounds);
 
-                if(group.isFlashing)
+                if(group.flashOn)
                     GraphicsHelper.FillGradient(graphicsObj, availableSpace, fillStyle, fillColor1, fillColor2);
             }
             else
@@ -956,7 +956,7 @@ namespace GallaVio.Windows.Controls
 
             // This is recorded last, so a failure while drawing leaves the header eligible for
             // another redraw.
-            group.updated = renderStyle;
+            group.state = renderStyle;
         }
 
         /// ---------------------------------------------------------------
@@ -975,7 +975,7 @@ namespace GallaVio.Windows.Controls
             Graphics g = Graphics.FromImage(backBuffer);
 
             // make sure it ALWAYS updates everything...
-            this.PaintGroup(g, group, group.groupBounds.Y, ItemState.Normal, true);
+            this.PaintGroup(g, group, group.cachedBounds.Y, ItemState.Normal, true);
 
             if (enableRefresh)
             {
@@ -1026,7 +1026,7 @@ namespace GallaVio.Windows.Controls
             try
             {
                 // An existing image is kept. Callers null and dispose it to force a rebuild.
-                if (group.itemsImage != null)
+                if (group.groupImage != null)
                     return;
 
                 Rectangle bounds = MeasureGroup(group);
@@ -1035,7 +1035,7 @@ namespace GallaVio.Windows.Controls
                 if (bounds.Height == 0)
                     return;
 
-                Item lastItem = group.windowItems[group.windowItems.Count - 1];
+                Item lastItem = group.items[group.items.Count - 1];
                 int bottom = lastItem.bounds.Y + lastItem.bounds.Height;
                 int y = defaults.DrawingGap;
                 int spacing = defaults.DrawingIndent;
@@ -1044,16 +1044,16 @@ namespace GallaVio.Windows.Controls
                 // bounds may still be from an earlier layout.
                 Bitmap image = new Bitmap(bounds.Width, Math.Max(bottom, bounds.Height));
 
-                if (group.windowItems.Count > 0)
+                if (group.items.Count > 0)
                 {
                     RenderGroupBackground(group);
 
-                    foreach (Item item in group.windowItems)
+                    foreach (Item item in group.items)
                     {
                         if (item != null)
                         {
                             ItemState state = ItemState.Normal;
-                            if (item.mouseOver)
+                            if (item.markFlag)
                                 state = ItemState.Hot;
 
                             // PaintItem lays out the item and updates its bounds. Items are
@@ -1089,16 +1089,16 @@ namespace GallaVio.Windows.Controls
                         g.Dispose();
                         image.Dispose();
 
-                        group.itemsImage = trimmedImage;
+                        group.groupImage = trimmedImage;
                         return;
                     }
                 }
 
-                group.itemsImage = image;
+                group.groupImage = image;
             }
             catch (Exception)
             {
-                group.itemsImage = null;
+                group.groupImage = null;
             }
         }
 
@@ -1117,7 +1117,7 @@ namespace GallaVio.Windows.Controls
         internal void PaintItem(Item item, int y, int x, ItemState renderStyle, bool forceUpdate, ref Bitmap targetImage, bool drawTemplate)
         {
             // no need for redundant updating..
-            if(item.updated == renderStyle && !forceUpdate)
+            if(item.state == renderStyle && !forceUpdate)
                 return;
 
             Rectangle rect, strSize;
@@ -1134,7 +1134,7 @@ namespace GallaVio.Windows.Controls
 
             // The checked look appears only in the normal state and only while keepItemSelection
             // is on.
-            bool checkedItem = renderStyle == ItemState.Normal && item.isChecked && keepItemSelection;
+            bool checkedItem = renderStyle == ItemState.Normal && item.selected && keepItemSelection;
             bool hoverImage = renderStyle == ItemState.Hot && isItemHovered;
             Point location = defaults.GetItemCheckedOffset();
             bool actualTransparency = false;
@@ -1230,7 +1230,7 @@ namespace GallaVio.Windows.Controls
             }
 
             // draw the group background behind a transparent item.
-            if(actualTransparency && item.Parent.backgroundBitmap != null)
+            if(actualTransparency && item.Parent.cachedBitmap != null)
             {
                 Rectangle sourceRect = item.bounds;
                 sourceRect.X = sourceRect.X + defaults.SecondaryDrawingDistance;
@@ -1238,7 +1238,7 @@ namespace GallaVio.Windows.Controls
                 // area rather than the top of the items image.
                 sourceRect.Y = sourceRect.Y - scrollBias + defaults.SecondaryDrawingDistance;
 
-                item2.DrawImage(item.Parent.backgroundBitmap, 
+                item2.DrawImage(item.Parent.cachedBitmap, 
                     item.bounds, 
                     sourceRect, 
                     GraphicsUnit.Pixel);
@@ -1260,7 +1260,7 @@ namespace GallaVio.Windows.Controls
             }
 
             // move the image (and maybe the text) of a checked or pressed item.
-            if(checkedItem || (keepItemSelection && item.isChecked && (renderStyle == ItemState.Hot || renderStyle == ItemState.Pressed)) || (isDragging && renderStyle == ItemState.Pressed))
+            if(checkedItem || (keepItemSelection && item.selected && (renderStyle == ItemState.Hot || renderStyle == ItemState.Pressed)) || (isDragging && renderStyle == ItemState.Pressed))
             {
                 // Checked items, checked items being hovered or pressed, and pressed items during
                 // dragging have their image shifted by the checked offset. Their text is shifted
@@ -1287,11 +1287,11 @@ namespace GallaVio.Windows.Controls
 
             if(xpEnabled)
             {
-                if(!item.isEnabled)
+                if(!item.enabled)
                     mode = ThemeRenderer.ToolBarPart.Disabled;
 
                 // A checked item being hovered uses the theme's hot-checked part.
-                if(item.isChecked && renderStyle == ItemState.Hot && keepItemSelection)
+                if(item.selected && renderStyle == ItemState.Hot && keepItemSelection)
                     mode = ThemeRenderer.ToolBarPart.HotChecked;
                 
                 ThemeRenderer.DrawToolBarPart(item2, this.Handle, mode, rect);
@@ -1336,7 +1336,7 @@ namespace GallaVio.Windows.Controls
              * Mark the item as drawn in this state, so it is only
              * drawn again when the state changes.
              */
-            item.updated = renderStyle;
+            item.state = renderStyle;
         }
 
         /// ---------------------------------------------------------------
@@ -1358,21 +1358,21 @@ namespace GallaVio.Windows.Controls
                     
                     // Without an items image there is nothing to redraw. Only the hover flags are
                     // cleared, so the next build draws the items in the normal state.
-                    if(whiteGroup.itemsImage == null)
+                    if(whiteGroup.groupImage == null)
                     {
-                        foreach(Item item in whiteGroup.windowItems)
-                            item.mouseOver = false;
+                        foreach(Item item in whiteGroup.items)
+                            item.markFlag = false;
                         return;
                     }
 
-                    if(hoverItemIndex < whiteGroup.windowItems.Count)
+                    if(hoverItemIndex < whiteGroup.items.Count)
                     {
-                        Item itm = whiteGroup.windowItems[hoverItemIndex];
+                        Item itm = whiteGroup.items[hoverItemIndex];
 
-                        itm.mouseOver = false;
+                        itm.markFlag = false;
                         // The item is redrawn at its current bounds with its area cleared. This
                         // may replace the group's itemsImage through the ref parameter.
-                        PaintItem(itm, itm.bounds.Y, itm.bounds.Width, ItemState.Normal, true, ref whiteGroup.itemsImage, true);
+                        PaintItem(itm, itm.bounds.Y, itm.bounds.Width, ItemState.Normal, true, ref whiteGroup.groupImage, true);
                     }
                 }
             }

@@ -25,16 +25,16 @@ namespace GallaVio.Windows.Controls
 		/// </summary>
 		internal void RenderGroupBackground(Group group)
 		{
-            if (group.imgCache != null)
+            if (group.cachedBitmap != null)
             {
-                group.imgCache.Dispose();
-                group.imgCache = null;
+                group.cachedBitmap.Dispose();
+                group.cachedBitmap = null;
             }
             
             Rectangle rect = this.GetScrollAreaBounds(true);
 
-            group.imgCache = new Bitmap(rect.Width,rect.Height);
-			Graphics g = Graphics.FromImage(group.imgCache);
+            group.cachedBitmap = new Bitmap(rect.Width,rect.Height);
+			Graphics g = Graphics.FromImage(group.cachedBitmap);
 
 			rect.X = 0;
 			rect.Y = 0;
@@ -72,12 +72,12 @@ namespace GallaVio.Windows.Controls
 		/// </summary>
 		internal void RenderGroup(Group group)
 		{
-			if (group.itemImage == null || this.backBuffer == null) return;
+			if (group.groupImage == null || this.backBuffer == null) return;
 
 			Graphics g = Graphics.FromImage(this.backBuffer);
 			Rectangle groupRect = this.GetScrollAreaBounds(false);
 
-			Rectangle rect = new Rectangle(0,this.scrollBias,group.itemImage.Width,groupRect.Height);
+			Rectangle rect = new Rectangle(0,this.scrollBias,group.groupImage.Width,groupRect.Height);
 			Boolean up = this.CanScrollGroup(group, true);
 			Boolean down = this.CanScrollGroup(group, false);
 			Boolean alwaysVisible = this.defaults.GetScrollArrowAlwaysVisible();
@@ -116,12 +116,12 @@ namespace GallaVio.Windows.Controls
                 }
             }
 
-			g.DrawImage(group.itemImage,groupRect,rect, GraphicsUnit.Pixel);
+			g.DrawImage(group.groupImage,groupRect,rect, GraphicsUnit.Pixel);
 			
-			if (down || alwaysVisible) this.DrawButtonBehaviour(g, false, false, down);
+			if (down || alwaysVisible) this.DrawScrollArrow(g, false, false, down);
 			// Arrows are drawn after the items so they stay on top. When arrows are always
 			// visible, an arrow that cannot scroll is passed as disabled.
-			if (up || alwaysVisible) this.DrawButtonBehaviour(g, true, false, up);
+			if (up || alwaysVisible) this.DrawScrollArrow(g, true, false, up);
 
 			g.Dispose();
 			g = null;
@@ -137,7 +137,7 @@ namespace GallaVio.Windows.Controls
 		/// </summary>
 		internal bool CanScrollGroup(Group group, bool up)
 		{
-			if (group.itemImage == null) return false;
+			if (group.groupImage == null) return false;
 			
 			if (up)
 			{
@@ -145,8 +145,82 @@ namespace GallaVio.Windows.Controls
 			}
 			else
 			{
-				return ((this.scrollBias + this.GetScrollAreaBounds(false).Height) < group.itemImage.Height);
+				return ((this.scrollBias + this.GetScrollAreaBounds(false).Height) < group.groupImage.Height);
 			}
+		}
+
+		#endregion
+
+		#region DrawScrollArrow
+
+		/// <summary>
+		/// Draws the up or down scroll arrow and stores its bounds for the hit tests. The Outlook
+		/// and Office styles place it in the corner of the item area; the Visual Studio style
+		/// places it beside a header, in the room PaintGroup leaves there: the up arrow beside the
+		/// selected group's header, the down arrow beside the next header or at the bottom.
+		/// </summary>
+		internal void DrawScrollArrow(Graphics g, bool up, bool pressed, bool enabled)
+		{
+			Rectangle rect;
+
+			if (this.defaults.GetScrollArrowOnItemArea())
+			{
+				Rectangle area = this.GetScrollAreaBounds(false);
+				int size = SystemInformation.VerticalScrollBarWidth;
+				int x = (this.RightToLeft == RightToLeft.Yes) ? area.Left + 2 : area.Right - size - 2;
+				rect = new Rectangle(x, up ? area.Top + 2 : area.Bottom - size - 2, size, size);
+			}
+			else
+			{
+				int borderDistance = this.defaults.PrimaryDrawingDistance;
+				int x = (this.RightToLeft == RightToLeft.Yes) ? borderDistance : this.Width - borderDistance - this.groupHeight - 2;
+				int y = this.Height - borderDistance - this.groupHeight;
+				Group[] groupsAfter = this.GetVisibleGroupsAfter(this.selectedGroupIndex);
+
+				if (up)
+				{
+					y = this.SelectedGroup.cachedBounds.Y;
+					foreach (Group group in this.groupCollection)
+					{
+						group.hasScrollArrows = (group == this.SelectedGroup);
+					}
+				}
+				else if (groupsAfter.Length > 0)
+				{
+					y = groupsAfter[0].cachedBounds.Y;
+				}
+
+				rect = new Rectangle(x, y, this.groupHeight + 2, this.groupHeight);
+			}
+
+			if (up)
+			{
+				this.upArrowBounds = rect;
+			}
+			else
+			{
+				this.downArrowBounds = rect;
+			}
+
+			ThemeRenderer.ScrollBarPart part = pressed ? ThemeRenderer.ScrollBarPart.Pressed : (enabled ? ThemeRenderer.ScrollBarPart.Normal : ThemeRenderer.ScrollBarPart.Disabled);
+
+			if (this.IsVisualStyleActive() && ThemeRenderer.DrawScrollBarPart(g, this.Handle, part, up, rect))
+			{
+				return;
+			}
+
+			Color top, bottom, clickTop, clickBottom;
+			this.defaults.GetScrollArrowDetail(this, pressed, out top, out bottom, out clickTop, out clickBottom);
+			GraphicsHelper.FillGradient(g, rect, this.ScrollBackFillStyle, this.ScrollBackColor, this.ScrollBackColorTo);
+			GraphicsHelper.DrawTwoToneBorder(g, rect, pressed ? clickTop : top, pressed ? clickBottom : bottom);
+
+			// The glyph is a small triangle in the middle, moved one pixel when pressed.
+			int cx = rect.X + rect.Width / 2 + (pressed ? 1 : 0);
+			int cy = rect.Y + rect.Height / 2 + (pressed ? 1 : 0);
+			int tip = up ? -2 : 2;
+			Brush brush = new SolidBrush(enabled ? this.ScrollForeColor : SystemColors.GrayText);
+			g.FillPolygon(brush, new Point[] { new Point(cx - 4, cy - tip), new Point(cx + 4, cy - tip), new Point(cx, cy + tip + (up ? -1 : 1)) });
+			brush.Dispose();
 		}
 
 		#endregion
@@ -239,12 +313,12 @@ namespace GallaVio.Windows.Controls
 							{
 								if (canOffsetUp)
 								{
-									this.DrawButtonBehaviour(g,true,(offset<0),true);
+									this.DrawScrollArrow(g,true,(offset<0),true);
 								}
 
 								if (canOffsetDown)
 								{
-									this.DrawButtonBehaviour(g,false,(offset>0),true);
+									this.DrawScrollArrow(g,false,(offset>0),true);
 								}
 							}
 							else
@@ -285,7 +359,7 @@ namespace GallaVio.Windows.Controls
 				{
 					Group group = (Group)control;
 					text = group.Text;
-					rect = group.headerArea;
+					rect = group.cachedBounds;
 					editor.Font = this.GroupFont;
 					// Moves the editor down one pixel inside the header.
 					rect.Y += 1;
@@ -310,7 +384,7 @@ namespace GallaVio.Windows.Controls
 					int textLimit = 0;
 
 					text = item.Text;
-					rect = item.captionArea;
+					rect = item.textBounds;
 					editor.Font = this.ItemFont;
 					// Grows the caption by 2 pixels above and below, and by 2 more each side when
 					// the editor is multi-line.
@@ -339,9 +413,9 @@ namespace GallaVio.Windows.Controls
 					}
 
 					// The editor is clipped so it never reaches below the item's own area.
-					if (rect.Top + rect.Height > item.itemArea.Bottom)
+					if (rect.Top + rect.Height > item.bounds.Bottom)
 					{
-						rect.Height = item.itemArea.Bottom - rect.Top;
+						rect.Height = item.bounds.Bottom - rect.Top;
 					}
 
 					// Converts from item-image coordinates to control coordinates: it adds the
@@ -388,14 +462,14 @@ namespace GallaVio.Windows.Controls
 							if (this.designTimeState is Group) //...and a group is in edit mode..
 							{
 								Group group = (Group)this.designTimeState;
-								if (this.GroupRenamed == null)
+								if (this.groupRenamed == null)
 								{
 									group.Text = localEditor.Text;
 								}
 								else
 								{
 									GroupRenamedEventArgs groupRenamedEventArgs = new GroupRenamedEventArgs(group, localEditor.Text);
-									this.GroupRenamed(this, groupRenamedEventArgs);
+									this.groupRenamed(this, groupRenamedEventArgs);
 									if (!groupRenamedEventArgs.CancelEdit)
 									{
 										group.Text = localEditor.Text;
@@ -406,14 +480,14 @@ namespace GallaVio.Windows.Controls
 							if (this.designTimeState is Item) //...and an item is in edit mode..
 							{
 								Item item = (Item)this.designTimeState;
-								if (this.ItemRenamed == null)
+								if (this._itemRenamed == null)
 								{
 									item.Text = localEditor.Text;
 								}
 								else
 								{
 									ItemRenamedEventArgs itemRenamedEventArgs = new ItemRenamedEventArgs(item, localEditor.Text);
-									this.ItemRenamed(this, itemRenamedEventArgs);
+									this._itemRenamed(this, itemRenamedEventArgs);
 									if (!itemRenamedEventArgs.CancelEdit)
 									{
 										item.Text = localEditor.Text;
@@ -493,14 +567,14 @@ namespace GallaVio.Windows.Controls
 					if (this.designTimeState is Group) //...and a group is in edit mode..
 					{
 						Group group = (Group)this.designTimeState;
-						if (this.GroupRenamed == null)
+						if (this.groupRenamed == null)
 						{
 							group.Text = localEditor.Text;
 						}
 						else
 						{
 							GroupRenamedEventArgs groupRenamedEventArgs = new GroupRenamedEventArgs(group, localEditor.Text);
-							this.GroupRenamed(this, groupRenamedEventArgs);
+							this.groupRenamed(this, groupRenamedEventArgs);
 							if (!groupRenamedEventArgs.CancelEdit)
 							{
 								group.Text = localEditor.Text;
@@ -511,14 +585,14 @@ namespace GallaVio.Windows.Controls
 					if (this.designTimeState is Item) //...and an item is in edit mode..
 					{
 						Item item = (Item)this.designTimeState;
-						if (this.ItemRenamed == null)
+						if (this._itemRenamed == null)
 						{
 							item.Text = localEditor.Text;
 						}
 						else
 						{
 							ItemRenamedEventArgs itemRenamedEventArgs = new ItemRenamedEventArgs(item, localEditor.Text);
-							this.ItemRenamed(this, itemRenamedEventArgs);
+							this._itemRenamed(this, itemRenamedEventArgs);
 							if (!itemRenamedEventArgs.CancelEdit)
 							{
 								item.Text = localEditor.Text;
@@ -579,13 +653,13 @@ namespace GallaVio.Windows.Controls
 			else
 			{
 				Rectangle groupRectangle = this.GetScrollAreaBounds(false);
-				if ((item.itemArea.Bottom - this.scrollBias) > groupRectangle.Bottom)
+				if ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Bottom)
 				{
 					do
 					{
 						this.ScrollSelectedItem(false);
 					}
-					while ((item.itemArea.Bottom - this.scrollBias) > groupRectangle.Bottom);
+					while ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Bottom);
 				}
 			}
 		}
@@ -877,7 +951,7 @@ namespace GallaVio.Windows.Controls
 				}
 			}
 			
-			if (point.Y > group.headerArea.Bottom && point.Y <= group.headerArea.Bottom + 10)
+			if (point.Y > group.cachedBounds.Bottom && point.Y <= group.cachedBounds.Bottom + 10)
 			{
 				if (this.CanScrollGroup(group, true))
 				{
@@ -893,23 +967,23 @@ namespace GallaVio.Windows.Controls
 				{
 					Group hitgroup = (Group)hititem;
 
-					if (this.GroupDragOver != null)
+					if (this.groupDragOver != null)
 					{
-						if (hitgroup.headerArea.Contains(point))
+						if (hitgroup.cachedBounds.Contains(point))
 						{
 							if (!hitgroup.isActionGroup)
 							{
 								// dragTimerTick 0 means no hover has started. Holding the drag
 								// over a header for more than 800 ms of Environment.TickCount
 								// selects that group.
-								if (hitgroup.dragTimerTick == 0)
+								if (hitgroup.cacheStamp == 0)
 								{
-									hitgroup.dragTimerTick = Environment.TickCount;
+									hitgroup.cacheStamp = Environment.TickCount;
 								}
 
-								if ((Environment.TickCount - hitgroup.dragTimerTick) > 800)
+								if ((Environment.TickCount - hitgroup.cacheStamp) > 800)
 								{
-									hitgroup.dragTimerTick = 0;
+									hitgroup.cacheStamp = 0;
 									hitgroup.Selected = true;
 								}
 								
@@ -939,7 +1013,7 @@ namespace GallaVio.Windows.Controls
 									// Item areas are in item-image coordinates, so the mark's
 									// control Y adds the area top and subtracts scrollBias. It
 									// then adds half the indent to sit in the gap.
-									offsetTo = groupRect.Top + item3.itemArea.Bottom - this.scrollBias + (this.defaults.DrawingIndent/2);
+									offsetTo = groupRect.Top + item3.bounds.Bottom - this.scrollBias + (this.defaults.DrawingIndent/2);
 								}
 								else
 								{
@@ -948,9 +1022,9 @@ namespace GallaVio.Windows.Controls
 
 								// Past the last item, the mark snaps under it and is drawn without
 								// its lower arrowheads.
-								if (item3 == item2 || point.Y > (hitgroup.headerArea.Bottom + this.defaults.DrawingGap) + (item2.itemArea.Bottom - this.scrollBias))
+								if (item3 == item2 || point.Y > (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (item2.bounds.Bottom - this.scrollBias))
 								{
-									offsetTo = (hitgroup.headerArea.Bottom + this.defaults.DrawingGap) + (item2.itemArea.Bottom - this.scrollBias);
+									offsetTo = (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (item2.bounds.Bottom - this.scrollBias);
 									nearEnd = true;
 								}
 
@@ -960,9 +1034,9 @@ namespace GallaVio.Windows.Controls
 									// and is drawn without its upper arrowheads. With no gap, it
 									// moves down by the indent so it is not drawn on the header
 									// edge.
-									if (point.Y < (hitgroup.headerArea.Bottom + this.defaults.DrawingGap) + (item1.itemArea.Bottom - this.scrollBias))
+									if (point.Y < (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (item1.bounds.Bottom - this.scrollBias))
 									{
-										offsetTo = (hitgroup.headerArea.Bottom + this.defaults.DrawingGap) - this.scrollBias;
+										offsetTo = (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) - this.scrollBias;
 										if (this.defaults.DrawingGap == 0)
 										{
 											offsetTo += this.defaults.DrawingIndent;
@@ -973,7 +1047,7 @@ namespace GallaVio.Windows.Controls
 							}
 							else
 							{
-								offsetTo = (hitgroup.headerArea.Bottom + this.defaults.DrawingGap);
+								offsetTo = (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap);
 								if (this.defaults.DrawingGap == 0)
 								{
 									offsetTo += this.defaults.DrawingIndent;
@@ -986,7 +1060,7 @@ namespace GallaVio.Windows.Controls
 						if (offsetTo > 0) point.Y = offsetTo;
 
 						GroupDragEventArgs groupDragEventArgs = new GroupDragEventArgs(hitgroup,dragEventArgs);
-						this.GroupDragOver(this, groupDragEventArgs);
+						this.groupDragOver(this, groupDragEventArgs);
 						e.Effect = groupDragEventArgs.Effect;
 					}
 				}
@@ -994,11 +1068,11 @@ namespace GallaVio.Windows.Controls
 				if (hititem is Item)
 				{
 					Item item = (Item)hititem;
-					if (this.ItemDragQueryContinue != null)
+					if (this.itemDragOver != null)
 					{
 						ItemDragEventArgs e1 = new ItemDragEventArgs(item,dragEventArgs);
 						
-						this.ItemDragQueryContinue(this, e1);
+						this.itemDragOver(this, e1);
 						e.Effect = e1.Effect;
 					}
 				}
@@ -1089,10 +1163,10 @@ namespace GallaVio.Windows.Controls
 				{
 					Group group = (Group)hititem;
 
-					if (this.GroupDrag != null)
+					if (this.groupDragDrop != null)
 					{
 						GroupDragEventArgs groupDragEventArgs = new GroupDragEventArgs(group,dragEventArgs);
-						this.GroupDrag(this, groupDragEventArgs);
+						this.groupDragDrop(this, groupDragEventArgs);
 						e.Effect = groupDragEventArgs.Effect;
 					}
 				}
@@ -1101,10 +1175,10 @@ namespace GallaVio.Windows.Controls
 				{
 					Item item = (Item)hititem;
 
-					if (this.ItemDrag != null)
+					if (this.itemDragDrop != null)
 					{
 						ItemDragEventArgs itemDragEventArgs = new ItemDragEventArgs(item,dragEventArgs);
-						this.ItemDrag(this, itemDragEventArgs);
+						this.itemDragDrop(this, itemDragEventArgs);
 						e.Effect = itemDragEventArgs.Effect;
 					}
 				}

@@ -222,8 +222,8 @@ namespace GallaVio.Windows.Controls
 						oldpos = selectedGroupIndex;
 						selectedGroupIndex = newgroup;
 						
-						if (!groupCollection[selectedGroupIndex].isSelected)
-							groupCollection[selectedGroupIndex].isSelected = true;
+						if (!groupCollection[selectedGroupIndex].selected)
+							groupCollection[selectedGroupIndex].selected = true;
 
 						// Every group goes back to scroll position 0, and every group other than
 						// the new one loses its isSelected flag, so at most one group is ever
@@ -233,7 +233,7 @@ namespace GallaVio.Windows.Controls
 							if (g != null)
 							{
 								g.scrollPosition = 0;
-								if (g.isSelected && g != value) g.isSelected = false;
+								if (g.selected && g != value) g.selected = false;
 							}
 						}
 						// A selected group is always made visible, because a hidden group cannot
@@ -272,13 +272,13 @@ namespace GallaVio.Windows.Controls
 					{
 						needsRepaint = true;
 						Group g = groupCollection[value];
-						if (!g.isSelected)
-							g.isSelected = true;
+						if (!g.selected)
+							g.selected = true;
 						selectedGroupIndex = value;
 						// Every other group loses its isSelected flag, so only the group at the
 						// new index stays selected.
 						foreach (Group g2 in groupCollection)
-							if (g != null && g2.isSelected && g2 != g) g2.isSelected = false;
+							if (g != null && g2.selected && g2 != g) g2.selected = false;
 						if (!g.Visible)
 							g.Visible = true;
 					}
@@ -1090,6 +1090,8 @@ namespace GallaVio.Windows.Controls
 		[DescriptionAttribute("Arguments for simple Group events.")]
 		public partial class GroupEventArgs : System.EventArgs
 		{
+			public Group Group { get; private set; }
+
 			/// <summary>
 			/// Creates a new instance of the object.
 			/// </summary>
@@ -1105,6 +1107,8 @@ namespace GallaVio.Windows.Controls
 		[DescriptionAttribute("Arguments for simple Item events.")]
 		public partial class ItemEventArgs : System.EventArgs
 		{
+			public Item Item { get; private set; }
+
 			/// <summary>
 			/// Creates a new instance of the object.
 			/// </summary>

@@ -83,8 +83,8 @@ namespace GallaVio.Windows.Controls {
 
 				// apply font/color
 				foreach(Item item in value.Items)
-					if(item!=null && item.itemForeColor==Color.Empty)
-						item.itemForeColor=owner.ItemForeColor;
+					if(item!=null && item.foreColor==Color.Empty)
+						item.foreColor=owner.ItemForeColor;
 
 				// Groups are stored in an ArrayList, so an index outside 0..Count throws here
 				// after the parent and text have been assigned.
@@ -270,6 +270,11 @@ namespace GallaVio.Windows.Controls {
 			/// repainting.
 			/// </summary>
 			private bool suppressUpdates;
+			/// <summary>
+			/// The item slots and the group that owns the collection.
+			/// </summary>
+			private Item[] items;
+			private ButtonBar.Group owner;
 			internal ItemCollection(ButtonBar.Group owner) {
 				// Item storage is a fixed four-slot array and never grows. Insert throws once
 				// Count reaches 4.
@@ -322,7 +327,7 @@ namespace GallaVio.Windows.Controls {
 				// Resets storage to four empty slots and clears the selection to -1.
 				itemCount=0;
 				items=new Item[4];
-				owner.selectedItemIndex = -1;
+				owner.selectedIndex = -1;
 				owner.RefreshGroup(true);
 			}
 			[
@@ -375,8 +380,8 @@ namespace GallaVio.Windows.Controls {
 				if(item.Text.Length==0) item.Text="Item "+(index+1);
 				// A colour already set on the item is kept. Only Color.Empty takes the control's
 				// ItemForeColor, and only when the group has a parent.
-				if(item.itemForeColor==Color.Empty && owner.Parent!=null)
-					item.itemForeColor=owner.Parent.ItemForeColor;
+				if(item.foreColor==Color.Empty && owner.Parent!=null)
+					item.foreColor=owner.Parent.ItemForeColor;
 
 				// Hard cap of four items per group, matching the four-slot array.
 				if(Count==4) throw ex; // MAX
@@ -400,12 +405,12 @@ namespace GallaVio.Windows.Controls {
 				// Keeps a single selected item. The old index may be -1 or out of range, so that
 				// lookup failure is swallowed.
 				if(item.Selected) {
-					if(owner.selectedItemIndex!=index) { // change selected item
+					if(owner.selectedIndex!=index) { // change selected item
 						try {
-							ButtonBar.Item i = this[owner.selectedItemIndex];
-							i.itemSelected=false;
+							ButtonBar.Item i = this[owner.selectedIndex];
+							i.selected=false;
 						} catch {}
-						owner.selectedItemIndex=index;
+						owner.selectedIndex=index;
 					}
 				}
 				else if(Count==1 && !suppressUpdates) item.Selected=true;
@@ -718,7 +723,7 @@ namespace GallaVio.Windows.Controls {
 					case ButtonBarStyle.Outlook:
 						switch(item.Parent.View) {
 							case ButtonBarView.LargeIcons:
-								if(item.Parent.Parent.itemBorderStyle==ItemLargeTextPosition.Under) {
+								if(item.Parent.Parent.itemBorderStyle==ButtonBarItemBorder.Image) {
 									// Under-text layout centres a box of image width plus 4. With
 									// a 32 px image and a 100 px wide item: w=36, left=32,
 									// left2=26, width=48, height=2+36+20=58.
@@ -745,7 +750,7 @@ namespace GallaVio.Windows.Controls {
 						// -----------------------------------------------------------------------------
 					case ButtonBarStyle.OfficeXP:
 					case ButtonBarStyle.Office:
-						if(item.Parent.Parent.itemBorderStyle==ItemLargeTextPosition.Under) {
+						if(item.Parent.Parent.itemBorderStyle==ButtonBarItemBorder.Image) {
 							int w=imw+LayoutMetric20;
 							int left=(item.bounds.Width-w)/2;
 							int left2=left-LayoutMetric21;
@@ -764,6 +769,61 @@ namespace GallaVio.Windows.Controls {
 				}
 			}
 
+			/// <summary>
+			/// Lays out an item at y within width, in the coordinates of its group's items image. It
+			/// sets item.bounds and item.textBounds and returns the rectangle that takes the fill and
+			/// border (the image box, or the whole item for ButtonBarItemBorder.Full), where the
+			/// image goes and how the text is formatted. The large view puts the text under the
+			/// image, the small view beside it.
+			/// </summary>
+			internal void GetItemLayout(Graphics g,int y,int width,ref ButtonBar.Item item,out Rectangle rect,out Rectangle imageRect,out StringFormat format) {
+				ButtonBar parent=item.Parent.Parent;
+				bool large=item.Parent.View==ButtonBarView.LargeIcons && Style!=ButtonBarStyle.VisualStudio;
+				int imw=GetImageSize(parent,large);
+				int box=imw+LayoutMetric20;
+				// 0 lines means no text, -1 any number of lines.
+				int lines=large?parent.imageTextGap:parent.captionLines;
+				HorizontalAlignment imageAlignment=TextUtilities.MirrorHorizontalAlignment(large?parent.itemHorizontalAlignment:parent.captionHorizontalAlignment,parent.RightToLeft);
+				format=new StringFormat(StringFormatFlags.LineLimit);
+				if(lines==1) format.FormatFlags|=StringFormatFlags.NoWrap;
+				format.Alignment=TextUtilities.MirrorStringAlignment(large?parent.itemAlignment:parent.captionAlignment,parent.RightToLeft);
+				format.LineAlignment=large?StringAlignment.Near:StringAlignment.Center;
+				format.Trimming=large?parent.itemTrimming:parent.captionTrimming;
+				int textWidth=large?width-2*LayoutMetric11:width-box-3*LayoutMetric11;
+				int textHeight=0;
+				if(lines!=0) {
+					Font font=item.Font;
+					int lineHeight=(int)Math.Ceiling(TextUtilities.MeasureTextHeight(g,font));
+					textHeight=(int)Math.Ceiling(g.MeasureString(item.Text,font,Math.Max(textWidth,1),format).Height);
+					if(lines>0) textHeight=Math.Min(textHeight,lines*lineHeight);
+					textHeight=Math.Max(textHeight,lineHeight);
+					font.Dispose();
+				}
+				int boxX;
+				switch(imageAlignment) {
+					case HorizontalAlignment.Left: boxX=LayoutMetric11; break;
+					case HorizontalAlignment.Right: boxX=width-box-LayoutMetric11; break;
+					default: boxX=large?(width-box)/2:LayoutMetric11; break;
+				}
+				Rectangle boxRect;
+				if(large) {
+					// Image box at the top, text under it.
+					boxRect=new Rectangle(boxX,y+LayoutMetric06,box,box);
+					item.textBounds=new Rectangle(LayoutMetric11,boxRect.Bottom+LayoutMetric11,textWidth,textHeight);
+					item.bounds=new Rectangle(0,y,width,item.textBounds.Bottom+LayoutMetric15-y);
+				}
+				else {
+					// Image box at the side, text beside it, both centred on the row.
+					int height=Math.Max(box,textHeight)+2*LayoutMetric11;
+					boxRect=new Rectangle(boxX,y+(height-box)/2,box,box);
+					int textX=imageAlignment==HorizontalAlignment.Right?LayoutMetric11:boxRect.Right+LayoutMetric11;
+					item.textBounds=new Rectangle(textX,y+(height-textHeight)/2,textWidth,textHeight);
+					item.bounds=new Rectangle(0,y,width,height);
+				}
+				imageRect=new Rectangle(boxRect.X+LayoutMetric11,boxRect.Y+LayoutMetric11,imw,imw);
+				if(parent.itemBorderStyle==ButtonBarItemBorder.Full) rect=item.bounds;
+				else rect=boxRect;
+			}
 			internal void GetItemDistances(ButtonBar.Group group,out int primary,out int secondary,out int indent) {
 				int imw=GetImageSize(group.Parent,true);
 				indent=DrawingIndent;

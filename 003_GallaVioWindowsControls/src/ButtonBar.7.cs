@@ -996,10 +996,10 @@ namespace GallaVio.Windows.Controls
 					// The two checks run in this order, so a group whose view is supported by
 					// neither mode is switched to SmallIcons and then back to LargeIcons. A group
 					// that is already in a supported view is left as it is.
-					if (group.defaultView == ButtonBarView.LargeIcons && !SupportsLargeIcons)
-						group.defaultView = ButtonBarView.SmallIcons;
-					if (group.defaultView == ButtonBarView.SmallIcons && !SupportsSmallIcons)
-						group.defaultView = ButtonBarView.LargeIcons;
+					if (group.view == ButtonBarView.LargeIcons && !SupportsLargeIcons)
+						group.view = ButtonBarView.SmallIcons;
+					if (group.view == ButtonBarView.SmallIcons && !SupportsSmallIcons)
+						group.view = ButtonBarView.LargeIcons;
 				}
 
 			}

@@ -90,7 +90,7 @@ namespace GallaVio.Windows.Controls
 							{
 								if (group.backColor == Color.Transparent || group.backColor == Color.Empty)
 								{
-									if (group.font == null)
+									if (group.childControl == null)
 									{
 										if (group.Items.Count == 0)
 										{
@@ -138,7 +138,7 @@ namespace GallaVio.Windows.Controls
 												ConstructorInfo info0 = typeof(Group).GetConstructor(new Type[] { typeof(string), typeof(int), typeof(Item[]) });
 												if (info0 != null)
 												{
-													return new InstanceDescriptor(info0, new object[] { group.Text, group.imageIndex, items }, true);
+													return new InstanceDescriptor(info0, new object[] { group.Text, group.selectedIndex, items }, true);
 												}
 											}
 											else if (group.ShouldSerializeToolTipText())
@@ -146,7 +146,7 @@ namespace GallaVio.Windows.Controls
 												ConstructorInfo info0 = typeof(Group).GetConstructor(new Type[] { typeof(string), typeof(string), typeof(ButtonBarView), typeof(int), typeof(Item[]) });
 												if (info0 != null)
 												{
-													return new InstanceDescriptor(info0, new object[] { group.Text, group.ToolTipText, group.View, group.imageIndex, items }, true);
+													return new InstanceDescriptor(info0, new object[] { group.Text, group.ToolTipText, group.View, group.selectedIndex, items }, true);
 												}
 											}
 											else
@@ -154,7 +154,7 @@ namespace GallaVio.Windows.Controls
 												ConstructorInfo info0 = typeof(Group).GetConstructor(new Type[] { typeof(string), typeof(ButtonBarView), typeof(int), typeof(Item[]) });
 												if (info0 != null)
 												{
-													return new InstanceDescriptor(info0, new object[] { group.Text, group.View, group.imageIndex, items }, true);
+													return new InstanceDescriptor(info0, new object[] { group.Text, group.View, group.selectedIndex, items }, true);
 												}
 											}
 										}
@@ -177,8 +177,8 @@ namespace GallaVio.Windows.Controls
 									args[7] = group.Enabled;
 									args[8] = group.Tag;
 									args[9] = group.Visible;
-									args[10] = group.imageIndex;
-									args[11] = group.font;
+									args[10] = group.selectedIndex;
+									args[11] = group.childControl;
 
 									// An empty group passes null rather than an empty array for
 									// the items argument.
@@ -263,7 +263,7 @@ namespace GallaVio.Windows.Controls
 										ConstructorInfo info0 = typeof(Item).GetConstructor(new Type[] { typeof(string), typeof(int), typeof(int), typeof(Color), typeof(string) });
 										if (info0 != null)
 										{
-											return new InstanceDescriptor(info0, new object[] { item.Text, item.LargeImageIndex, item.SmallImageIndex, item.ForeColor, item.soundFile }, true);
+											return new InstanceDescriptor(info0, new object[] { item.Text, item.LargeImageIndex, item.SmallImageIndex, item.ForeColor, item.toolTipText }, true);
 										}
 									}
 									else if (item.LargeImageIndex == -1 && item.SmallImageIndex == -1)
@@ -279,7 +279,7 @@ namespace GallaVio.Windows.Controls
 										ConstructorInfo info0 = typeof(Item).GetConstructor(new Type[] { typeof(string), typeof(int), typeof(int), typeof(string) });
 										if (info0 != null)
 										{
-											return new InstanceDescriptor(info0, new object[] { item.Text, item.LargeImageIndex, item.SmallImageIndex, item.soundFile }, true);
+											return new InstanceDescriptor(info0, new object[] { item.Text, item.LargeImageIndex, item.SmallImageIndex, item.toolTipText }, true);
 										}
 									}
 								}
@@ -321,7 +321,7 @@ namespace GallaVio.Windows.Controls
 									args[1] = item.LargeImageIndex;
 									args[2] = item.SmallImageIndex;
 									args[3] = item.ForeColor;
-									args[4] = item.soundFile;
+									args[4] = item.toolTipText;
 									args[5] = item.Bold;
 									args[6] = item.Enabled;
 									args[7] = item.Tag;

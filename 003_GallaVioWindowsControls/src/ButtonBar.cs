@@ -47,6 +47,15 @@ namespace GallaVio.Windows.Controls {
 		private SyncToolTipEventHandler syncToolTipHandler;
 		private GroupEventHandler groupClickHandler;
 		private ItemEventHandler itemClickHandler;
+		private GroupRenamedEventHandler groupRenamed;
+		private GroupScrollEventHandler groupScrolled;
+		private GroupMouseEventHandler groupMouseMove, groupMouseUp, groupMouseDown;
+		private GroupDragEventHandler groupDragDrop, groupDragOver;
+		private GroupDragStartEventHandler groupDragStart;
+		private ItemRenamedEventHandler _itemRenamed;
+		private ItemMouseEventHandler itemMouseMove, itemMouseUp, itemMouseDown;
+		private ItemDragEventHandler itemDragDrop, itemDragOver;
+		private ItemDragStartEventHandler itemDragStart;
 
 		[DllImport("winmm", EntryPoint = "PlaySoundA")]
 		internal static extern bool PlaySoundA(string sSound, IntPtr hMod, uint uFlags);
@@ -404,12 +413,12 @@ namespace GallaVio.Windows.Controls {
 					// clearItems is set.
 					if (clearItems) {
 						foreach (Group _group in groupCollection) {
-							if (_group.itemPointer != null)
-								_group.itemPointer.Dispose();
-							_group.itemPointer = null;
-							if (_group.itemHover != null)
-								_group.itemHover.Dispose();
-							_group.itemHover = null;
+							if (_group.groupImage != null)
+								_group.groupImage.Dispose();
+							_group.groupImage = null;
+							if (_group.cachedBitmap != null)
+								_group.cachedBitmap.Dispose();
+							_group.cachedBitmap = null;
 						}
 					}
 				}
@@ -432,16 +441,16 @@ namespace GallaVio.Windows.Controls {
 				return null;
 			for (int i = 0; i < groupCollection.Count; i++) {
 				Group _group = groupCollection[i];
-				if (_group.groupRect.Contains(x, y)) {
+				if (_group.cachedBounds.Contains(x, y)) {
 					// A header only counts as a hit while headers are shown, that is, when there
 					// is more than one group or showSingleGroupHeader is set.
 					if (showSingleGroupHeader || groupCollection.Count > 1)
 						return _group;
 				}
-				if (_group.isSelected) {
+				if (_group.selected) {
 					int _nextGroupTop = 0;
 					if (i + 1 < groupCollection.Count) {
-						_nextGroupTop = groupCollection[i + 1].groupRect.Y;
+						_nextGroupTop = groupCollection[i + 1].cachedBounds.Y;
 					} else {
 						// The last group's body runs to the control's bottom, less the space the
 						// defaults reserve for drawing.
@@ -449,7 +458,7 @@ namespace GallaVio.Windows.Controls {
 					}
 					// Points at or above the selected header's bottom are not part of its body, so
 					// the scan stops and null is returned.
-					if ((showSingleGroupHeader || groupCollection.Count > 1) && y <= _group.groupRect.Bottom)
+					if ((showSingleGroupHeader || groupCollection.Count > 1) && y <= _group.cachedBounds.Bottom)
 						break;
 					if (y < _nextGroupTop) {
 						Rectangle _drawRect = GetScrollAreaBounds(false);
@@ -463,10 +472,10 @@ namespace GallaVio.Windows.Controls {
 							// any point on an item's row matches that item.
 							x = Width / 2;
 						}
-						foreach (Item _item in _group._items) {
-							if (_item != null && _item.rectLayout.Contains(x, y)) {
+						foreach (Item _item in _group.items) {
+							if (_item != null && _item.bounds.Contains(x, y)) {
 								Rectangle r = defaults.GetItemHotspot(_item);
-								r.Offset(_item.rectLayout.X, _item.rectLayout.Y);
+								r.Offset(_item.bounds.X, _item.bounds.Y);
 								if (itemEditTest) {
 									return _item;
 								}
@@ -521,7 +530,7 @@ namespace GallaVio.Windows.Controls {
 						// The flag is true when the point lies outside the group's header
 						// rectangle, so for a Group hit it means "in the group's body", not "on
 						// the header".
-						bool _insideHit = !_hitGroup.groupRect.Contains(e.X, e.Y);
+						bool _insideHit = !_hitGroup.cachedBounds.Contains(e.X, e.Y);
 						// With one group and its header hidden there is no header to press, so
 						// every point counts as body and the group never takes hover or pressed
 						// states.
@@ -551,13 +560,13 @@ namespace GallaVio.Windows.Controls {
 							// Skips the repaint when nothing visible changed. That covers a hover
 							// that stays on the same zone, or a left-button move while the header
 							// is already drawn pressed.
-							if ((e.Button == MouseButtons.None && _hitGroup.iState == ItemState.Hover && _hitGroup.bInZone != _insideHit) || (e.Button == MouseButtons.Left && _hitGroup.iState == ItemState.Pressed))
+							if ((e.Button == MouseButtons.None && _hitGroup.state == ItemState.Hover && _hitGroup.optionFlag != _insideHit) || (e.Button == MouseButtons.Left && _hitGroup.state == ItemState.Pressed))
 								return;
-							_hitGroup.bInZone = !_insideHit;
+							_hitGroup.optionFlag = !_insideHit;
 							itemState = ItemState.Hover;
 							break;
 						case MouseAction.Down:
-							if (e.Button == MouseButtons.Left && _hitGroup.iState != ItemState.Pressed) {
+							if (e.Button == MouseButtons.Left && _hitGroup.state != ItemState.Pressed) {
 								itemState = ItemState.Pressed;
 								mouseDownX = e.X;
 								layoutState = e.Y;
@@ -595,21 +604,21 @@ namespace GallaVio.Windows.Controls {
 						} else {
 							// The header is painted into the back buffer here; it reaches the
 							// screen in the copy at the end of this method.
-							PaintGroup(graphics, _hitGroup, _hitGroup.groupRect.Y, itemState, false);
+							PaintGroup(graphics, _hitGroup, _hitGroup.cachedBounds.Y, itemState, false);
 							_newHover = groupCollection.IndexOf(_hitGroup);
 							base.Cursor = hoverCursor;
 						}
 						if (_hitGroup != null) {
-							SetToolTipText(_hitGroup.toolTip);
+							SetToolTipText(_hitGroup.toolTipText);
 						} else {
 							SetToolTipText("");
 						}
 					} else if (_objectHit is Item) {
 						_hitItem = (Item)_objectHit;
-						_newHoverItem = _hitItem.Parent._items.IndexOf(_hitItem);
+						_newHoverItem = _hitItem.Parent.items.IndexOf(_hitItem);
 						// Hidden items never take the hover flag.
 						if (_hitItem.visible)
-							_hitItem.hover = true;
+							_hitItem.markFlag = true;
 						switch (action)
 						{
 						case MouseAction.Move:
@@ -628,12 +637,12 @@ namespace GallaVio.Windows.Controls {
 							// Same rule as for groups: no repaint while an item is already hovered
 							// with no button down, or already pressed while the left button is
 							// held.
-							if ((e.Button == MouseButtons.None && _hitItem.m_state == ItemState.Hover) || (e.Button == MouseButtons.Left && _hitItem.m_state == ItemState.Pressed))
+							if ((e.Button == MouseButtons.None && _hitItem.state == ItemState.Hover) || (e.Button == MouseButtons.Left && _hitItem.state == ItemState.Pressed))
 								return;
 							itemState = ItemState.Hover;
 							break;
 						case MouseAction.Down:
-							if (e.Button == MouseButtons.Left && _hitItem.m_state != ItemState.Pressed) {
+							if (e.Button == MouseButtons.Left && _hitItem.state != ItemState.Pressed) {
 								itemState = ItemState.Pressed;
 								mouseDownX = e.X;
 								layoutState = e.Y;
@@ -669,11 +678,11 @@ namespace GallaVio.Windows.Controls {
 							itemState = ItemState.None;
 						}
 						// Items are only repainted once their group's item bitmap has been built.
-						if (_hitItem.Parent.itemPointer != null) {
-							PaintItem(_hitItem, _hitItem.rectLayout.Y, _hitItem.rectLayout.Width, itemState, false, ref _hitItem.Parent.itemPointer, true);
+						if (_hitItem.Parent.groupImage != null) {
+							PaintItem(_hitItem, _hitItem.bounds.Y, _hitItem.bounds.Width, itemState, false, ref _hitItem.Parent.groupImage, true);
 						}
 						base.Cursor = itemCursor;
-						SetToolTipText(_hitItem.toolTip);
+						SetToolTipText(_hitItem.toolTipText);
 					} else {
 						base.Cursor = Cursors.Default;
 					}
@@ -692,7 +701,7 @@ namespace GallaVio.Windows.Controls {
 				// The selected group's items are redrawn into the back buffer and copied straight
 				// to the screen, so hover feedback appears without waiting for a paint message.
 				Group _group2 = groupCollection[selectedGroupIndex];
-				if (_group2.itemPointer != null && backBuffer != null) {
+				if (_group2.groupImage != null && backBuffer != null) {
 					RenderGroup(_group2);
 					DrawFrame(graphics);
 					Graphics active2u = CreateGraphics();

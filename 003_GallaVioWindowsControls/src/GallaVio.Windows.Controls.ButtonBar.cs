@@ -12,16 +12,6 @@ namespace GallaVio.Windows.Controls
 	/// A control used to display a list of buttons with various style options, with support for
 	/// multiple groups of buttons, scrolling and more.
 	/// </summary>
-	[Designer(typeof(ButtonBarDesigner)),
-    DefaultEvent("ItemClick"),
-    DefaultProperty("Groups"),
-	Description("GallaVio ButtonBar lets you easily build a modern user interface like those " +
-	    "used across the Microsoft Office suite with native .NET code. The component will " +
-		"provide features such as enabling/disabling of specific items, complete control over " +
-		"style and colors and a collection based object model."),
-	LicenseProvider(typeof(ItemConnection)),
-	ToolboxBitmap(typeof(ButtonBar), "ToolboxBitmap.bmp"),
-	ToolboxItem(true)]
 	public sealed partial class ButtonBar : Control
 	{
 		#region ControlUnique
@@ -32,6 +22,8 @@ namespace GallaVio.Windows.Controls
         [Description("Arguments for Group mouse events.")]
         public partial class GroupMouseEventArgs : MouseEventArgs
         {
+            public Group Group { get; private set; }
+
             public GroupMouseEventArgs(Group group, MouseEventArgs e)
                 : base(e.Button, e.Clicks, e.X, e.Y, e.Delta)
             {
@@ -45,6 +37,8 @@ namespace GallaVio.Windows.Controls
         [Description("Arguments for Group drag events.")]
         public partial class GroupDragEventArgs : DragEventArgs
         {
+            public Group Group { get; private set; }
+
 			public GroupDragEventArgs(Group group, DragEventArgs e)
                 : base(e.Data, e.KeyState, e.X, e.Y, e.AllowedEffect, e.Effect)
             {
@@ -57,6 +51,8 @@ namespace GallaVio.Windows.Controls
         /// </summary>
         public partial class GroupDragStartEventArgs : GroupEventArgs
 		{
+			public MouseButtons Button { get; private set; }
+
 			public GroupDragStartEventArgs(Group group, MouseButtons button) : base(group)
 			{
 				Button = button;
@@ -69,6 +65,13 @@ namespace GallaVio.Windows.Controls
         [Description("Arguments for Group renamed event.")]
         public partial class GroupRenamedEventArgs : GroupEventArgs
         {
+            public string NewText { get; private set; }
+
+            /// <summary>
+            /// Set by a handler to keep the old text.
+            /// </summary>
+            public bool CancelEdit { get; set; }
+
             public GroupRenamedEventArgs(Group group, string newText) : base(group)
             {
                 NewText = newText;
@@ -81,6 +84,8 @@ namespace GallaVio.Windows.Controls
         [Description("Arguments for Group scroll events.")]
         public partial class GroupScrollEventArgs : GroupEventArgs
         {
+            public bool ScrolledUp { get; private set; }
+
             public GroupScrollEventArgs(Group group, bool scrolledUp) : base(group)
             {
                 ScrolledUp = scrolledUp;
@@ -93,6 +98,8 @@ namespace GallaVio.Windows.Controls
         [Description("Arguments for Item mouse events.")]
         public partial class ItemMouseEventArgs : MouseEventArgs
         {
+            public Item Item { get; private set; }
+
             public ItemMouseEventArgs(Item item, MouseEventArgs e)
                 : base(e.Button, e.Clicks, e.X, e.Y, e.Delta)
             {
@@ -106,6 +113,8 @@ namespace GallaVio.Windows.Controls
         [Description("Arguments for Item drag events.")]
         public partial class ItemDragEventArgs : DragEventArgs
         {
+            public Item Item { get; private set; }
+
 			public ItemDragEventArgs(Item item, DragEventArgs e)
                 : base(e.Data, e.KeyState, e.X, e.Y, e.AllowedEffect, e.Effect)
             {
@@ -115,6 +124,8 @@ namespace GallaVio.Windows.Controls
 
         public partial class ItemDragStartEventArgs : ItemEventArgs
 		{
+			public MouseButtons Button { get; private set; }
+
 			public ItemDragStartEventArgs(Item item, MouseButtons button) : base(item)
 			{
 				Button = button;
@@ -127,6 +138,13 @@ namespace GallaVio.Windows.Controls
         [Description("Arguments for Item renamed event.")]
         public partial class ItemRenamedEventArgs : ItemEventArgs
         {
+            public string NewText { get; private set; }
+
+            /// <summary>
+            /// Set by a handler to keep the old text.
+            /// </summary>
+            public bool CancelEdit { get; set; }
+
             public ItemRenamedEventArgs(Item item, string newText) : base(item)
             {
                 NewText = newText;
@@ -655,7 +673,7 @@ namespace GallaVio.Windows.Controls
 			#region ChildControl
 
 			/// <summary>
-            /// Gets a control that may be associated with a group.
+            /// Gets/sets a control that may be associated with a group.
             /// </summary>
 			[Description("Gets or sets the control to display in the group instead of items."),
 			Category("Appearance"),
@@ -665,6 +683,30 @@ namespace GallaVio.Windows.Controls
 				get
 				{
                     return childControl;
+				}
+				set
+				{
+					// The control is moved onto the bar, which shows it while the group is
+					// selected; the one it replaces is taken off the bar.
+					if(childControl != value)
+					{
+						if(parent != null && childControl != null)
+						{
+							parent.Controls.Remove(childControl);
+						}
+
+						childControl = value;
+
+						if(parent != null)
+						{
+							if(childControl != null)
+							{
+								parent.Controls.Add(childControl);
+							}
+
+							parent.ClearCachedImages(true, false);
+						}
+					}
 				}
 			}
 
@@ -1414,29 +1456,29 @@ namespace GallaVio.Windows.Controls
 			private object reserved;
 			
 			// The color of the item container.
-			private Color backColor;
+			internal Color backColor;
 		
 			// The second colour of the item container, if being filled with a gradient.
-			private Color backColorTo;
+			internal Color backColorTo;
 
 			// The fill style of the background, e.g. Solid, Gradient, Texture.
-			private FillStyle backFillStyle;
+			internal FillStyle backFillStyle;
 
 			// The background image for the container.
 			private Image backgroundImage;
 
 			// An associated control.
-			private Control childControl;
+			internal Control childControl;
 
 			internal Bitmap cachedBitmap;
 			internal Rectangle cachedBounds;
 			internal long cacheStamp;
 
 			// Whether the group is enabled or disabled.
-			private bool enabled;
+			internal bool enabled;
 
 			// Used for the flashing timer.
-			private bool flashOn;
+			internal bool flashOn;
 			private Timer flashTimer;
 
 			// The cached image of the group.
@@ -1446,16 +1488,25 @@ namespace GallaVio.Windows.Controls
 			internal ItemCollection items;
 
 			// The currently selected item.
-			private int selectedIndex;
-			private ItemState state;
+			internal int selectedIndex;
+			internal ItemState state;
 
-			private bool optionFlag;
+			internal bool optionFlag;
+
+			// Set while the Visual Studio style scroll arrow sits beside this group's header.
+			internal bool hasScrollArrows;
+
+			// Action groups are never selected by scrolling to or dragging over them.
+			internal bool isActionGroup;
+
+			// Reset when the selection changes; the scroll offset itself is kept by the bar.
+			internal int scrollPosition;
 
 			// A reference to the buttonbar that owns the group.
 			private ButtonBar parent;
 
 			// Whether or not the group is selected.
-			private bool selected;
+			internal bool selected;
 
 			// An object attached to the group as a tag.
 			private object tag;
@@ -1464,10 +1515,10 @@ namespace GallaVio.Windows.Controls
 			private string text;
 
 			// The text for the tool tip for this group.
-			private string toolTipText;
+			internal string toolTipText;
 
 			// Whether to show large or small icons.
-			private ButtonBarView view;
+			internal ButtonBarView view;
 
 			//Whether or not a group is visible.
 			private bool visible;
@@ -2258,7 +2309,8 @@ namespace GallaVio.Windows.Controls
 			// The image index in the large imagelist for this item.
 			internal int largeImageIndex;
 
-			private bool markFlag;
+			// Whether the mouse is over the item.
+			internal bool markFlag;
 
 			// A reference to the group that the item is in.
 			internal Group parent;
@@ -2282,7 +2334,11 @@ namespace GallaVio.Windows.Controls
 			internal bool visible;
 
 			// The current state of the item.
-			private ItemState state;
+			internal ItemState state;
+
+			// The item and its text, laid out in the coordinates of the group's items image.
+			internal Rectangle bounds;
+			internal Rectangle textBounds;
 
 			private bool extraFlag;
 

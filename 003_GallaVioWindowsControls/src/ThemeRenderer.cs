@@ -30,7 +30,11 @@ namespace GallaVio.Windows.Controls
             ArrowButton = 1,
             HorizontalThumb = 2,
             VerticalThumb = 3,
-            LowerHorizontalTrack = 4
+            LowerHorizontalTrack = 4,
+            Normal = 1,
+            Hot = 2,
+            Pressed = 3,
+            Disabled = 4
         }
 
         internal enum ButtonPart : int
@@ -39,7 +43,11 @@ namespace GallaVio.Windows.Controls
             RadioButton = 2,
             CheckBox = 3,
             GroupBox = 4,
-            UserButton = 5
+            UserButton = 5,
+            Normal = 1,
+            Hot = 2,
+            Pressed = 3,
+            Disabled = 4
         }
 
         internal enum ToolBarPart : int
@@ -49,7 +57,13 @@ namespace GallaVio.Windows.Controls
             SplitButton = 3,
             SplitButtonDropDown = 4,
             Separator = 5,
-            VerticalSeparator = 6
+            VerticalSeparator = 6,
+            Normal = 1,
+            Hot = 2,
+            Pressed = 3,
+            Disabled = 4,
+            Checked = 5,
+            HotChecked = 6
         }
 
         internal enum ThemePart : int
@@ -210,6 +224,39 @@ namespace GallaVio.Windows.Controls
         internal static bool IsThemeActive()
         {
             return OSFeature.Feature.IsPresent(OSFeature.Themes) && IsAppThemed();
+        }
+
+        /// <summary>
+        /// Returns the padding of a themed part, the distance from its edge to its content, or 0
+        /// when themes are off or the theme cannot be opened.
+        /// </summary>
+        internal static int DrawThemeElement(
+            Graphics g,
+            IntPtr hWnd,
+            string Control,
+            Int16 partID,
+            Int16 stateID)
+        {
+            int padding = 0;
+
+            if (IsThemeActive())
+            {
+                IntPtr theme = OpenThemeData(hWnd, Control);
+
+                if (theme != IntPtr.Zero)
+                {
+                    IntPtr hdc = g.GetHdc();
+                    Rectangle2 rect = new Rectangle2(new Rectangle(0, 0, 100, 100));
+                    Rectangle2 contentRect = rect;
+
+                    GetThemeBackgroundContentRect(theme, hdc, partID, stateID, ref rect, ref contentRect);
+                    g.ReleaseHdc(hdc);
+                    CloseThemeData(theme);
+                    padding = contentRect.Top - rect.Top;
+                }
+            }
+
+            return padding;
         }
 
         /// <summary>
