@@ -345,7 +345,7 @@ namespace GallaVio.Windows.Controls
 
 
                 // A group with a non solid background needs its items image rebuilt.
-                if(grp.BackgroundImage != null || (grp.backColor != groupBackColorTo && grp.backFillStyle != FillStyle.Solid)
+                if(grp.BackgroundImage != null || (grp.backColor != grp.backColorTo && grp.backFillStyle != FillStyle.Solid)
                     || (grp.Parent.defaultBackColor != grp.Parent.BackColorTo && grp.Parent.backFillStyle != FillStyle.Solid))
                 {
                     // The old image is disposed before being dropped, because it holds a GDI
@@ -360,7 +360,7 @@ namespace GallaVio.Windows.Controls
             }
             else
                 if(grp.BackgroundImage != null
-                    || (grp.backColor != groupBackColorTo && grp.backFillStyle != FillStyle.Solid)
+                    || (grp.backColor != grp.backColorTo && grp.backFillStyle != FillStyle.Solid)
                     || (grp.Parent.defaultBackColor != grp.Parent.BackColorTo && grp.Parent.backFillStyle != FillStyle.Solid))
                 {
                     if(grp.groupImage != null)

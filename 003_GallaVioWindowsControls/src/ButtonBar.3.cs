@@ -262,14 +262,15 @@ namespace GallaVio.Windows.Controls
 				{
 					Group group = this.SelectedGroup;
 					canOffsetUp = this.CanScrollGroup(group, true) && this.upArrowBounds != Rectangle.Empty;
-					canOffsetDown = this.CanScrollGroup(group, false) && this.upArrowBounds != Rectangle.Empty;
+					canOffsetDown = this.CanScrollGroup(group, false) && this.downArrowBounds != Rectangle.Empty;
 				}
 
 				while(animate)
 				{
 					// The fixed repeatCount part keeps each step at least offset/10 (or offset/3)
-					// pixels, so the loop always moves towards its end point.
+					// pixels, and at least one pixel, so the loop always moves towards its end point.
 					animateValue = ((offset-(currentY-targetY))/10) + repeatCount;
+					if (animateValue == 0) animateValue = Math.Sign(offset);
 					
 					currentY = currentY + animateValue;
 
@@ -301,7 +302,7 @@ namespace GallaVio.Windows.Controls
 							}
 							else if (backColor != Color.Empty && backColorTo != Color.Empty)
 							{
-								GraphicsHelper.FillGradient(g, selectRectangle, this.backFillStyle, backColor, backColorTo);
+								GraphicsHelper.FillGradient(g, selectRectangle, backFillStyle, backColor, backColorTo);
 							}
 
 							g.DrawImage(imageTop, rect, new Rectangle(0, currentY, rect.Width, rect.Height), GraphicsUnit.Pixel);
@@ -340,6 +341,12 @@ namespace GallaVio.Windows.Controls
 		#region BeginEdit2
 
 		/// <summary>
+		/// The name of the in-place editor. Only the control of that name is removed when editing
+		/// ends, so the child controls of groups stay on the bar.
+		/// </summary>
+		private const string EditorName = "editor";
+
+		/// <summary>
 		/// Opens an in-place TextBox over a group header or an item caption. Any other argument
 		/// just clears designTimeState. designTimeState holds the object being renamed until the
 		/// editor is removed.
@@ -349,6 +356,7 @@ namespace GallaVio.Windows.Controls
 			if (control is Item || control is Group) 
 			{
 				TextBox editor = new TextBox();
+				editor.Name = EditorName;
 
 				Rectangle rect = Rectangle.Empty;
 				string text = "";
@@ -432,7 +440,7 @@ namespace GallaVio.Windows.Controls
 
 				// Removes any editor that is still open, because the control holds at most one
 				// child editor.
-				this.Controls.Clear();
+				this.Controls.RemoveByKey(EditorName);
 
 				this.designTimeState = control;
 				
@@ -513,7 +521,7 @@ namespace GallaVio.Windows.Controls
 					{
 						try
 						{
-							this.Controls.Clear();
+							this.Controls.RemoveByKey(EditorName);
 						}
 						finally
 						{
@@ -540,7 +548,7 @@ namespace GallaVio.Windows.Controls
 		{
 			try
 			{
-				this.Controls.Clear();
+				this.Controls.RemoveByKey(EditorName);
 			}
 			finally
 			{
@@ -616,7 +624,7 @@ namespace GallaVio.Windows.Controls
 			{
 				try
 				{
-					this.Controls.Clear();
+					this.Controls.RemoveByKey(EditorName);
 				}
 				finally
 				{
@@ -653,13 +661,13 @@ namespace GallaVio.Windows.Controls
 			else
 			{
 				Rectangle groupRectangle = this.GetScrollAreaBounds(false);
-				if ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Bottom)
+				if ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Height)
 				{
 					do
 					{
 						this.ScrollSelectedItem(false);
 					}
-					while ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Bottom);
+					while ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Height);
 				}
 			}
 		}

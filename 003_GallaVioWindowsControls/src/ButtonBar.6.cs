@@ -126,6 +126,8 @@ namespace GallaVio.Windows.Controls {
 				bool change=false;
 				int c=-1;
 				if(value.Selected) {c=IndexOf(value); change=true;}
+				// A group removed before the selected one moves the selected index down with it.
+				else if(Contains(value) && IndexOf(value)<owner.selectedGroupIndex) owner.selectedGroupIndex--;
 				groups.Remove(value);
 				// Selection moves to the previous group, or stays at 0. Removing the selected
 				// group at index 2 selects the new index 1. Removing index 0 selects the group
@@ -414,6 +416,8 @@ namespace GallaVio.Windows.Controls {
 					}
 				}
 				else if(Count==1 && !suppressUpdates) item.Selected=true;
+				// An item inserted at or before the selected one moves the selected index up.
+				else if(owner.selectedIndex>=index) owner.selectedIndex++;
 				if(!suppressUpdates) {
 					owner.SyncItemSelection(null);
 					owner.RefreshGroup(true);
@@ -444,6 +448,8 @@ namespace GallaVio.Windows.Controls {
 					temp.CopyTo(items,0);
 				}
 				itemCount--;
+				// An item removed before the selected one moves the selected index down.
+				if(!selected && value_index<owner.selectedIndex) owner.selectedIndex--;
 				// When the selected item is removed, the first enabled item remaining gets
 				// selected. If none is enabled, no item is selected.
 				if(selected)

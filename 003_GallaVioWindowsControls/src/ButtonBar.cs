@@ -193,12 +193,12 @@ namespace GallaVio.Windows.Controls {
 			hoverTimer.Tick += new EventHandler(delegate(object sender, EventArgs e) {
 				MouseButtons _mouseButtons = MouseButtons;
 				Point clientMousePoint = PointToClient(MousePosition);
-				// This flag tests the down arrow, so true scrolls down in the call below.
+				// The call below scrolls up while the pointer is on the up arrow, down otherwise.
 				bool _inUpDownRect = downArrowBounds.Contains(clientMousePoint.X, clientMousePoint.Y);
 				bool _inUpDownRectDetail = upArrowBounds.Contains(clientMousePoint.X, clientMousePoint.Y);
 				if (_inUpDownRect || _inUpDownRectDetail) {
 					if (_mouseButtons == MouseButtons.Left) {
-						ScrollSelectedItem(_inUpDownRect);
+						ScrollSelectedItem(_inUpDownRectDetail);
 						return;
 					}
 				} else {
@@ -512,7 +512,7 @@ namespace GallaVio.Windows.Controls {
 					SetToolTipText("");
 					if (e.Button == MouseButtons.Left) {
 						if (action == MouseAction.Down || action == MouseAction.Move) {
-							ScrollSelectedItem(_inDownArrow);
+							ScrollSelectedItem(_inUpArrow);
 							if (action == MouseAction.Down) {
 								// The repeat timer starts only on press, so moves over the arrow
 								// scroll once without restarting it. Releasing the left button

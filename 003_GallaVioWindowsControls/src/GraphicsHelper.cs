@@ -85,6 +85,7 @@ namespace GallaVio.Windows.Controls
                 switch (fillStyle)
                 {
                     case FillStyle.Solid:
+                    case FillStyle.Inherit:
                         brush = new SolidBrush(startColor);
                         g.FillRectangle(brush, rect);
                         brush.Dispose();
