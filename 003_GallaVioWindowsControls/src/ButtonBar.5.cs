@@ -926,7 +926,7 @@ namespace GallaVio.Windows.Controls
 				// reads its XML as coming from the current version.
 				xml.SetAttribute("version", this.Version.ToString());
 				xdoc.AppendChild(xml);
-				foreach (XmlElement  n in value.DocumentElement.ChildNodes)
+				foreach (XmlElement n in value.DocumentElement.SelectNodes("group"))
 				{
 					if (n.Name == "group")
 					{

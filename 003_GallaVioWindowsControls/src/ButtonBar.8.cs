@@ -81,14 +81,14 @@ namespace GallaVio.Windows.Controls
 						else if (destinationType == typeof(InstanceDescriptor))
 						{
 							// The short constructors cannot carry a disabled or hidden state, a
-							// tag, a background image, a back colour or a font, so any of these
-							// forces the full 13-argument constructor.
+							// tag, a background image, back colours, a fill style or a font, so
+							// any of these forces the full 13-argument constructor.
 							if (group.Enabled &&
 								group.Tag == null &&
 								group.Visible &&
 								group.BackgroundImage == null)
 							{
-								if (group.backColor == Color.Transparent || group.backColor == Color.Empty)
+								if ((group.backColor == Color.Transparent || group.backColor == Color.Empty) && group.backColorTo == Color.Transparent && group.backFillStyle == FillStyle.Solid)
 								{
 									if (group.childControl == null)
 									{
@@ -254,24 +254,16 @@ namespace GallaVio.Windows.Controls
 								item.Tag == null &&
 								item.Visible == true)
 							{
-								if (!item.ShouldSerializeToolTipText())
+								if (item.ShouldSerializeToolTipText())
 								{
 									// A non-default fore colour is written together with both
-									// image indexes and the sound file.
+									// image indexes and the tooltip.
 									if (item.ShouldSerializeForeColor())
 									{
 										ConstructorInfo info0 = typeof(Item).GetConstructor(new Type[] { typeof(string), typeof(int), typeof(int), typeof(Color), typeof(string) });
 										if (info0 != null)
 										{
 											return new InstanceDescriptor(info0, new object[] { item.Text, item.LargeImageIndex, item.SmallImageIndex, item.ForeColor, item.toolTipText }, true);
-										}
-									}
-									else if (item.LargeImageIndex == -1 && item.SmallImageIndex == -1)
-									{
-										ConstructorInfo info0 = typeof(Item).GetConstructor(new Type[] { typeof(string) });
-										if (info0 != null)
-										{
-											return new InstanceDescriptor(info0, new object[] { item.Text }, true);
 										}
 									}
 									else

@@ -318,8 +318,7 @@ namespace GallaVio.Windows.Controls
             /// </summary>
             void IDisposable.Dispose()
 			{
-                // Disposing drops the parent link and disposes the background image. A clone
-                // shares that image instance.
+                // Disposing drops the parent link and disposes the background image.
                 parent = null;
 
                 if(backgroundImage != null)
@@ -361,10 +360,10 @@ namespace GallaVio.Windows.Controls
                     groupItems[i] = items[i].Clone();
                 }
 
-                // Items are cloned one by one, but the background image and tag are passed as the
-                // same references. BackColorTo, BackFillStyle and ChildControl are not passed, so
-                // the copy gets their defaults. The copy has no parent.
-                return new Group(text, toolTipText, View, backColor, backgroundImage, enabled, tag, visible, selectedIndex, groupItems);
+                // Items and the background image, which each group disposes, are copied; the tag
+                // is passed as the same reference. ChildControl is not passed, and the copy has no
+                // parent.
+                return new Group(text, toolTipText, View, backColor, backColorTo, backFillStyle, backgroundImage == null ? null : (Image)backgroundImage.Clone(), enabled, tag, visible, selectedIndex, null, groupItems);
             }
 
 			#endregion
@@ -985,7 +984,10 @@ namespace GallaVio.Windows.Controls
 
 				if(!existingSelected)
 				{
-					items[0].Selected = true;
+					// Set through the field and SelectedItem, because Item.Selected refuses a
+					// disabled first item.
+					items[0].selected = true;
+					SelectedItem = items[0];
 				}
 
 				if(this.SelectedItem == item)
@@ -1398,14 +1400,13 @@ namespace GallaVio.Windows.Controls
 					// replaces the group's content rather than merging into it.
 					items.Clear();
 
-					foreach(XmlElement itemElement in groupElement.ChildNodes)
+					foreach(XmlElement itemElement in groupElement.SelectNodes("item"))
 					{
 						if(itemElement.Name == "item")
 						{
 							Item item=new Item();
                             
 							item.bold = Convert.ToBoolean(parent.GetAttributeOrDefault(itemElement, "bold", "False"));
-							item.enabled = Convert.ToBoolean(parent.GetAttributeOrDefault(itemElement, "enabled", "True"));
 							// A missing foreColor falls back to the control's ItemForeColor. Note
 							// that the getter leaves the attribute out when the colour equals the
 							// parent's disabledBackColor instead.
@@ -1426,6 +1427,9 @@ namespace GallaVio.Windows.Controls
 							item.smallImageIndex = Convert.ToInt32(parent.GetAttributeOrDefault(itemElement, "smallImageIndex", "-1"));
                             
 							items.Add(item);
+							// Set once added, because adding the first item selects it and a
+							// disabled item refuses selection.
+							item.enabled = Convert.ToBoolean(parent.GetAttributeOrDefault(itemElement, "enabled", "True"));
                         }
                     }
 
