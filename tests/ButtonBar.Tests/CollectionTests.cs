@@ -1,3 +1,6 @@
+using System;
+using System.Drawing;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using GallaVio.Windows.Controls;
 using Xunit;
@@ -29,6 +32,47 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.Same(web, bar.SelectedGroup);
 				Assert.False(mail.Selected);
 				Assert.Equal("Site", bar.GetFirstVisible().Text);
+			}
+		}
+
+		[Fact]
+		public void SelectedItemStaysTheSameItemThroughInsertsAndRemovals()
+		{
+			ButtonBar.Group group = new ButtonBar.Group("Mail", 2, new ButtonBar.Item[] { new ButtonBar.Item("A"), new ButtonBar.Item("B"), new ButtonBar.Item("C") });
+			group.Items.Insert(0, new ButtonBar.Item("X"));
+			Assert.Equal("C", group.SelectedItem.Text);
+			group.Items.Remove(group.Items[1]);
+			Assert.Equal("C", group.SelectedItem.Text);
+		}
+
+		[Fact]
+		public void InheritFillPaintsInTheStylesSolidLook()
+		{
+			using (ButtonBar bar = new ButtonBar())
+			using (Bitmap image = new Bitmap(100, 300))
+			{
+				bar.Groups.Add(new ButtonBar.Group("Mail"));
+				bar.GroupBackColor = Color.Blue;
+				bar.GroupBackFillStyle = FillStyle.Inherit;
+				bar.DrawToBitmap(image, new Rectangle(0, 0, 100, 300));
+				Assert.Equal(Color.Blue.ToArgb(), image.GetPixel(5, 5).ToArgb());
+			}
+		}
+
+		[Fact]
+		public void SlideOfAFewPixelsEnds()
+		{
+			using (ButtonBar bar = new ButtonBar())
+			using (Bitmap image = new Bitmap(100, 100))
+			using (Graphics g = Graphics.FromImage(image))
+			{
+				bar.Groups.Add(new ButtonBar.Group("Mail"));
+				bar.DrawToBitmap(image, new Rectangle(0, 0, 100, 100));
+				Task slide = Task.Run(delegate
+				{
+					ExampleProgramTests.Call(bar, "DrawScrollAnimation", g, new Rectangle(0, 0, 50, 50), image, null, 5, 0, Rectangle.Empty, null, FillStyle.Solid, Color.Empty, Color.Empty, false);
+				});
+				Assert.True(slide.Wait(5000));
 			}
 		}
 	}

@@ -1,4 +1,6 @@
 using System;
+using System.Collections.Generic;
+using System.Drawing;
 using System.Reflection;
 using System.Windows.Forms;
 using GallaVio.Examples.WinForms.ButtonBar;
@@ -29,6 +31,97 @@ namespace GallaVio.Windows.Controls.Tests
 		internal static T Field<T>(object owner, string name)
 		{
 			return (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
+		}
+
+		/// <summary>
+		/// Calls a non-public method of owner's type or of one of its bases.
+		/// </summary>
+		internal static object Call(object owner, string name, params object[] args)
+		{
+			for (Type type = owner.GetType(); ; type = type.BaseType)
+			{
+				MethodInfo method = type.GetMethod(name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance | BindingFlags.DeclaredOnly);
+				if (method != null)
+					return method.Invoke(owner, args);
+			}
+		}
+
+		/// <summary>
+		/// The example form's bar, painted once so that it takes the mouse.
+		/// </summary>
+		internal static ButtonBar Bar(Form form)
+		{
+			ButtonBar bar = Field<ButtonBar>(form, "buttonBar1");
+			bar.Refresh();
+			return bar;
+		}
+
+		/// <summary>
+		/// A point on the bar where HitTest finds target (a group header or an item).
+		/// </summary>
+		internal static Point Find(ButtonBar bar, object target)
+		{
+			for (int y = 0; y < bar.Height; y++)
+				if (bar.HitTest(bar.Width / 2, y) == target)
+					return new Point(bar.Width / 2, y + 4);
+			throw new InvalidOperationException("Not on the bar: " + target);
+		}
+
+		/// <summary>
+		/// Presses and releases a mouse button at p, as the mouse does on the painted control.
+		/// </summary>
+		internal static void Click(Control control, Point p, MouseButtons button)
+		{
+			control.Refresh();
+			Call(control, "OnMouseMove", new MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0));
+			Call(control, "OnMouseDown", new MouseEventArgs(button, 1, p.X, p.Y, 0));
+			Call(control, "OnMouseUp", new MouseEventArgs(button, 1, p.X, p.Y, 0));
+		}
+
+		/// <summary>
+		/// Answers every message box that opens from now on, until owner closes or another answer
+		/// is set, with answer; the list collects their texts.
+		/// </summary>
+		internal static List<string> Answer(Form owner, DialogResult answer)
+		{
+			reply = answer;
+			if (replies == null)
+			{
+				replies = new List<string>();
+				Timer timer = new Timer();
+				timer.Interval = 50;
+				timer.Tick += delegate
+				{
+					foreach (Form open in Application.OpenForms)
+					{
+						if (open.GetType().Name == "MessageBoxForm" && open.DialogResult == DialogResult.None)
+						{
+							replies.Add(Field<string>(open, "msgbox_text"));
+							open.DialogResult = reply;
+							return;
+						}
+					}
+				};
+				owner.FormClosed += delegate { timer.Dispose(); replies = null; };
+				timer.Start();
+			}
+			return replies;
+		}
+
+		static List<string> replies;
+		static DialogResult reply;
+
+		/// <summary>
+		/// The newest line of the Events tab.
+		/// </summary>
+		internal static string LastLog(Form form)
+		{
+			return Field<ListView>(form, "listView1").Items[0].SubItems[1].Text;
+		}
+
+		internal static void Menu(Form form, string name)
+		{
+			Field<MenuItem>(form, name).PerformClick();
 		}
 
 		[Fact]

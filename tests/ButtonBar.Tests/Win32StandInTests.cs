@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using System.IO;
-using System.Reflection;
 using System.Windows.Forms;
 using GallaVio.Examples.WinForms.ButtonBar;
 using Xunit;
@@ -13,17 +12,6 @@ namespace GallaVio.Windows.Controls.Tests
 	/// </summary>
 	public class Win32StandInTests
 	{
-		static void Raise(Control control, string method, EventArgs e)
-		{
-			typeof(Control).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { e });
-		}
-
-		static Point Header(ButtonBar.Group group)
-		{
-			Rectangle bounds = ExampleProgramTests.Field<Rectangle>(group, "cachedBounds");
-			return new Point(bounds.X + bounds.Width / 2, bounds.Y + bounds.Height / 2);
-		}
-
 		[Fact]
 		public void GroupClickPlaysTheClickSound()
 		{
@@ -37,9 +25,7 @@ namespace GallaVio.Windows.Controls.Tests
 				bar.ItemClickSound = wav;
 				Assert.Equal(wav, bar.GroupClickSound);
 				bar.Refresh();
-				Point p = Header(bar.Groups[1]);
-				Raise(bar, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0));
-				Raise(bar, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0));
+				ExampleProgramTests.Click(bar, ExampleProgramTests.Find(bar, bar.Groups[1]), MouseButtons.Left);
 				Assert.Same(bar.Groups[1], bar.SelectedGroup);
 			});
 			File.Delete(wav);
@@ -70,9 +56,9 @@ namespace GallaVio.Windows.Controls.Tests
 				ButtonBar.Group group = bar.Groups[1];
 				group.Items.Remove(group.Items[0]);
 				bar.Refresh();
-				Point p = bar.PointToScreen(Header(group));
+				Point p = bar.PointToScreen(ExampleProgramTests.Find(bar, group));
 				DataObject data = new DataObject("FileName", new string[] { file });
-				Raise(bar, "OnDragDrop", new DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.All, DragDropEffects.Link));
+				ExampleProgramTests.Call(bar, "OnDragDrop", new DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.All, DragDropEffects.Link));
 				ButtonBar.Item item = group.Items[group.Items.Count - 1];
 				Assert.Equal(Path.GetFileNameWithoutExtension(file), item.Text);
 				Assert.Equal(file, item.Tag);

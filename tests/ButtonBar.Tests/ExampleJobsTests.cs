@@ -1,0 +1,305 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Windows.Forms;
+using GallaVio.Examples.WinForms.ButtonBar;
+using Xunit;
+using static GallaVio.Windows.Controls.Tests.ExampleProgramTests;
+
+namespace GallaVio.Windows.Controls.Tests
+{
+	/// <summary>
+	/// The example program's menus, mouse and tabs driving the control.
+	/// </summary>
+	public class ExampleJobsTests
+	{
+		static void Example(Action<frmMain, ButtonBar> check)
+		{
+			frmMain form = new frmMain();
+			Run(form, delegate { check(form, Bar(form)); });
+		}
+
+		[Fact]
+		public void ClickingAGroupHeaderSelectsItAndLogsTheClick()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				Click(bar, Find(bar, bar.Groups[1]), MouseButtons.Left);
+				Assert.Same(bar.Groups[1], bar.SelectedGroup);
+				Assert.Equal("Web Shortcuts group: Left button up.", LastLog(form));
+				Assert.Equal("Web Shortcuts group clicked", Field<ListView>(form, "listView1").Items[1].SubItems[1].Text);
+				Assert.True(Field<MenuItem>(form, "mnuToolsViewSmallIcons").Checked);
+			});
+		}
+
+		[Fact]
+		public void ClickingAnItemSelectsItAndStayDownChangesItsLook()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				ButtonBar.Item calendar = bar.Groups[0].Items[2];
+				Point p = Find(bar, calendar);
+				Click(bar, p, MouseButtons.Left);
+				Assert.Equal("Calendar item clicked - Calendar is selected item", Field<ListView>(form, "listView1").Items[1].SubItems[1].Text);
+				Color plain = Pixel(bar, p.X, p.Y + 10);
+				Menu(form, "mnuToolsItemsStayDown");
+				Assert.True(bar.ItemsStayDownWithClick);
+				Assert.NotEqual(plain, Pixel(bar, p.X, p.Y + 10));
+			});
+		}
+
+		static Color Pixel(ButtonBar bar, int x, int y)
+		{
+			Call(bar, "OnMouseMove", new MouseEventArgs(MouseButtons.None, 0, 0, bar.Height - 1, 0));
+			using (Bitmap image = new Bitmap(bar.Width, bar.Height))
+			{
+				bar.DrawToBitmap(image, new Rectangle(Point.Empty, bar.Size));
+				return image.GetPixel(x, y);
+			}
+		}
+
+		[Fact]
+		public void ArrowsAndWheelScrollTheItemsOneAtATime()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				form.Height = 260;
+				bar.Refresh();
+				Rectangle down = Field<Rectangle>(bar, "downArrowBounds");
+				Assert.NotEqual(Rectangle.Empty, down);
+				Point p = new Point(down.X + down.Width / 2, down.Y + down.Height / 2);
+				Call(bar, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0));
+				Assert.True(Field<Timer>(bar, "hoverTimer").Enabled);
+				Call(bar, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0));
+				Assert.False(Field<Timer>(bar, "hoverTimer").Enabled);
+				Assert.Equal("Inbox (1)", bar.GetFirstVisible().Text);
+				Assert.Equal("ButtonBar Shortcuts items scrolled down - top item now 'Inbox (1)'", LastLog(form));
+
+				Rectangle up = Field<Rectangle>(bar, "upArrowBounds");
+				Click(bar, new Point(up.X + up.Width / 2, up.Y + up.Height / 2), MouseButtons.Left);
+				Assert.Equal("ButtonBar Today", bar.GetFirstVisible().Text);
+
+				Call(bar, "OnMouseWheel", new MouseEventArgs(MouseButtons.None, 0, 50, 150, -120));
+				Assert.Equal("Inbox (1)", bar.GetFirstVisible().Text);
+				Assert.Equal("ButtonBar Shortcuts items scrolled down - top item now 'Inbox (1)'", LastLog(form));
+			});
+		}
+
+		[Fact]
+		public void GetMenusReportTheSelectionOrItsAbsence()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				List<string> texts = Answer(form, DialogResult.OK);
+				Menu(form, "mnuToolsGetSelectedGroup");
+				Menu(form, "mnuToolsGetSelectedItem");
+				Menu(form, "mnuToolsGetFirstVisibleItem");
+				Menu(form, "mnuContextToolbarClearItem");
+				Menu(form, "mnuToolsGetSelectedItem");
+				Menu(form, "mnuToolsGetFirstVisibleItem");
+				Menu(form, "mnuContextToolbarClearGroup");
+				Menu(form, "mnuToolsGetSelectedGroup");
+				Assert.Equal(new string[] {
+					"Selected group is 'ButtonBar Shortcuts'", "Selected item is 'Deleted Items'", "First Visible item is 'ButtonBar Today'",
+					"No selected item within the group", "No items available", "No selected group" }, texts);
+			});
+		}
+
+		[Fact]
+		public void EachStyleRestylesAndPaintsTheBarAndItsMenuMarks()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				string[] menus = { "mnuToolsStyleOutlook", "mnuToolsStyleVisualStudio", "mnuToolsStyleOfficeXP", "mnuToolsStyleOffice", "mnuToolsStyleOutlookXP" };
+				ButtonBarStyle[] styles = { ButtonBarStyle.Outlook, ButtonBarStyle.VisualStudio, ButtonBarStyle.OfficeXP, ButtonBarStyle.Office, ButtonBarStyle.OutlookXP };
+				for (int i = 0; i < menus.Length; i++)
+				{
+					Menu(form, menus[i]);
+					Assert.Equal(styles[i], bar.Style);
+					Assert.True(Field<MenuItem>(form, menus[i]).Checked);
+					Assert.Equal(bar.ItemsStayDownWithClick, Field<MenuItem>(form, "mnuToolsItemsStayDown").Checked);
+					Assert.Equal(bar.BackColor.ToArgb(), Pixel(bar, 3, bar.Height - 40).ToArgb());
+				}
+				Assert.True(bar.ItemsStayDownWithClick == false && bar.ShowSingleGroup);
+			});
+		}
+
+		[Fact]
+		public void ViewMenuAndToggleMenusSetTheControl()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				Menu(form, "mnuToolsViewSmallIcons");
+				Assert.Equal(ButtonBarView.SmallIcons, bar.SelectedGroup.View);
+				Menu(form, "mnuToolsViewLargeIcons");
+				Assert.Equal(ButtonBarView.LargeIcons, bar.SelectedGroup.View);
+				foreach (string menu in new string[] { "mnuToolsShowSingleGroup", "mnuToolsItemsStayDown", "mnuToolsItemsMove", "mnuToolsItemsRaise" })
+					Menu(form, menu);
+				Assert.False(bar.ShowSingleGroup);
+				Assert.True(bar.ItemsStayDownWithClick && bar.ItemsMoveWithClick && bar.ItemsRaiseWithHover);
+			});
+		}
+
+		[Fact]
+		public void Group2HostsTheTreeViewWhileSelectedAndThroughARename()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				TreeView tree = Field<TreeView>(form, "treeView1");
+				Menu(form, "mnuToolsContainer");
+				bar.Groups[1].Selected = true;
+				bar.Refresh();
+				Assert.Same(bar, tree.Parent);
+				Assert.True(tree.Visible);
+				Assert.True(Find(bar, bar.Groups[1]).Y < tree.Top);
+
+				bar.Groups[0].BeginEdit();
+				Call(bar.Controls["editor"], "OnKeyUp", new KeyEventArgs(Keys.Escape));
+				Assert.Same(bar, tree.Parent);
+				Assert.Null(bar.Controls["editor"]);
+
+				bar.Groups[0].Selected = true;
+				bar.Refresh();
+				Assert.False(tree.Visible);
+				Menu(form, "mnuToolsContainer");
+				Assert.Null(bar.Groups[1].ChildControl);
+				Assert.Null(tree.Parent);
+			});
+		}
+
+		static void Rename(ButtonBar bar, Action beginEdit, string text)
+		{
+			beginEdit();
+			TextBox editor = (TextBox)bar.Controls["editor"];
+			editor.Text = text;
+			Call(editor, "OnKeyUp", new KeyEventArgs(Keys.Enter));
+		}
+
+		/// <summary>
+		/// What a right button release on a group header hands the example before its menu shows.
+		/// </summary>
+		static void RightClick(frmMain form, ButtonBar bar, ButtonBar.Group group)
+		{
+			Call(form, "buttonBar1_GroupMouseUp", bar, new ButtonBar.GroupMouseEventArgs(group, new MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)));
+		}
+
+		[Fact]
+		public void GroupMenuRenamesAsksAndDisablesAndDeletes()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				ButtonBar.Group web = bar.Groups[1];
+				RightClick(form, bar, web);
+				List<string> texts = Answer(form, DialogResult.No);
+				Rename(bar, delegate { Menu(form, "mnuContextGroupRename"); }, "Links");
+				Assert.Equal("Web Shortcuts", web.Text);
+				Assert.Equal("Allow renaming of group 'Web Shortcuts' to 'Links' ?", texts[0]);
+
+				Menu(form, "mnuContextGroupEnabled");
+				Assert.False(web.Enabled);
+				Click(bar, Find(bar, web), MouseButtons.Left);
+				Assert.Same(bar.Groups[0], bar.SelectedGroup);
+				RightClick(form, bar, web);
+				Menu(form, "mnuContextGroupEnabled");
+				Click(bar, Find(bar, web), MouseButtons.Left);
+				Assert.Same(web, bar.SelectedGroup);
+
+				RightClick(form, bar, bar.Groups[0]);
+				Answer(form, DialogResult.Yes);
+				Menu(form, "mnuContextGroupDelete");
+				Assert.Single(bar.Groups);
+				Assert.Same(web, bar.SelectedGroup);
+			});
+		}
+
+		[Fact]
+		public void ItemMenuRenamesDisablesAndDeletes()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				ButtonBar.Item calendar = bar.Groups[0].Items[2];
+				Call(form, "buttonBar1_ItemMouseUp", bar, new ButtonBar.ItemMouseEventArgs(calendar, new MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)));
+				Answer(form, DialogResult.Yes);
+				Rename(bar, delegate { Menu(form, "mnuContextRenameItem"); }, "Diary  ");
+				Assert.Equal("Diary", calendar.Text);
+				Assert.Null(bar.Controls["editor"]);
+
+				Menu(form, "mnuContextItemEnabled");
+				Assert.False(calendar.Enabled);
+				Menu(form, "mnuContextItemDelete");
+				Assert.False(bar.Groups[0].Items.Contains(calendar));
+				Assert.Equal("Deleted Items", bar.Groups[0].SelectedItem.Text);
+			});
+		}
+
+		[Fact]
+		public void DraggingMovesOrWithCtrlCopiesGroupsAndItems()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				Drop(bar, new DataObject(bar.Groups[1]), bar.Groups[0], 0);
+				ButtonBar.Group web = bar.Groups[0], mail = bar.Groups[1];
+				Assert.Equal("Web Shortcuts|ButtonBar Shortcuts", web.Text + "|" + mail.Text);
+				Assert.Same(mail, bar.SelectedGroup);
+
+				mail.Items.Remove(mail.Items[3]);
+				Drop(bar, new DataObject(mail.Items[2]), web, 8);
+				Assert.Equal("Calendar", web.Items[2].Text);
+				Assert.Equal(3, mail.Items.Count);
+				Drop(bar, new DataObject(mail.Items[2]), web, 0);
+				Assert.Equal(2, mail.Items.Count);
+				Assert.Equal(4, web.Items.Count);
+			});
+		}
+
+		static void Drop(ButtonBar bar, DataObject data, ButtonBar.Group target, int keyState)
+		{
+			bar.Refresh();
+			Point p = bar.PointToScreen(Find(bar, target));
+			Call(bar, "OnDragDrop", new DragEventArgs(data, keyState, p.X, p.Y, DragDropEffects.All, DragDropEffects.None));
+		}
+
+		[Fact]
+		public void FlashAndColourSchemesRepaintTheBar()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				Field<TabControl>(form, "tabControl1").SelectedIndex = 1;
+				Field<Button>(form, "btnFlashSelectedGroup").PerformClick();
+				Point header = Find(bar, bar.Groups[0]);
+				Call(bar.Groups[0], "OnFlashTick", null, EventArgs.Empty);
+				Color flash = Pixel(bar, 5, header.Y);
+				Assert.True(flash.R > 200 && flash.B < 100, flash.ToString());
+				bar.Groups[0].Flash();
+				Assert.Equal(bar.GroupBackColor.ToArgb(), Pixel(bar, 5, header.Y).ToArgb());
+
+				ComboBox colours = Field<ComboBox>(form, "cmbColors");
+				colours.SelectedIndex = 2;
+				Assert.Equal(Color.LightCoral, bar.BackColor);
+				Assert.Equal(FillStyle.BackwardDiagonal, bar.BackFillStyle);
+				colours.SelectedIndex = 0;
+				Assert.Equal(FillStyle.Inherit, bar.GroupBackFillStyle);
+				Assert.Equal(SystemColors.Control, bar.BackColor);
+			});
+		}
+
+		[Fact]
+		public void EventsTabKeepsTheNewest50AndTooltipsFollowTheMouse()
+		{
+			Example(delegate(frmMain form, ButtonBar bar)
+			{
+				for (int i = 0; i < 60; i++)
+					Call(form, "LogMsg", "message " + i);
+				ListView log = Field<ListView>(form, "listView1");
+				Assert.Equal(50, log.Items.Count);
+				Assert.Equal("message 59", log.Items[0].SubItems[1].Text);
+
+				ButtonBar.Item calendar = bar.Groups[0].Items[2];
+				calendar.ToolTipText = "Appointments";
+				Point p = Find(bar, calendar);
+				Call(bar, "OnMouseMove", new MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0));
+				Assert.Equal("Appointments", Field<ToolTip>(form, "toolTip1").GetToolTip(bar));
+			});
+		}
+	}
+}
