@@ -1249,12 +1249,11 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 		private void buttonBar1_ItemClick(object sender, GallaVio.Windows.Controls.ButtonBar.ItemEventArgs e)
 		{
 			LogMsg(e.Item.Text + " item clicked - " + e.Item.Parent.SelectedItem.Text + " is selected item");
-			// Only a non-empty Tag launches anything. Process.Start with a ProcessStartInfo goes
-			// through the shell by default on .NET Framework, so a URL opens in the browser and a
-			// file path opens in its associated program.
+			// Only a non-empty Tag launches anything. It goes through the shell, so a URL opens in
+			// the browser and a file path opens in its associated program.
 			if ((e.Item.Tag != null) && (e.Item.Tag.ToString().Length > 0))
 			{
-				Process.Start(new ProcessStartInfo(e.Item.Tag.ToString()));
+				OpenWithShell(e.Item.Tag.ToString());
 			}
 		}
 
@@ -1802,7 +1801,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			string s = Path.GetDirectoryName(Application.ExecutablePath) + Path.DirectorySeparatorChar + "gallaviobuttonbar.xml";
 			buttonBar1.Xml.Save(s);
 			// Opens the saved file with the program the shell associates with .xml.
-			Process.Start(new ProcessStartInfo(s));
+			OpenWithShell(s);
 		}
 
 		private void mnuContextToolbarXmlSet_Click(object sender, System.EventArgs e)
@@ -1864,7 +1863,24 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 
 		private void richTextBox1_LinkClicked(object sender, System.Windows.Forms.LinkClickedEventArgs e)
 		{
-			Process.Start(new ProcessStartInfo(e.LinkText));
+			OpenWithShell(e.LinkText);
+		}
+
+		/// <summary>
+		/// Opens a file or link with the program the desktop associates with it. Process.Start
+		/// goes through the shell on Windows; Mono on Linux does not hand it on, so xdg-open is
+		/// asked there.
+		/// </summary>
+		private static void OpenWithShell(string target)
+		{
+			if (Environment.OSVersion.Platform == PlatformID.Unix)
+			{
+				Process.Start("xdg-open", "\"" + target + "\"");
+			}
+			else
+			{
+				Process.Start(new ProcessStartInfo(target));
+			}
 		}
 
 		private void LogMsg(string message)

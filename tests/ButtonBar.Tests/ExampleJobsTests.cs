@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.Drawing;
+using System.IO;
 using System.Windows.Forms;
 using GallaVio.Examples.WinForms.ButtonBar;
 using Xunit;
@@ -254,7 +256,6 @@ namespace GallaVio.Windows.Controls.Tests
 
 		static void Drop(ButtonBar bar, DataObject data, ButtonBar.Group target, int keyState)
 		{
-			bar.Refresh();
 			Point p = bar.PointToScreen(Find(bar, target));
 			Call(bar, "OnDragDrop", new DragEventArgs(data, keyState, p.X, p.Y, DragDropEffects.All, DragDropEffects.None));
 		}
@@ -300,6 +301,35 @@ namespace GallaVio.Windows.Controls.Tests
 				Call(bar, "OnMouseMove", new MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0));
 				Assert.Equal("Appointments", Field<ToolTip>(form, "toolTip1").GetToolTip(bar));
 			});
+		}
+
+		[Fact]
+		public void ItemTagsAndWelcomeLinksOpenThroughTheShell()
+		{
+			string bin = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+			string opened = Path.Combine(bin, "opened");
+			Directory.CreateDirectory(bin);
+			File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh\necho \"$1\" >> " + opened + "\n");
+			Process.Start("chmod", "+x " + Path.Combine(bin, "xdg-open")).WaitForExit();
+			string path = Environment.GetEnvironmentVariable("PATH");
+			Environment.SetEnvironmentVariable("PATH", bin + ":" + path);
+			try
+			{
+				Example(delegate(frmMain form, ButtonBar bar)
+				{
+					bar.Groups[1].Selected = true;
+					Click(bar, Find(bar, bar.Groups[1].Items[1]), MouseButtons.Left);
+					Call(form, "richTextBox1_LinkClicked", null, new LinkClickedEventArgs("http://www.vendor.example/buttonbar.net/"));
+					for (int i = 0; i < 50 && (!File.Exists(opened) || File.ReadAllLines(opened).Length < 2); i++)
+						System.Threading.Thread.Sleep(100);
+					Assert.Equal(new string[] { "http://www.componentsource.com/Browse.asp?G=5&GroupCode=DEVPOW", "http://www.vendor.example/buttonbar.net/" }, File.ReadAllLines(opened));
+				});
+			}
+			finally
+			{
+				Environment.SetEnvironmentVariable("PATH", path);
+				Directory.Delete(bin, true);
+			}
 		}
 	}
 }

@@ -57,10 +57,11 @@ namespace GallaVio.Windows.Controls.Tests
 		}
 
 		/// <summary>
-		/// A point on the bar where HitTest finds target (a group header or an item).
+		/// A point on the painted bar where HitTest finds target (a group header or an item).
 		/// </summary>
 		internal static Point Find(ButtonBar bar, object target)
 		{
+			bar.Refresh();
 			for (int y = 0; y < bar.Height; y++)
 				if (bar.HitTest(bar.Width / 2, y) == target)
 					return new Point(bar.Width / 2, y + 4);
