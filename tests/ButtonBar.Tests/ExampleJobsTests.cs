@@ -239,6 +239,8 @@ namespace GallaVio.Windows.Controls.Tests
 		{
 			Example(delegate(frmMain form, ButtonBar bar)
 			{
+				Assert.Equal(DragDropEffects.Copy, Drag(bar, "OnDragOver", new DataObject(bar.Groups[1]), bar.Groups[0], 8));
+				Assert.Equal("ButtonBar Shortcuts group: drag over - group 'Web Shortcuts'.", LastLog(form));
 				Drop(bar, new DataObject(bar.Groups[1]), bar.Groups[0], 0);
 				ButtonBar.Group web = bar.Groups[0], mail = bar.Groups[1];
 				Assert.Equal("Web Shortcuts|ButtonBar Shortcuts", web.Text + "|" + mail.Text);
@@ -256,8 +258,15 @@ namespace GallaVio.Windows.Controls.Tests
 
 		static void Drop(ButtonBar bar, DataObject data, ButtonBar.Group target, int keyState)
 		{
+			Drag(bar, "OnDragDrop", data, target, keyState);
+		}
+
+		static DragDropEffects Drag(ButtonBar bar, string step, DataObject data, ButtonBar.Group target, int keyState)
+		{
 			Point p = bar.PointToScreen(Find(bar, target));
-			Call(bar, "OnDragDrop", new DragEventArgs(data, keyState, p.X, p.Y, DragDropEffects.All, DragDropEffects.None));
+			DragEventArgs e = new DragEventArgs(data, keyState, p.X, p.Y, DragDropEffects.All, DragDropEffects.None);
+			Call(bar, step, e);
+			return e.Effect;
 		}
 
 		[Fact]
