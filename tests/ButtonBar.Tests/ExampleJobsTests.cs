@@ -331,7 +331,9 @@ namespace GallaVio.Windows.Controls.Tests
 					Call(form, "richTextBox1_LinkClicked", null, new LinkClickedEventArgs("http://www.vendor.example/buttonbar.net/"));
 					for (int i = 0; i < 50 && (!File.Exists(opened) || File.ReadAllLines(opened).Length < 2); i++)
 						System.Threading.Thread.Sleep(100);
-					Assert.Equal(new string[] { "http://www.componentsource.com/Browse.asp?G=5&GroupCode=DEVPOW", "http://www.vendor.example/buttonbar.net/" }, File.ReadAllLines(opened));
+					string[] lines = File.ReadAllLines(opened);
+					Array.Sort(lines);
+					Assert.Equal(new string[] { "http://www.componentsource.com/Browse.asp?G=5&GroupCode=DEVPOW", "http://www.vendor.example/buttonbar.net/" }, lines);
 				});
 			}
 			finally
