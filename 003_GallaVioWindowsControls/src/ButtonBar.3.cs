@@ -175,7 +175,6 @@ namespace GallaVio.Windows.Controls
 				int borderDistance = this.defaults.PrimaryDrawingDistance;
 				int x = (this.RightToLeft == RightToLeft.Yes) ? borderDistance : this.Width - borderDistance - this.groupHeight - 2;
 				int y = this.Height - borderDistance - this.groupHeight;
-				Group[] groupsAfter = this.GetVisibleGroupsAfter(this.selectedGroupIndex);
 
 				if (up)
 				{
@@ -185,9 +184,13 @@ namespace GallaVio.Windows.Controls
 						group.hasScrollArrows = (group == this.SelectedGroup);
 					}
 				}
-				else if (groupsAfter.Length > 0)
+				else
 				{
-					y = groupsAfter[0].cachedBounds.Y;
+					Group[] groupsAfter = this.GetVisibleGroupsAfter(this.selectedGroupIndex);
+					if (groupsAfter.Length > 0)
+					{
+						y = groupsAfter[0].cachedBounds.Y;
+					}
 				}
 
 				rect = new Rectangle(x, y, this.groupHeight + 2, this.groupHeight);
