@@ -27,10 +27,10 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 		/// </summary>
 		private const string dragItemType = "GallaVio.Windows.Controls.ButtonBar+Item";
 		/// <summary>
-		/// File drags deliver their data under this format. The handlers cast it to string[] and
-		/// read only the first entry.
+		/// File drags deliver their full paths under this format (DataFormats.FileDrop) as a
+		/// string[]; the handlers read only the first entry.
 		/// </summary>
-		private const string dragFileNameType = "FileName";
+		private const string dragFileNameType = "FileDrop";
 		/// <summary>
 		/// Bit values in DragEventArgs.KeyState: 4 is Shift and 8 is Ctrl. They are tested with a
 		/// mask because the mouse-button bits (1 left, 2 right) are set in the same value during a
@@ -928,7 +928,16 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 		[STAThread]
 		static void Main() 
 		{
+			Application.ThreadException += new System.Threading.ThreadExceptionEventHandler(Application_ThreadException);
 			Application.Run(new frmMain());
+		}
+
+		/// <summary>
+		/// Shows an exception that no handler caught, and the program goes on.
+		/// </summary>
+		private static void Application_ThreadException(object sender, System.Threading.ThreadExceptionEventArgs e)
+		{
+			MessageBox.Show(e.Exception.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
 		}
 
 		#region Main Menu
@@ -1354,7 +1363,8 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			{
 				string[] source = (string[]) e.Data.GetData(dragFileNameType);
 				LogMsg(e.Group.Text + " group: drag over - first file '" + source[0] + "'.");
-				e.Effect = DragDropEffects.Link;
+				// Link where the drag source allows it, else Copy, which a file manager offers.
+				e.Effect = ((e.AllowedEffect & DragDropEffects.Link) == DragDropEffects.Link) ? DragDropEffects.Link : DragDropEffects.Copy;
 			}
 			else
 			{
@@ -1488,7 +1498,8 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 				t.Tag = source[0];
 				t.ToolTipText = source[0];
 				GallaVio.Windows.Controls.ButtonBar.Item w = buttonBar1.GetNearestItem(e.Y, true);
-				if (w != null)
+				// As for items, a nearest item of another group falls back to appending.
+				if ((w != null) && (w.Parent == e.Group))
 				{
 					e.Group.Items.Insert(e.Group.Items.IndexOf(w), t);
 				}
@@ -1496,8 +1507,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 				{
 					e.Group.Items.Add(t);
 				}
-				// Link is the only effect used for files, matching GroupDragOver.
-				e.Effect = DragDropEffects.Link;
+				// The effect chosen in GroupDragOver stays.
 			}
 			else
 			{

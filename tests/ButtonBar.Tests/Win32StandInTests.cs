@@ -46,20 +46,27 @@ namespace GallaVio.Windows.Controls.Tests
 		}
 
 		[Fact]
-		public void FileDroppedOnAGroupBecomesAnItem()
+		public void FileDroppedOnAGroupAboveTheSelectedOneIsAcceptedAndAppended()
 		{
 			string file = Path.GetTempFileName();
 			frmMain form = new frmMain();
 			ExampleProgramTests.Run(form, delegate
 			{
 				ButtonBar bar = ExampleProgramTests.Field<ButtonBar>(form, "buttonBar1");
-				ButtonBar.Group group = bar.Groups[1];
-				group.Items.Remove(group.Items[0]);
-				bar.Refresh();
+				ButtonBar.Group group = bar.Groups[0];
+				group.Items.Remove(group.Items[3]);
+				bar.Groups[1].Items.Remove(bar.Groups[1].Items[0]);
+				bar.Groups[1].Selected = true;
 				Point p = bar.PointToScreen(ExampleProgramTests.Find(bar, group));
-				DataObject data = new DataObject("FileName", new string[] { file });
-				ExampleProgramTests.Call(bar, "OnDragDrop", new DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.All, DragDropEffects.Link));
-				ButtonBar.Item item = group.Items[group.Items.Count - 1];
+				// As Mono's X11 drop holds it, from a file manager that offers Copy alone.
+				DataObject data = new DataObject(DataFormats.FileDrop, new string[] { file });
+				data.SetData("FileName", file);
+				DragEventArgs over = new DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.None);
+				ExampleProgramTests.Call(bar, "OnDragOver", over);
+				Assert.Equal(DragDropEffects.Copy, over.Effect);
+				ExampleProgramTests.Call(bar, "OnDragDrop", new DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.Copy));
+				Assert.Equal(4, group.Items.Count);
+				ButtonBar.Item item = group.Items[3];
 				Assert.Equal(Path.GetFileNameWithoutExtension(file), item.Text);
 				Assert.Equal(file, item.Tag);
 				Assert.Equal(file, item.ToolTipText);
