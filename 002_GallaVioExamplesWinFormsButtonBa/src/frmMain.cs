@@ -562,7 +562,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 																									new GallaVio.Windows.Controls.ButtonBar.Item("Calendar", 2, 2),
 																									new GallaVio.Windows.Controls.ButtonBar.Item("Deleted Items", 4, 4)}),
 																								new GallaVio.Windows.Controls.ButtonBar.Group("Web Shortcuts", "Web Shortcuts",
-																									GallaVio.Windows.Controls.ButtonBarView.Small,
+																									GallaVio.Windows.Controls.ButtonBarView.SmallIcons,
 																									System.Drawing.Color.Transparent, System.Drawing.Color.Transparent,
 																									GallaVio.Windows.Controls.FillStyle.Inherit,
 																									((System.Drawing.Image)((System.Drawing.Bitmap)(resources.GetObject("buttonBar1.Groups.Groups")))), true,
@@ -1024,7 +1024,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 					mnuToolsStyleOfficeXP.Checked = false;
 					mnuToolsStyleOffice.Checked = false;
 					break;
-				case GallaVio.Windows.Controls.ButtonBarStyle.Office_XP:
+				case GallaVio.Windows.Controls.ButtonBarStyle.OfficeXP:
 					mnuToolsStyleOutlookXP.Checked = false;
 					mnuToolsStyleOutlook.Checked = false;
 					mnuToolsStyleVisualStudio.Checked = false;
@@ -1083,7 +1083,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			mnuToolsStyleVisualStudio.Checked = false;
 			mnuToolsStyleOfficeXP.Checked = true;
 			mnuToolsStyleOffice.Checked = false;
-			buttonBar1.Style = GallaVio.Windows.Controls.ButtonBarStyle.Office_XP;
+			buttonBar1.Style = GallaVio.Windows.Controls.ButtonBarStyle.OfficeXP;
 			SyncItemOptions();
 		}
 
@@ -1114,11 +1114,11 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			{
 				switch (buttonBar1.SelectedGroup.View)
 				{
-					case GallaVio.Windows.Controls.ButtonBarView.Large:
+					case GallaVio.Windows.Controls.ButtonBarView.LargeIcons:
 						mnuToolsViewLargeIcons.Checked = true;
 						mnuToolsViewSmallIcons.Checked = false;
 						break;
-					case GallaVio.Windows.Controls.ButtonBarView.Small:
+					case GallaVio.Windows.Controls.ButtonBarView.SmallIcons:
 						mnuToolsViewLargeIcons.Checked = false;
 						mnuToolsViewSmallIcons.Checked = true;
 						break;
@@ -1132,7 +1132,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			mnuToolsViewSmallIcons.Checked = false;
 			if (buttonBar1.SelectedGroup != null)
 			{
-				buttonBar1.SelectedGroup.View = GallaVio.Windows.Controls.ButtonBarView.Large;
+				buttonBar1.SelectedGroup.View = GallaVio.Windows.Controls.ButtonBarView.LargeIcons;
 			}
 		}
 
@@ -1142,7 +1142,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			mnuToolsViewSmallIcons.Checked = true;
 			if (buttonBar1.SelectedGroup != null)
 			{
-				buttonBar1.SelectedGroup.View = GallaVio.Windows.Controls.ButtonBarView.Small;
+				buttonBar1.SelectedGroup.View = GallaVio.Windows.Controls.ButtonBarView.SmallIcons;
 			}
 		}
 
@@ -1215,7 +1215,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 		{
 			LogMsg(e.Group.Text + " group clicked");
 			// Keeps the View menu marks in line with the group just clicked.
-			if (buttonBar1.SelectedGroup.View == GallaVio.Windows.Controls.ButtonBarView.Large)
+			if (buttonBar1.SelectedGroup.View == GallaVio.Windows.Controls.ButtonBarView.LargeIcons)
 			{
 				mnuToolsViewLargeIcons.Checked = true;
 				mnuToolsViewSmallIcons.Checked = false;
@@ -1238,7 +1238,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 				// and those handlers then do nothing.
 				mouseGroup = e.Group;
 				mnuContextGroupEnabled.Checked = mouseGroup.Enabled;
-				if (mouseGroup.View == GallaVio.Windows.Controls.ButtonBarView.Large)
+				if (mouseGroup.View == GallaVio.Windows.Controls.ButtonBarView.LargeIcons)
 				{
 					mnuContextGroupLarge.Checked = true;
 					mnuContextGroupSmall.Checked = false;
@@ -1634,7 +1634,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 				// Items in this group have large image index -1 and only small images 12 to 40, so
 				// the group is created with the small view.
 				buttonBar1.Groups.Add(new GallaVio.Windows.Controls.ButtonBar.Group("Visual Studio", "Visual Studio Style Items!",
-					ButtonBarView.Small, 0, new GallaVio.Windows.Controls.ButtonBar.Item[]{
+					ButtonBarView.SmallIcons, 0, new GallaVio.Windows.Controls.ButtonBar.Item[]{
 						new GallaVio.Windows.Controls.ButtonBar.Item("Pointer", -1, 12, "This is a copy of the Pointer button in VS.NET"),
 						new GallaVio.Windows.Controls.ButtonBar.Item("Button", -1, 13),
 						new GallaVio.Windows.Controls.ButtonBar.Item("CheckBox", -1, 14, "A simple Check Box button - styled like the VS.NET toolbox"),
@@ -1685,7 +1685,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			{
 				mnuContextGroupLarge.Checked = true;
 				mnuContextGroupSmall.Checked = false;
-				mouseGroup.View = GallaVio.Windows.Controls.ButtonBarView.Large;
+				mouseGroup.View = GallaVio.Windows.Controls.ButtonBarView.LargeIcons;
 			}
 		}
 
@@ -1695,7 +1695,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			{
 				mnuContextGroupLarge.Checked = false;
 				mnuContextGroupSmall.Checked = true;
-				mouseGroup.View = GallaVio.Windows.Controls.ButtonBarView.Small;
+				mouseGroup.View = GallaVio.Windows.Controls.ButtonBarView.SmallIcons;
 			}
 		}
 
@@ -1933,7 +1933,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 			// 1 reset them again.
 			buttonBar1.GroupFlashBackColor = Color.Red;
 			buttonBar1.GroupFlashBackColorTo = Color.Yellow;
-			buttonBar1.GroupFlashBackFillStyle = FillStyle.Gradient_Vertical;
+			buttonBar1.GroupFlashBackFillStyle = FillStyle.Vertical;
 			buttonBar1.GroupFlashForeColor = Color.Black;
 			if (buttonBar1.SelectedGroup != null)
 			{
@@ -2032,7 +2032,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 					// greens
 					buttonBar1.BackColor = Color.White;
 					buttonBar1.BackColorTo = Color.LightGreen;
-					buttonBar1.BackFillStyle = FillStyle.Forward;
+					buttonBar1.BackFillStyle = FillStyle.ForwardDiagonal;
 					buttonBar1.GroupBackColor = Color.PaleGreen;
 					buttonBar1.GroupBackColorTo = Color.ForestGreen;
 					buttonBar1.GroupBackFillStyle = FillStyle.Horizontal;

@@ -937,11 +937,12 @@ namespace GallaVio.Windows.Controls
 						xml.AppendChild(nn);
 						Group g = new Group();
 						// The parent is assigned before the group reads its XML, so the group can
-						// use the owner's settings while loading.
+						// use the owner's settings while loading. It is added first, because adding
+						// the first group selects it and a disabled group refuses selection.
 						g.AssignParent(this);
+						groupCollection.Add(g);
 						g.Xml = xdoc;
 						xdoc.DocumentElement.RemoveChild(nn);
-						groupCollection.Add(g);
 					}
 				}
 				// The selection is restored only after all groups are loaded, because

@@ -17,12 +17,7 @@ namespace GallaVio.Windows.Controls
 		Solid = 4,
 		HorizontalCenter = 5,
 		VerticalCenter = 6,
-		Inherit = 7,
-		SunkenVertical = Horizontal,
-		Gradient_Vertical = Vertical,
-		Forward = ForwardDiagonal,
-		ARVerticalLowerLefted = ForwardDiagonal,
-		ARVerticalLowerRighted = BackwardDiagonal
+		Inherit = 7
 	}
 
 	/// <summary>
@@ -34,8 +29,7 @@ namespace GallaVio.Windows.Controls
 		Outlook = 1,
 		VisualStudio = 2,
 		OfficeXP = 3,
-		Office = 4,
-		Office_XP = OfficeXP
+		Office = 4
 	}
 
 	/// <summary>
@@ -44,9 +38,7 @@ namespace GallaVio.Windows.Controls
 	public enum ButtonBarView
 	{
 		LargeIcons = 0,
-		SmallIcons = 1,
-		Large = LargeIcons,
-		Small = SmallIcons
+		SmallIcons = 1
 	}
 
 	/// <summary>

@@ -92,9 +92,9 @@ namespace GallaVio.Windows.Controls
                         break;
 
                     case FillStyle.Vertical:
-                    case FillStyle.SunkenVertical:
-                    case FillStyle.ARVerticalLowerLefted:
-                    case FillStyle.ARVerticalLowerRighted:
+                    case FillStyle.Horizontal:
+                    case FillStyle.ForwardDiagonal:
+                    case FillStyle.BackwardDiagonal:
                         {
                             // Small areas and plain Vertical fills get a brush one pixel larger on
                             // every side. For example, a 20x20 rect at 10,10 gets a brush over 9,9

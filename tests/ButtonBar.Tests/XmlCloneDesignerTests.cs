@@ -61,13 +61,14 @@ namespace GallaVio.Windows.Controls.Tests
 		}
 
 		[Fact]
-		public void XmlSetReadsBackTheGroupsItemsAndSelectionXmlGetWrote()
+		public void XmlSetReadsBackTheGroupsItemsAndSelectionXmlGetWroteWithTheFirstGroupDisabled()
 		{
 			using (ButtonBar bar = new ButtonBar())
 			using (ButtonBar loaded = new ButtonBar())
 			{
 				bar.Groups.AddRange(new Group[] { Mail(), Web() });
 				bar.GroupSelected = 1;
+				bar.Groups[0].Enabled = false;
 				bar.Groups[0].Items[0].Enabled = false;
 				bar.Groups[0].BackgroundImage = Picture(Color.Green);
 				loaded.Groups.Add(new Group("Old"));
@@ -228,6 +229,28 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.True(editor.GetPaintValueSupported(context));
 				editor.PaintValue(new PaintValueEventArgs(context, value, g, new Rectangle(0, 0, 40, 20)));
 				return canvas.GetPixel(1, 1);
+			}
+		}
+
+		static string Offered(object owner, string property)
+		{
+			Context context = new Context(owner, property);
+			TypeConverter converter = context.PropertyDescriptor.Converter;
+			ArrayList names = new ArrayList();
+			foreach (object value in converter.GetStandardValues(context))
+				names.Add(converter.ConvertToString(context, value));
+			return string.Join(" ", names.ToArray());
+		}
+
+		[Fact]
+		public void PropertyGridOffersEachStyleViewAndFillStyleOnceByItsName()
+		{
+			using (ButtonBar bar = new ButtonBar())
+			{
+				bar.Groups.Add(Mail());
+				Assert.Equal("OutlookXP Outlook VisualStudio OfficeXP Office", Offered(bar, "Style"));
+				Assert.Equal("LargeIcons SmallIcons", Offered(bar.Groups[0], "View"));
+				Assert.Equal("Horizontal Vertical ForwardDiagonal BackwardDiagonal Solid HorizontalCenter VerticalCenter Inherit", Offered(bar, "BackFillStyle"));
 			}
 		}
 
