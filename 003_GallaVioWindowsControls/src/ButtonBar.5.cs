@@ -936,10 +936,9 @@ namespace GallaVio.Windows.Controls
 						XmlElement nn = (XmlElement)xdoc.ImportNode(n, true); 
 						xml.AppendChild(nn);
 						Group g = new Group();
-						// The parent is assigned before the group reads its XML, so the group can
+						// Adding assigns the parent before the group reads its XML, so the group can
 						// use the owner's settings while loading. It is added first, because adding
 						// the first group selects it and a disabled group refuses selection.
-						g.AssignParent(this);
 						groupCollection.Add(g);
 						g.Xml = xdoc;
 						xdoc.DocumentElement.RemoveChild(nn);
