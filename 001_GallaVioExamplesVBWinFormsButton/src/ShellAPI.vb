@@ -75,7 +75,7 @@ Public Class ShellAPI
     Dim hwndOwner As Integer
     Dim pidlRoot As Integer
     Dim pszDisplayName As Integer
-    Dim lpszTitle As Integer
+    Dim lpszTitle As String
     Dim ulFlags As Integer
     Dim lpfnCallback As Integer
     Dim lParam As Integer
@@ -88,7 +88,7 @@ Public Class ShellAPI
     Dim si As New SHELLEXECUTEINFO
     ' The shell reads cbSize to know the structure layout, so it must equal the structure's
     ' size.
-    si.cbSize = Len(si)
+    si.cbSize = Marshal.SizeOf(si)
     ' SEE_MASK_INVOKEIDLIST is what makes the "properties" verb open the dialog;
     ' SEE_MASK_FLAG_NO_UI suppresses shell error boxes.
     si.fMask = SEE_MASK_INVOKEIDLIST Or SEE_MASK_FLAG_NO_UI Or SEE_MASK_NOCLOSEPROCESS
@@ -119,13 +119,14 @@ Public Class ShellAPI
         shellFlags = 16 '= SHIL_SMALL	
         rc = SHGetFileInfoA(filePath, 0, shellFileInfo, Marshal.SizeOf(shellFileInfo), BASIC_SHGFI_FLAGS Or SHGFI_SMALLICON)
       End If
-      ' An index of 0 is treated as no icon, so a failed lookup returns Nothing.
-      If shellFileInfo.IconSysIndex <> 0 Then
+      ' SHGetFileInfoA returns 0 when the lookup fails, so a failed lookup returns Nothing.
+      If rc <> 0 Then
         icoReturn = New System.Drawing.Bitmap(shellFlags, shellFlags)
         Dim dgr As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(icoReturn)
         Dim hdc As IntPtr = dgr.GetHdc
         Dim result As Integer = ImageList_Draw(rc, shellFileInfo.IconSysIndex, hdc.ToInt32, 0, 0, ILD_TRANSPARENT)
         dgr.ReleaseHdc(hdc)
+        dgr.Dispose()
       End If
     Catch
     End Try
@@ -137,7 +138,8 @@ Public Class ShellAPI
     Dim fpReturn As Integer
     Dim path As String
     bi.hwndOwner = owner.Handle.ToInt32()
-    bi.lpszTitle = lstrcat(title, "")
+    ' Marshalled as an ANSI string that lives for the whole SHBrowseForFolder call.
+    bi.lpszTitle = title
     ' BIF_RETURNONLYFSDIRS, so only file system folders can be chosen.
     bi.ulFlags = &H1
     fpReturn = SHBrowseForFolder(bi)
