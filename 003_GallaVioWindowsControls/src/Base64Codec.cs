@@ -38,8 +38,7 @@ internal partial class Base64Codec
 
     /// <summary>
     /// Turns up to six bits into one Base64 character. A short last chunk is padded with zero
-    /// bits and then with "A" characters to a whole group of four, because Decode takes no '='
-    /// and always reads four characters as three bytes.
+    /// bits and then with "A" characters to a whole group of four, because Decode takes no '='.
     /// </summary>
     private string p(string bits)
     {
@@ -111,16 +110,20 @@ internal partial class Base64Codec
                 // indices 19, 22, 5 and 46, so k becomes 0x4D616E.
                 k = 64 * k + index;
             }
+            // A short last group is shifted as if it were padded to four characters, and gives
+            // one byte less than its character count: "TQ" gives 0x4D alone.
+            int count = ix - 1;
+            k <<= 6 * (4 - ix);
 
             //转为16进制进行处理
             //6位为1个单位
             st = "000000" + k.ToString("X");
-            // Six hex digits are kept so every group always yields exactly three bytes. 0x4D616E
-            // gives 4D, 61 and 6E.
+            // Six hex digits are kept, and a whole group yields three bytes. 0x4D616E gives 4D,
+            // 61 and 6E.
             st = st.Substring(st.Length - 6, 6);
 
             //每2字符为1字节
-            for (ix = 0; ix < 3; ix++)
+            for (ix = 0; ix < count; ix++)
             {
                 br.Add(Convert.ToByte(st.Substring(ix * 2, 2), 16));
                 size++;

@@ -231,11 +231,14 @@ namespace GallaVio.Windows.Controls
 				sf.LineAlignment = StringAlignment.Center;
 
 				// A fixed 6-point size keeps the sample word inside the small preview box.
-				Font fontText = new Font(buttonBar.Font.Name, 6.0f);
+				// A group not yet on a bar has no bar font, so the default font stands in.
+				Font fontText = new Font(buttonBar == null ? Control.DefaultFont.Name : buttonBar.Font.Name, 6.0f);
 
 				pe.Graphics.DrawString("Text", fontText, brush, pe.Bounds, sf);
 
 				brush.Dispose();
+				fontText.Dispose();
+				sf.Dispose();
 			}
 		}
 		#endregion
@@ -272,7 +275,7 @@ namespace GallaVio.Windows.Controls
 					}
 
 					// Starts the dialog at the current file name.
-					fileDialog.FileName = value.ToString();
+					fileDialog.FileName = Convert.ToString(value);
 
 					if (fileDialog.ShowDialog() == DialogResult.OK)
 					{

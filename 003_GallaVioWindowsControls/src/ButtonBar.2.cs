@@ -1074,6 +1074,7 @@ namespace GallaVio.Windows.Controls
                         {
                             // The image is still null at this point, so the second pass sizes it
                             // from the bounds laid out by the first pass.
+                            image.Dispose();
                             BuildGroupImage(group, true);
                             return;
                         }
@@ -1330,6 +1331,7 @@ namespace GallaVio.Windows.Controls
                     highlightColor,
                     itemSelectedForeColor,
                     renderingHint);
+            item2.Dispose();
 
 #endregion
             /*

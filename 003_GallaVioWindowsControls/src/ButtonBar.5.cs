@@ -211,8 +211,8 @@ namespace GallaVio.Windows.Controls
 				}
 
 				// Setting the group that is already selected does nothing, so scroll positions are
-				// kept.
-				if (selectedGroupIndex != newgroup)
+				// kept. A group outside the collection, or null, is ignored like an empty bar.
+				if (selectedGroupIndex != newgroup && newgroup != -1)
 				{
 					try
 					{
@@ -260,7 +260,8 @@ namespace GallaVio.Windows.Controls
 			get{return selectedGroupIndex;}
 			set
 			{
-				if (selectedGroupIndex != value)
+				// With no groups there is nothing to select, so the value is ignored.
+				if (selectedGroupIndex != value && groupCollection.Count > 0)
 				{
 					// Out-of-range indexes fall back to the first group, so a stale designer value
 					// or XML value still selects something. With three groups, 5 or -2 both become
@@ -961,6 +962,7 @@ namespace GallaVio.Windows.Controls
 		{
 			frmAbout f = new frmAbout("buttonbar.net");
 			f.ShowDialog();
+			f.Dispose();
 		}
 
 		/// <summary>
@@ -994,7 +996,7 @@ namespace GallaVio.Windows.Controls
 			int boundary = 0;
 			Rectangle r = GetScrollAreaBounds(false);
 
-			if (this.SelectedGroup.items.Count == 0)
+			if (this.SelectedGroup == null || this.SelectedGroup.items.Count == 0)
 				return null;
 
 			if (searchBelow)

@@ -215,6 +215,8 @@ namespace GallaVio.Windows.Controls {
 				license.Dispose();
 				license = null;
 			}
+			if (disposing)
+				hoverTimer.Dispose();
 			base.Dispose(disposing);
 		}
 		#endregion
@@ -553,6 +555,7 @@ namespace GallaVio.Windows.Controls {
 										// Once a drag-start handler has run, the rest of the move
 										// handling is skipped, including the repaint and the hover
 										// bookkeeping.
+										graphics.Dispose();
 										return;
 									}
 								}
@@ -560,8 +563,10 @@ namespace GallaVio.Windows.Controls {
 							// Skips the repaint when nothing visible changed. That covers a hover
 							// that stays on the same zone, or a left-button move while the header
 							// is already drawn pressed.
-							if ((e.Button == MouseButtons.None && _hitGroup.state == ItemState.Hover && _hitGroup.optionFlag != _insideHit) || (e.Button == MouseButtons.Left && _hitGroup.state == ItemState.Pressed))
+							if ((e.Button == MouseButtons.None && _hitGroup.state == ItemState.Hover && _hitGroup.optionFlag != _insideHit) || (e.Button == MouseButtons.Left && _hitGroup.state == ItemState.Pressed)) {
+								graphics.Dispose();
 								return;
+							}
 							_hitGroup.optionFlag = !_insideHit;
 							itemState = ItemState.Hover;
 							break;
@@ -630,6 +635,7 @@ namespace GallaVio.Windows.Controls {
 									// is treated as an ordinary hover.
 									if (itemDragStart != null) {
 										itemDragStart(this, new ItemDragStartEventArgs(_hitItem, e.Button));
+										graphics.Dispose();
 										return;
 									}
 								}
@@ -637,8 +643,10 @@ namespace GallaVio.Windows.Controls {
 							// Same rule as for groups: no repaint while an item is already hovered
 							// with no button down, or already pressed while the left button is
 							// held.
-							if ((e.Button == MouseButtons.None && _hitItem.state == ItemState.Hover) || (e.Button == MouseButtons.Left && _hitItem.state == ItemState.Pressed))
+							if ((e.Button == MouseButtons.None && _hitItem.state == ItemState.Hover) || (e.Button == MouseButtons.Left && _hitItem.state == ItemState.Pressed)) {
+								graphics.Dispose();
 								return;
+							}
 							itemState = ItemState.Hover;
 							break;
 						case MouseAction.Down:
@@ -708,6 +716,7 @@ namespace GallaVio.Windows.Controls {
 					active2u.DrawImage(backBuffer, 0, 0);
 					active2u.Dispose();
 				}
+				graphics.Dispose();
 			}
 		}
 

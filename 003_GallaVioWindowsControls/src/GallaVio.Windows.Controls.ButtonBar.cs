@@ -1812,7 +1812,10 @@ namespace GallaVio.Windows.Controls
 							}
 						}
 
-						return new Font(f1, fs1);
+						// The clone only served as the prototype of the new font.
+						Font f2 = new Font(f1, fs1);
+						f1.Dispose();
+						return f2;
 					}
 					else
 					{

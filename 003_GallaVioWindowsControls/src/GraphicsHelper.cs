@@ -246,20 +246,24 @@ namespace GallaVio.Windows.Controls
         {
             if (LightColor == Color.Transparent && DarkColor == Color.Transparent)
                 return;
-            g.DrawLines(new Pen(LightColor),
+            Pen lightPen = new Pen(LightColor);
+            Pen darkPen = new Pen(DarkColor);
+            g.DrawLines(lightPen,
                 new Point[] 
                 {
                     new Point(rect.Right - 1, rect.Top), 
                     new Point(rect.Left, rect.Top), 
                     new Point(rect.Left, rect.Bottom - 1)
                 });
-            g.DrawLines(new Pen(DarkColor),
+            g.DrawLines(darkPen,
                 new Point[]
                 {
                     new Point(rect.Left, rect.Bottom - 1), 
                     new Point(rect.Right - 1, rect.Bottom - 1), 
                     new Point(rect.Right - 1, rect.Top)
                 });
+            lightPen.Dispose();
+            darkPen.Dispose();
         }
         /// <summary>
         /// Draws the image at x,y at its natural size as a black silhouette at a quarter of its own
@@ -298,6 +302,7 @@ namespace GallaVio.Windows.Controls
                 image.Height,
                 System.Drawing.GraphicsUnit.Pixel, 
                 ia);
+            ia.Dispose();
         }
     }
 }

@@ -47,16 +47,16 @@ namespace GallaVio.Windows.Controls
             // the call returns.
             g.TextRenderingHint = textHint;
             if (enabled)
-                g.DrawString(text, font, new SolidBrush(color), r, format);
+                using (SolidBrush brush = new SolidBrush(color)) g.DrawString(text, font, brush, r, format);
             else
             {
                 // When disabled, the highlight is drawn one pixel down and right first, then the
                 // shadow at the original position on top, which gives the embossed look.
                 r.Offset(1, 1);
-                g.DrawString(text, font, new SolidBrush(highLight), r, format);
+                using (SolidBrush brush = new SolidBrush(highLight)) g.DrawString(text, font, brush, r, format);
 
                 r.Offset(-1, -1);
-                g.DrawString(text, font, new SolidBrush(shadow), r, format);
+                using (SolidBrush brush = new SolidBrush(shadow)) g.DrawString(text, font, brush, r, format);
             }
         }
 

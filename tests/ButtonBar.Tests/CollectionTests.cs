@@ -32,6 +32,8 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.Same(web, bar.SelectedGroup);
 				Assert.False(mail.Selected);
 				Assert.Equal("Site", bar.GetFirstVisible().Text);
+				bar.SelectedGroup = null;
+				Assert.Same(web, bar.SelectedGroup);
 			}
 		}
 

@@ -99,6 +99,19 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.Equal(2, bar.Groups.Count);
 				Assert.Equal("Post", bar.Groups[0].Items[0].Text);
 				Assert.Equal("Unread mail", bar.Groups[0].Items[0].ToolTipText);
+
+				// Base64 as other tools write it, without padding to a whole group of four.
+				System.IO.MemoryStream gif = new System.IO.MemoryStream();
+				Picture(Color.Blue).Save(gif, System.Drawing.Imaging.ImageFormat.Gif);
+				file.SelectSingleNode("//backgroundImage").InnerText = Convert.ToBase64String(gif.ToArray()).TrimEnd('=');
+				bar.Xml = file;
+				Assert.Equal(new Size(8, 8), bar.Groups[1].BackgroundImage.Size);
+
+				// A file saved from an empty bar empties the bar.
+				bar.GroupSelected = 1;
+				using (ButtonBar empty = new ButtonBar())
+					bar.Xml = empty.Xml;
+				Assert.Empty(bar.Groups);
 			}
 		}
 
