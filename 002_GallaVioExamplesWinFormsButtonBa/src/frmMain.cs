@@ -1418,7 +1418,7 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 				// clone lands between them, giving B, A, C.
 				if (e.Effect == DragDropEffects.Move)
 				{
-					((GallaVio.Windows.Controls.ButtonBar) sender).Groups.Remove(source);
+					source.Parent.Groups.Remove(source);
 				}
 
 				if ((e.Effect == DragDropEffects.Copy) || (e.Effect == DragDropEffects.Move))

@@ -253,6 +253,16 @@ namespace GallaVio.Windows.Controls.Tests
 				Drop(bar, new DataObject(mail.Items[2]), web, 0);
 				Assert.Equal(2, mail.Items.Count);
 				Assert.Equal(4, web.Items.Count);
+
+				// From another bar, Shift moves the group out of that bar.
+				bar.Groups.Remove(web);
+				using (ButtonBar other = new ButtonBar())
+				{
+					other.Groups.Add(new ButtonBar.Group("Other"));
+					Drop(bar, new DataObject(other.Groups[0]), mail, 4);
+					Assert.Empty(other.Groups);
+					Assert.Equal("Other", bar.Groups[0].Text);
+				}
 			});
 		}
 
