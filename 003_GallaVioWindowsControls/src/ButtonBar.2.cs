@@ -107,7 +107,7 @@ namespace GallaVio.Windows.Controls
 
                         }
                         else
-                            bg.FillRectangle(new SolidBrush(grp.childControl.BackColor), new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height));
+                            using (SolidBrush childBrush = new SolidBrush(grp.childControl.BackColor)) bg.FillRectangle(childBrush, new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height));
 
                         // Clean-up GDI objects.
                         bg.Dispose();
@@ -202,7 +202,7 @@ namespace GallaVio.Windows.Controls
                                     GraphicsUnit.Pixel);
                         }
                         else
-                            item.FillRectangle(new SolidBrush(grp.childControl.BackColor), 
+                            using (SolidBrush childBrush = new SolidBrush(grp.childControl.BackColor)) item.FillRectangle(childBrush, 
                                 new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height));
 
                         item.Dispose();
@@ -462,7 +462,7 @@ namespace GallaVio.Windows.Controls
             if (groupCollection.Count == 1 && !showSingleGroupHeader)
             {
                 groupsHeight = this.Height - 2 * (borderDistance + defaults.SecondaryDrawingDistance);
-                top = borderDistance;
+                top = borderDistance + defaults.SecondaryDrawingDistance;
             }
             else
             {
@@ -698,7 +698,7 @@ namespace GallaVio.Windows.Controls
 
             // The background need to be cleared.
             if(forceUpdate)
-                g.FillRectangle(new SolidBrush(this.defaultBackColor), 0, 0, backBuffer.Width, backBuffer.Height);
+                using (SolidBrush backBrush = new SolidBrush(this.defaultBackColor)) g.FillRectangle(backBrush, 0, 0, backBuffer.Width, backBuffer.Height);
 
             // A background image of the group is used first, then a custom
             // group color, otherwise the control's own background.
@@ -953,6 +953,8 @@ namespace GallaVio.Windows.Controls
                 highlightColor,
                 itemSelectedForeColor,
                 renderingHint);
+            textColorBrush.Dispose();
+            strAlign.Dispose();
 
             // This is recorded last, so a failure while drawing leaves the header eligible for
             // another redraw.

@@ -695,6 +695,7 @@ namespace GallaVio.Windows.Controls
 
 		protected override void OnFontChanged(EventArgs e)
 		{
+			base.OnFontChanged(e);
 			this.ClearCachedImages(true, true);
 		}
 
@@ -749,6 +750,7 @@ namespace GallaVio.Windows.Controls
 
 		protected override void OnRightToLeftChanged(EventArgs e)
 		{
+			base.OnRightToLeftChanged(e);
 			this.ClearCachedImages(true, true);
 		}
 
@@ -1070,7 +1072,7 @@ namespace GallaVio.Windows.Controls
 						// Handlers of GroupDragOver receive the snapped Y, not the raw pointer Y.
 						if (offsetTo > 0) point.Y = offsetTo;
 
-						GroupDragEventArgs groupDragEventArgs = new GroupDragEventArgs(hitgroup,dragEventArgs);
+						GroupDragEventArgs groupDragEventArgs = new GroupDragEventArgs(hitgroup,new DragEventArgs(e.Data, e.KeyState, point.X, point.Y, e.AllowedEffect, e.Effect));
 						this.groupDragOver(this, groupDragEventArgs);
 						e.Effect = groupDragEventArgs.Effect;
 					}

@@ -318,8 +318,11 @@ namespace GallaVio.Windows.Controls
             /// </summary>
             void IDisposable.Dispose()
 			{
-                // Disposing drops the parent link and disposes the background image.
+                // Disposing drops the parent link, stops flashing and disposes the background image.
                 parent = null;
+
+                if(flashTimer != null)
+                    Flash();
 
                 if(backgroundImage != null)
                 {
@@ -1375,6 +1378,9 @@ namespace GallaVio.Windows.Controls
                         // saved, and it is decoded back into a new Bitmap here.
                         MemoryStream imageStream = new MemoryStream(codec.Decode(groupElement.SelectSingleNode("backgroundImage").InnerText));
 
+                        // The image it replaces belongs to this group, as in the BackgroundImage setter.
+                        if(backgroundImage != null)
+                            backgroundImage.Dispose();
                         backgroundImage = new Bitmap(imageStream);
                     }
 
