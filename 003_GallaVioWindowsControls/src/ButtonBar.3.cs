@@ -666,11 +666,15 @@ namespace GallaVio.Windows.Controls
 				Rectangle groupRectangle = this.GetScrollAreaBounds(false);
 				if ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Height)
 				{
+					// Scrolling stops where ScrollSelectedItem can go no further, as when the items
+					// image is not built yet or the item is taller than the area.
+					int lastVisibleIndex;
 					do
 					{
+						lastVisibleIndex = this.firstVisibleIndex;
 						this.ScrollSelectedItem(false);
 					}
-					while ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Height);
+					while (this.firstVisibleIndex != lastVisibleIndex && (item.bounds.Bottom - this.scrollBias) > groupRectangle.Height);
 				}
 			}
 		}

@@ -84,6 +84,15 @@ namespace GallaVio.Windows.Controls.Tests
 				Call(bar, "OnMouseWheel", new MouseEventArgs(MouseButtons.None, 0, 50, 150, -120));
 				Assert.Equal("Inbox (1)", bar.GetFirstVisible().Text);
 				Assert.Equal("ButtonBar Shortcuts items scrolled down - top item now 'Inbox (1)'", LastLog(form));
+
+				// Before the bar paints again after a resize there is no items image to scroll by.
+				form.Height = 230;
+				bar.Groups[0].Items[2].EnsureVisible();
+				Assert.Equal("Inbox (1)", bar.GetFirstVisible().Text);
+				// An item that reaches just below the item area is scrolled fully into view.
+				bar.Refresh();
+				bar.Groups[0].Items[2].EnsureVisible();
+				Assert.Equal("Calendar", bar.GetFirstVisible().Text);
 			});
 		}
 
