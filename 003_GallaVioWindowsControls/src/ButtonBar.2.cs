@@ -55,7 +55,10 @@ namespace GallaVio.Windows.Controls
                     
                     // If there is no background yet, the cached images are rebuilt.
                     if (backBuffer == null)
+                    {
+                        bg.Dispose();
                         ClearCachedImages(true, false);
+                    }
                     else
                     {   
                         // Draw the background to the new temporary image.
@@ -147,7 +150,10 @@ namespace GallaVio.Windows.Controls
                     Graphics bg = Graphics.FromImage(groupsImage);
 
                     if (backBuffer == null)
+                    {
+                        bg.Dispose();
                         ClearCachedImages(true, false);
+                    }
                     else
                     {
                         bg.DrawImage(backBuffer, 0, 0, groupBounds, GraphicsUnit.Pixel);
