@@ -1415,7 +1415,9 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 				
 				// Removal happens before the insert index is read. Example: with groups A, B, C
 				// and A moved onto C, the list after removal is B, C, IndexOf(C) is 1, and the
-				// clone lands between them, giving B, A, C.
+				// clone lands between them, giving B, A, C. A move that the insert refuses puts
+				// the group back in its place.
+				int sourceIndex = source.Parent.Groups.IndexOf(source);
 				if (e.Effect == DragDropEffects.Move)
 				{
 					source.Parent.Groups.Remove(source);
@@ -1426,7 +1428,16 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 					// A clone is inserted for both effects, so on a copy the dragged group stays
 					// where it was and one object never sits in two places. It goes in just before
 					// the target group.
-					buttonBar1.Groups.Insert(buttonBar1.Groups.IndexOf(e.Group), source.Clone());
+					try
+					{
+						buttonBar1.Groups.Insert(buttonBar1.Groups.IndexOf(e.Group), source.Clone());
+					}
+					catch
+					{
+						if (e.Effect == DragDropEffects.Move)
+							source.Parent.Groups.Insert(sourceIndex, source);
+						throw;
+					}
 				}
 			}
 			else if (e.Data.GetDataPresent(dragItemType))
@@ -1453,6 +1464,8 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 				}
 				LogMsg(e.Group.Text + " group: drag drop - item '" + source.Text + "'.");
 
+				// A move that the target group refuses puts the item back in its place.
+				int sourceIndex = source.Parent.Items.IndexOf(source);
 				if (e.Effect == DragDropEffects.Move)
 				{
 					source.Parent.Items.Remove(source);
@@ -1470,13 +1483,22 @@ namespace GallaVio.Examples.WinForms.ButtonBar
 						// something weird happened when calculationg item position (maybe changes while dragging)
 						t = null;
 					}
-					if (t != null)
+					try
 					{
-						e.Group.Items.Insert(e.Group.Items.IndexOf(t), source.Clone());
+						if (t != null)
+						{
+							e.Group.Items.Insert(e.Group.Items.IndexOf(t), source.Clone());
+						}
+						else
+						{
+							e.Group.Items.Add(source.Clone());
+						}
 					}
-					else
+					catch
 					{
-						e.Group.Items.Add(source.Clone());
+						if (e.Effect == DragDropEffects.Move)
+							source.Parent.Items.Insert(sourceIndex, source);
+						throw;
 					}
 				}
 			}

@@ -255,6 +255,10 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.Equal("Web Shortcuts|ButtonBar Shortcuts", web.Text + "|" + mail.Text);
 				Assert.Same(mail, bar.SelectedGroup);
 
+				// A move that the full group refuses leaves the item in its own group.
+				Assert.ThrowsAny<Exception>(() => Drop(bar, new DataObject(web.Items[1]), mail, 0));
+				Assert.Equal("Component Source", web.Items[1].Text);
+
 				mail.Items.Remove(mail.Items[3]);
 				Drop(bar, new DataObject(mail.Items[2]), web, 8);
 				Assert.Equal("Calendar", web.Items[2].Text);
@@ -271,6 +275,10 @@ namespace GallaVio.Windows.Controls.Tests
 					Drop(bar, new DataObject(other.Groups[0]), mail, 4);
 					Assert.Empty(other.Groups);
 					Assert.Equal("Other", bar.Groups[0].Text);
+					// A full bar refuses the move, and the group stays in its own bar.
+					other.Groups.Add(new ButtonBar.Group("Kept"));
+					Assert.ThrowsAny<Exception>(() => Drop(bar, new DataObject(other.Groups[0]), mail, 4));
+					Assert.Single(other.Groups);
 				}
 			});
 		}
