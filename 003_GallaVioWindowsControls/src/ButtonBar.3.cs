@@ -952,6 +952,8 @@ namespace GallaVio.Windows.Controls
 			Graphics g = this.CreateGraphics();
 			Rectangle groupRect = this.GetScrollAreaBounds(false);
 			Group group = this.SelectedGroup;
+			// A bar without groups has nothing to scroll, select or mark.
+			if (group == null) { g.Dispose(); return; }
 			// Only dragged data that is not a Group gets an insertion mark between items.
 			bool sameGroup = !e.Data.GetDataPresent(typeof(Group));
 
@@ -988,7 +990,8 @@ namespace GallaVio.Windows.Controls
 					{
 						if (hitgroup.cachedBounds.Contains(point))
 						{
-							if (!hitgroup.isActionGroup)
+							// A disabled group refuses selection, so hovering over it selects nothing.
+							if (!hitgroup.isActionGroup && hitgroup.Enabled)
 							{
 								// dragTimerTick 0 means no hover has started. Holding the drag
 								// over a header for more than 800 ms of Environment.TickCount

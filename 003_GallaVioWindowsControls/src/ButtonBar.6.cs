@@ -40,9 +40,10 @@ namespace GallaVio.Windows.Controls {
 			Description("Removes all groups from the collection.")
 			] //  ButtonBar.GroupCollection.Clear()
 			public void Clear() {
-				// Removes the groups but leaves owner.selectedGroupIndex as it is. Cached images
-				// are then rebuilt for the empty set.
+				// Removes the groups and the selection, so the next group added is selected anew
+				// and starts at its first item. Cached images are then rebuilt for the empty set.
 				groups.Clear();
+				owner.selectedGroupIndex=-1;
 				owner.ClearCachedImages(true,false);
 			}
 			[
@@ -125,7 +126,9 @@ namespace GallaVio.Windows.Controls {
 				// group afterwards.
 				bool change=false;
 				int c=-1;
-				if(value.Selected) {c=IndexOf(value); change=true;}
+				// The selected group's index is dropped, so the group selected in its place is
+				// selected anew even when it moves into the same index.
+				if(value.Selected) {c=IndexOf(value); change=true; owner.selectedGroupIndex=-1;}
 				// A group removed before the selected one moves the selected index down with it.
 				else if(Contains(value) && IndexOf(value)<owner.selectedGroupIndex) owner.selectedGroupIndex--;
 				groups.Remove(value);
@@ -330,6 +333,8 @@ namespace GallaVio.Windows.Controls {
 				itemCount=0;
 				items=new Item[4];
 				owner.selectedIndex = -1;
+				// The selected group starts again at its top, as no item is left to scroll to.
+				if(owner.Parent!=null && owner.selected) {owner.Parent.firstVisibleIndex=0; owner.Parent.scrollBias=0;}
 				owner.RefreshGroup(true);
 			}
 			[
@@ -448,6 +453,9 @@ namespace GallaVio.Windows.Controls {
 					temp.CopyTo(items,0);
 				}
 				itemCount--;
+				// The selected group, scrolled to an item that is no longer there, starts again at
+				// its top.
+				if(owner.Parent!=null && owner.selected && owner.Parent.firstVisibleIndex>=itemCount) {owner.Parent.firstVisibleIndex=0; owner.Parent.scrollBias=0;}
 				// An item removed before the selected one moves the selected index down.
 				if(!selected && value_index<owner.selectedIndex) owner.selectedIndex--;
 				// When the selected item is removed, the first enabled item remaining gets

@@ -508,6 +508,9 @@ namespace GallaVio.Windows.Controls {
 				int _newHover = -1;
 				int _newHoverItem = -1;
 				Graphics graphics = Graphics.FromImage(backBuffer);
+				// A selection, or a handler, can dispose or replace the back buffer while this runs;
+				// graphics is drawn on only while it still belongs to the current buffer.
+				Bitmap _buffer = backBuffer;
 				ItemState itemState = ItemState.None;
 				if (_inDownArrow || _inUpArrow) {
 					// No tooltip is shown over the scroll arrows.
@@ -609,7 +612,8 @@ namespace GallaVio.Windows.Controls {
 						} else {
 							// The header is painted into the back buffer here; it reaches the
 							// screen in the copy at the end of this method.
-							PaintGroup(graphics, _hitGroup, _hitGroup.cachedBounds.Y, itemState, false);
+							if (backBuffer == _buffer)
+								PaintGroup(graphics, _hitGroup, _hitGroup.cachedBounds.Y, itemState, false);
 							_newHover = groupCollection.IndexOf(_hitGroup);
 							base.Cursor = hoverCursor;
 						}
@@ -708,8 +712,8 @@ namespace GallaVio.Windows.Controls {
 				hoverItemIndex = _newHoverItem;
 				// The selected group's items are redrawn into the back buffer and copied straight
 				// to the screen, so hover feedback appears without waiting for a paint message.
-				Group _group2 = groupCollection[selectedGroupIndex];
-				if (_group2.groupImage != null && backBuffer != null) {
+				Group _group2 = SelectedGroup;
+				if (_group2 != null && _group2.groupImage != null && backBuffer == _buffer) {
 					RenderGroup(_group2);
 					DrawFrame(graphics);
 					Graphics active2u = CreateGraphics();

@@ -1413,10 +1413,11 @@ namespace GallaVio.Windows.Controls
 							Item item=new Item();
                             
 							item.bold = Convert.ToBoolean(parent.GetAttributeOrDefault(itemElement, "bold", "False"));
-							// A missing foreColor falls back to the control's ItemForeColor. Note
-							// that the getter leaves the attribute out when the colour equals the
-							// parent's disabledBackColor instead.
-							item.foreColor = Color.FromArgb(Convert.ToInt32(parent.GetAttributeOrDefault(itemElement, "foreColor", parent.ItemForeColor.ToArgb().ToString())));
+							// A missing foreColor, which the getter leaves out when the colour equals
+							// the control's ItemForeColor, gives the item that colour itself, so the
+							// item goes on following it.
+							itemString = parent.GetAttributeOrDefault(itemElement, "foreColor", "");
+							item.foreColor = itemString.Length > 0 ? Color.FromArgb(Convert.ToInt32(itemString)) : parent.ItemForeColor;
 							itemString = parent.GetAttributeOrDefault(itemElement, "tag", "");
 
 							if(itemString.Length > 0)
@@ -1918,7 +1919,7 @@ namespace GallaVio.Windows.Controls
             [EditorBrowsable(EditorBrowsableState.Advanced)]
 			public void ResetForeColor()
 			{
-				if(parent != null)
+				if(parent != null && parent.Parent != null)
 				{
 					// Resetting sets the colour back to the control's disabledBackColor, which is
 					// the same value ShouldSerializeForeColor compares against.
@@ -1932,14 +1933,14 @@ namespace GallaVio.Windows.Controls
 			[EditorBrowsable(EditorBrowsableState.Advanced)]
 			public bool ShouldSerializeForeColor()
 			{
-				if(parent != null)
+				if(parent != null && parent.Parent != null)
 				{
 					return (foreColor != parent.Parent.disabledBackColor);
 				}
 				else
 				{
-					// An item that is not in a group always serializes its colour, because there
-					// is no default to compare with.
+					// An item that is not in a group on a bar always serializes its colour,
+					// because there is no default to compare with.
 					return true;
 				}
 			}

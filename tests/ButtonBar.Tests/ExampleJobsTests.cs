@@ -31,6 +31,15 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.Equal("Web Shortcuts group: Left button up.", LastLog(form));
 				Assert.Equal("Web Shortcuts group clicked", Field<ListView>(form, "listView1").Items[1].SubItems[1].Text);
 				Assert.True(Field<MenuItem>(form, "mnuToolsViewSmallIcons").Checked);
+
+				// A click that selects a group repaints its header only into a back buffer that
+				// the selection left in place.
+				Menu(form, "mnuToolsStyleVisualStudio");
+				for (int i = 0; i < 20; i++)
+				{
+					Click(bar, Find(bar, bar.Groups[i % 2]), MouseButtons.Left);
+					Assert.Same(bar.Groups[i % 2], bar.SelectedGroup);
+				}
 			});
 		}
 
@@ -93,6 +102,24 @@ namespace GallaVio.Windows.Controls.Tests
 				bar.Refresh();
 				bar.Groups[0].Items[2].EnsureVisible();
 				Assert.Equal("Calendar", bar.GetFirstVisible().Text);
+
+				// Items removed or cleared from under the scroll, or the groups cleared, leave the
+				// group selected next at its top.
+				bar.Groups[0].Items.RemoveAt(3);
+				bar.Groups[0].Items.RemoveAt(2);
+				Assert.Equal("ButtonBar Today", bar.GetFirstVisible().Text);
+				bar.Refresh();
+				bar.Groups[0].Items[1].EnsureVisible();
+				bar.Groups[0].Items.Clear();
+				bar.Groups[0].Items.Add(new ButtonBar.Item("Memo"));
+				Assert.Equal("Memo", bar.GetFirstVisible().Text);
+				bar.Groups[0].Items.Add(new ButtonBar.Item("Note"));
+				bar.Refresh();
+				bar.Groups[0].Items[1].EnsureVisible();
+				Assert.Equal("Note", bar.GetFirstVisible().Text);
+				bar.Groups.Clear();
+				bar.Groups.Add(new ButtonBar.Group("Notes", 0, new ButtonBar.Item[] { new ButtonBar.Item("Memo"), new ButtonBar.Item("Note") }));
+				Assert.Equal("Memo", bar.GetFirstVisible().Text);
 			});
 		}
 
@@ -220,6 +247,24 @@ namespace GallaVio.Windows.Controls.Tests
 				Menu(form, "mnuContextGroupDelete");
 				Assert.Single(bar.Groups);
 				Assert.Same(web, bar.SelectedGroup);
+
+				// Deleting the selected first group selects the group that moves into its place,
+				// whose items then take clicks.
+				bar.Groups.Add(new ButtonBar.Group("Notes", 0, new ButtonBar.Item[] { new ButtonBar.Item("Memo") }));
+				bar.Refresh();
+				Call(bar, "OnMouseLeave", EventArgs.Empty);
+				RightClick(form, bar, web);
+				Menu(form, "mnuContextGroupDelete");
+				Assert.True(bar.Groups[0].Selected);
+				Click(bar, Find(bar, bar.Groups[0].Items[0]), MouseButtons.Left);
+				Assert.Equal("Memo item clicked - Memo is selected item", Field<ListView>(form, "listView1").Items[1].SubItems[1].Text);
+
+				// The last group deleted while its mouse release is handled, as a menu shown there
+				// does, leaves an empty bar.
+				ButtonBar.Group notes = bar.Groups[0];
+				bar.GroupMouseUp += delegate { bar.Groups.Remove(notes); };
+				Click(bar, Find(bar, notes), MouseButtons.Left);
+				Assert.Empty(bar.Groups);
 			});
 		}
 
@@ -280,6 +325,15 @@ namespace GallaVio.Windows.Controls.Tests
 					Assert.ThrowsAny<Exception>(() => Drop(bar, new DataObject(other.Groups[0]), mail, 4));
 					Assert.Single(other.Groups);
 				}
+
+				// Held over a disabled group, or over a bar without groups, a drag selects nothing.
+				bar.Groups[0].Enabled = false;
+				Drag(bar, "OnDragOver", new DataObject(mail.Items[0]), bar.Groups[0], 0);
+				System.Threading.Thread.Sleep(900);
+				Drag(bar, "OnDragOver", new DataObject(mail.Items[0]), bar.Groups[0], 0);
+				Assert.Same(mail, bar.SelectedGroup);
+				bar.Groups.Clear();
+				Call(bar, "OnDragOver", new DragEventArgs(new DataObject(DataFormats.FileDrop, new string[] { "a.txt" }), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.None));
 			});
 		}
 

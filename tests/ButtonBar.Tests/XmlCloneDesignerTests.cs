@@ -84,6 +84,9 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.Same(loaded.Groups[1], loaded.SelectedGroup);
 				Color pixel = ((Bitmap)loaded.Groups[1].BackgroundImage).GetPixel(1, 1);
 				Assert.True(pixel.B > 200 && pixel.R < 60 && pixel.G < 60, pixel.ToString());
+				// An item in the bar's item colour goes on following it.
+				loaded.ItemForeColor = Color.Red;
+				Assert.Equal(Color.Red, loaded.Groups[1].Items[0].ForeColor);
 			}
 		}
 
@@ -212,6 +215,7 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.Equal(Describe(bar.Groups[1]), Describe(designed.Groups[1]));
 				Assert.Equal(Describe(new Item("Plain", 0, 1, "Tip")), Describe((Item)Recreate(new Item("Plain", 0, 1, "Tip"))));
 				Assert.Equal(Describe(new Group("Empty", "Tip", ButtonBarView.SmallIcons)), Describe((Group)Recreate(new Group("Empty", "Tip", ButtonBarView.SmallIcons))));
+				Assert.Equal(Describe(Mail()), Describe((Group)Recreate(Mail())));
 				Assert.Equal("Group: {Mail}", TypeDescriptor.GetConverter(bar.Groups[0]).ConvertToString(bar.Groups[0]));
 				Assert.Equal("(2 Items)", TypeDescriptor.GetConverter(bar.Groups[0].Items).ConvertToString(bar.Groups[0].Items));
 			}
