@@ -104,29 +104,27 @@ Public Class ShellAPI
   End Sub
 
   Public Shared Function ExtractIcon(ByVal filePath As String, ByVal getLargeIcon As Boolean) As System.Drawing.Image
-    Dim rc As Integer = 0
-    Dim shellFlags As Short = 0
+    Dim imageListHandle As Integer = 0
+    Dim iconSize As Short = 0
     Dim shellFileInfo As New SHFILEINFO
     Dim icoReturn As System.Drawing.Image = Nothing
     Try
       If getLargeIcon Then
-        ' Used below as the bitmap edge in pixels: 32 for the large icon, 16 for the small one.
-        shellFlags = 32 'SHIL_LARGE
-        ' With SHGFI_SYSICONINDEX set, the return value is the system image list handle, which
-        ' is why rc is later passed to ImageList_Draw.
-        rc = SHGetFileInfoA(filePath, 0, shellFileInfo, Marshal.SizeOf(shellFileInfo), BASIC_SHGFI_FLAGS)
+        iconSize = 32 'SHIL_LARGE
+        ' With SHGFI_SYSICONINDEX set, the return value is the system image list handle.
+        imageListHandle = SHGetFileInfoA(filePath, 0, shellFileInfo, Marshal.SizeOf(shellFileInfo), BASIC_SHGFI_FLAGS)
       Else
-        shellFlags = 16 '= SHIL_SMALL	
-        rc = SHGetFileInfoA(filePath, 0, shellFileInfo, Marshal.SizeOf(shellFileInfo), BASIC_SHGFI_FLAGS Or SHGFI_SMALLICON)
+        iconSize = 16 '= SHIL_SMALL	
+        imageListHandle = SHGetFileInfoA(filePath, 0, shellFileInfo, Marshal.SizeOf(shellFileInfo), BASIC_SHGFI_FLAGS Or SHGFI_SMALLICON)
       End If
       ' SHGetFileInfoA returns 0 when the lookup fails, so a failed lookup returns Nothing.
-      If rc <> 0 Then
-        icoReturn = New System.Drawing.Bitmap(shellFlags, shellFlags)
-        Dim dgr As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(icoReturn)
-        Dim hdc As IntPtr = dgr.GetHdc
-        Dim result As Integer = ImageList_Draw(rc, shellFileInfo.IconSysIndex, hdc.ToInt32, 0, 0, ILD_TRANSPARENT)
-        dgr.ReleaseHdc(hdc)
-        dgr.Dispose()
+      If imageListHandle <> 0 Then
+        icoReturn = New System.Drawing.Bitmap(iconSize, iconSize)
+        Dim graphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(icoReturn)
+        Dim hdc As IntPtr = graphics.GetHdc
+        ImageList_Draw(imageListHandle, shellFileInfo.IconSysIndex, hdc.ToInt32, 0, 0, ILD_TRANSPARENT)
+        graphics.ReleaseHdc(hdc)
+        graphics.Dispose()
       End If
     Catch
     End Try
@@ -135,22 +133,22 @@ Public Class ShellAPI
 
   Public Shared Function BrowseForFolder(ByVal title As String, ByVal owner As Form) As String
     Dim bi As BROWSEINFO
-    Dim fpReturn As Integer
+    Dim pidl As Integer
     Dim path As String
     bi.hwndOwner = owner.Handle.ToInt32()
     ' Marshalled as an ANSI string that lives for the whole SHBrowseForFolder call.
     bi.lpszTitle = title
     ' BIF_RETURNONLYFSDIRS, so only file system folders can be chosen.
     bi.ulFlags = &H1
-    fpReturn = SHBrowseForFolder(bi)
-    If (fpReturn <> 0) Then
+    pidl = SHBrowseForFolder(bi)
+    If (pidl <> 0) Then
       Dim pos As Integer
       ' Buffer of MAX_PATH characters that SHGetPathFromIDList fills with a NUL-terminated path.
-      path = New String(Chr(0), 260)
-      Dim res As Integer = SHGetPathFromIDList(fpReturn, path)
+      path = New String(Chr(0), MAX_PATH)
+      SHGetPathFromIDList(pidl, path)
       ' The shell allocates the returned item list; it is freed only after the path has been
       ' read from it.
-      CoTaskMemFree(fpReturn)
+      CoTaskMemFree(pidl)
       pos = InStr(path, Chr(0))
       If (pos > 0) Then
         path = Left(path, pos - 1)
