@@ -8,7 +8,7 @@ using Xunit;
 namespace GallaVio.Windows.Controls.Tests
 {
 	/// <summary>
-	/// Jobs that reach Windows itself, run through the stand-in of stubs/win32.
+	/// Calls that reach Windows itself, run through the stand-in of stubs/win32.
 	/// </summary>
 	public class Win32StandInTests
 	{

@@ -13,7 +13,7 @@ namespace GallaVio.Windows.Controls.Tests
 	/// <summary>
 	/// The example program's menus, mouse and tabs driving the control.
 	/// </summary>
-	public class ExampleJobsTests
+	public class ExampleMenusAndMouseTests
 	{
 		static void Example(Action<frmMain, ButtonBar> check)
 		{
