@@ -8,6 +8,7 @@ using System.Drawing.Drawing2D;
 using System.Xml.Serialization;
 using System.Windows.Forms.Design;
 using System.Drawing.Design;
+using System.Reflection;
 
 namespace GallaVio.Windows.Controls
 {
@@ -1010,11 +1011,11 @@ namespace GallaVio.Windows.Controls
 		/// <summary>
 		/// Draws a preview swatch of each style in the property grid.
 		/// </summary>
-		[DoNotObfuscate]
+		[ObfuscationAttribute(Exclude = true, ApplyToMembers = false)]
 		internal class ButtonBarStyleEditor : System.Drawing.Design.UITypeEditor
 		{
 			// perform drawing
-			[Obfuscate()]
+			[ObfuscationAttribute(Exclude = false)]
 			public override void PaintValue(System.Drawing.Design.PaintValueEventArgs pe)
 			{
 				try
@@ -1046,7 +1047,7 @@ namespace GallaVio.Windows.Controls
 		#endregion
 
 		#region Designer Class
-		[DoNotObfuscate]
+		[ObfuscationAttribute(Exclude = true, ApplyToMembers = false)]
 		internal class ButtonBarDesigner : System.Windows.Forms.Design.ControlDesigner
 		{
 			private System.ComponentModel.Design.DesignerVerbCollection verbs=null;
@@ -1127,7 +1128,7 @@ namespace GallaVio.Windows.Controls
 		#endregion
 
 		#region Specialised TypeConverters
-		[DoNotObfuscate]
+		[ObfuscationAttribute(Exclude = true, ApplyToMembers = false)]
 		internal partial class GroupConverter : System.ComponentModel.ComponentConverter
 		{
 			/// <summary>
@@ -1137,7 +1138,7 @@ namespace GallaVio.Windows.Controls
 			{
 			}
 
-			[Obfuscate()]
+			[ObfuscationAttribute(Exclude = false)]
 			public override bool CanConvertTo(ITypeDescriptorContext context, Type destinationType)
 			{
 				// Conversion to InstanceDescriptor lets the designer generate construction code

@@ -76,35 +76,19 @@ namespace GallaVio.Windows.Controls
 	/// The Win32 RECT that the uxtheme calls take.
 	/// </summary>
 	[StructLayout(LayoutKind.Sequential)]
-	internal struct Rectangle2
+	internal struct RECT
 	{
 		public int Left;
 		public int Top;
 		public int Right;
 		public int Bottom;
 
-		public Rectangle2(Rectangle r)
+		public RECT(Rectangle r)
 		{
 			Left = r.Left;
 			Top = r.Top;
 			Right = r.Right;
 			Bottom = r.Bottom;
 		}
-	}
-
-	/// <summary>
-	/// Marks a member for the obfuscator.
-	/// </summary>
-	[AttributeUsage(AttributeTargets.All, Inherited = false)]
-	internal sealed class ObfuscateAttribute : Attribute
-	{
-	}
-
-	/// <summary>
-	/// Marks a type the obfuscator must leave as it is.
-	/// </summary>
-	[AttributeUsage(AttributeTargets.All, Inherited = false)]
-	internal sealed class DoNotObfuscateAttribute : Attribute
-	{
 	}
 }

@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Drawing.Design;
 using System.IO;
+using System.Reflection;
 using System.Windows.Forms;
 using System.Xml;
 
@@ -373,7 +374,7 @@ namespace GallaVio.Windows.Controls
 
             #region AssignParent
 
-            [Obfuscate]
+            [ObfuscationAttribute(Exclude = false)]
             internal void AssignParent(ButtonBar value)
             {
 				parent = value;
@@ -1700,7 +1701,7 @@ namespace GallaVio.Windows.Controls
 
 			#region AssignGroup
 
-			[Obfuscate]
+			[ObfuscationAttribute(Exclude = false)]
             internal void AssignGroup(Group value)
             {
                 parent = value;

@@ -101,8 +101,8 @@ namespace GallaVio.Windows.Controls
             IntPtr hdc,
             Int16 partID,
             Int16 stateID,
-            ref Rectangle2 rect,
-            ref Rectangle2 clipRect);
+            ref RECT rect,
+            ref RECT clipRect);
 
         [DllImport("uxtheme.dll", SetLastError = true)]
         private static extern int GetThemeBackgroundContentRect(
@@ -110,8 +110,8 @@ namespace GallaVio.Windows.Controls
             IntPtr hdc,
             Int16 partID,
             Int16 stateID,
-            ref Rectangle2 rect,
-            ref Rectangle2 clipRect);
+            ref RECT rect,
+            ref RECT clipRect);
         #endregion
 
         /// <summary>
@@ -246,8 +246,8 @@ namespace GallaVio.Windows.Controls
                 if (theme != IntPtr.Zero)
                 {
                     IntPtr hdc = g.GetHdc();
-                    Rectangle2 rect = new Rectangle2(new Rectangle(0, 0, 100, 100));
-                    Rectangle2 contentRect = rect;
+                    RECT rect = new RECT(new Rectangle(0, 0, 100, 100));
+                    RECT contentRect = rect;
 
                     GetThemeBackgroundContentRect(theme, hdc, partID, stateID, ref rect, ref contentRect);
                     g.ReleaseHdc(hdc);
@@ -288,7 +288,7 @@ namespace GallaVio.Windows.Controls
                     IntPtr hdc = g.GetHdc();
 
                     // create rect and clip region
-                    Rectangle2 clipRect = new Rectangle2(bounds);
+                    RECT clipRect = new RECT(bounds);
                     // if includeboarder is set, inflate the bounds rectangle by one
                     // pixel in each direction, effectively adding in a border
                     // around the button that can be hit for this draw call
@@ -296,7 +296,7 @@ namespace GallaVio.Windows.Controls
                         bounds.Inflate(1, 1);
 
                     // create bounds rectangle
-                    Rectangle2 rect = new Rectangle2(bounds);
+                    RECT rect = new RECT(bounds);
 
                     // draw the background in the correct state and correct area
                     DrawThemeBackground(
