@@ -48,13 +48,13 @@ namespace GallaVio.Windows.Controls
 		{
 			// This reset assigns the field directly instead of the property, so the cached images
 			// are not cleared when it runs.
-			groupDownBackColorTo = defaultGroupDownBackColorTo;
+			groupDownBackColorTo = groupDownBackColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeGroupDownBackColorTo()
 		{
-			return (groupDownBackColorTo != defaultGroupDownBackColorTo);
+			return (groupDownBackColorTo != groupDownBackColor);
 		}
 
 		/// <summary>
@@ -127,13 +127,13 @@ namespace GallaVio.Windows.Controls
 		{
 			// The down fore color resets to the group default fore color, not to a down-specific
 			// default.
-			GroupDownForeColor = defaultGroupForeColor;
+			GroupDownForeColor = groupForeColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeGroupDownForeColor()
 		{
-			return (groupDownForeColor != defaultGroupForeColor);
+			return (groupDownForeColor != groupForeColor);
 		}
 
 		/// <summary>
@@ -270,13 +270,13 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetGroupHoverForeColor()
 		{
-			GroupHoverForeColor = defaultGroupForeColor;
+			GroupHoverForeColor = groupForeColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeGroupHoverForeColor()
 		{
-			return (groupHoverForeColor != defaultGroupForeColor);
+			return (groupHoverForeColor != groupForeColor);
 		}
 
 		/// <summary>
@@ -414,13 +414,13 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetGroupFlashForeColor()
 		{
-			GroupFlashForeColor = defaultGroupForeColor;
+			GroupFlashForeColor = groupForeColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeGroupFlashForeColor()
 		{
-			return (groupFlashForeColor != defaultGroupForeColor);
+			return (groupFlashForeColor != groupForeColor);
 		}
 
 		/// <summary>
@@ -670,14 +670,14 @@ namespace GallaVio.Windows.Controls
 					// fade-to that still equals the old value is moved along with it, so settings
 					// left at their inherited value keep tracking ItemBackColorTo. The old value
 					// is compared first, so this must run before itemBackColorTo is overwritten.
-					if (disabledForeColor == itemBackColorTo)
+					if (itemDownBackColorTo == itemBackColorTo)
 					{
-						disabledForeColor = value;
+						itemDownBackColorTo = value;
 					}
 
-					if (captionForeColor == itemBackColorTo)
+					if (itemHoverBackColorTo == itemBackColorTo)
 					{
-						captionForeColor = value;
+						itemHoverBackColorTo = value;
 					}
 
 					itemBackColorTo = value;
@@ -721,14 +721,14 @@ namespace GallaVio.Windows.Controls
 					// Down and hover fill styles that still match the old item fill style follow
 					// the new one. They are compared against the old value, so this check has to
 					// come before itemBackFillStyle is assigned.
-					if (disabledFillStyle == itemBackFillStyle)
+					if (itemDownBackFillStyle == itemBackFillStyle)
 					{
-						disabledFillStyle = value;
+						itemDownBackFillStyle = value;
 					}
 
-					if (captionFillStyle == itemBackFillStyle)
+					if (itemHoverBackFillStyle == itemBackFillStyle)
 					{
-						captionFillStyle = value;
+						itemHoverBackFillStyle = value;
 					}
 
 					itemBackFillStyle = value;
@@ -748,14 +748,12 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				// This property is backed by the disabledBackColor field, not a field named after
-				// item text color. The reset and serialize checks below read the same field.
-				return disabledBackColor;
+				return itemForeColor;
 			}
 
 			set
 			{
-				if (disabledBackColor != value)
+				if (itemForeColor != value)
 				{
 					// The repaint flag is raised before the per-item pass, because item colors may
 					// be rewritten even when no cached image depends on them.
@@ -771,7 +769,7 @@ namespace GallaVio.Windows.Controls
 						{
 							foreach (Item i in g.items)
 							{
-								if ((i != null) && (i.ForeColor == disabledBackColor))
+								if ((i != null) && (i.ForeColor == itemForeColor))
 								{
 									i.ForeColor = value;
 								}
@@ -781,18 +779,18 @@ namespace GallaVio.Windows.Controls
 
 					// The down and hover text colors that still equal the old default follow the
 					// new one. This comparison uses the old value, so it must come before
-					// disabledBackColor is replaced.
-					if (captionBackColor == disabledBackColor)
+					// itemForeColor is replaced.
+					if (itemDownForeColor == itemForeColor)
 					{
-						captionBackColor = value;
+						itemDownForeColor = value;
 					}
 
-					if (captionSelectedBackColor == disabledBackColor)
+					if (itemHoverForeColor == itemForeColor)
 					{
-						captionSelectedBackColor = value;
+						itemHoverForeColor = value;
 					}
 
-					disabledBackColor = value;
+					itemForeColor = value;
 
 					ClearCachedImages(true, true);
 				}
@@ -808,7 +806,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemForeColor()
 		{
-			return (disabledBackColor != defaults.ItemForeColor);
+			return (itemForeColor != defaults.ItemForeColor);
 		}
 
 		/// <summary>
@@ -820,14 +818,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return disabledBackColorTo;
+				return itemDownBackColor;
 			}
 
 			set
 			{
-				if (disabledBackColorTo != value)
+				if (itemDownBackColor != value)
 				{
-					disabledBackColorTo = value;
+					itemDownBackColor = value;
 
 					// The cached images are cleared for this color only while keepItemSelection is
 					// set. Otherwise the new value is stored without forcing a redraw.
@@ -848,7 +846,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemDownBackColor()
 		{
-			return (disabledBackColorTo != defaults.ItemDownBackColor);
+			return (itemDownBackColor != defaults.ItemDownBackColor);
 		}
 
 		/// <summary>
@@ -860,14 +858,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return disabledForeColor;
+				return itemDownBackColorTo;
 			}
 
 			set
 			{
-				if (disabledForeColor != value)
+				if (itemDownBackColorTo != value)
 				{
-					disabledForeColor = value;
+					itemDownBackColorTo = value;
 
 					ClearCachedImages(true, false);
 				}
@@ -879,13 +877,13 @@ namespace GallaVio.Windows.Controls
 		{
 			// This reset writes the field directly and skips the setter, so it neither checks for
 			// a change nor clears the cached images.
-			disabledForeColor = disabledBackColorTo;
+			itemDownBackColorTo = itemDownBackColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemDownBackColorTo()
 		{
-			return (disabledForeColor != disabledBackColorTo);
+			return (itemDownBackColorTo != itemDownBackColor);
 		}
 
 		/// <summary>
@@ -899,14 +897,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return disabledFillStyle;
+				return itemDownBackFillStyle;
 			}
 
 			set
 			{
-				if (disabledFillStyle != value)
+				if (itemDownBackFillStyle != value)
 				{
-					disabledFillStyle = value;
+					itemDownBackFillStyle = value;
 
 					ClearCachedImages(true, false);
 				}
@@ -934,14 +932,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionBackColor;
+				return itemDownForeColor;
 			}
 
 			set
 			{
-				if (captionBackColor != value)
+				if (itemDownForeColor != value)
 				{
-					captionBackColor = value;
+					itemDownForeColor = value;
 
 					ClearCachedImages(true, true);
 				}
@@ -957,7 +955,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemDownForeColor()
 		{
-			return (captionBackColor != defaults.ItemDownForeColor);
+			return (itemDownForeColor != defaults.ItemDownForeColor);
 		}
 
 		/// <summary>
@@ -969,14 +967,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionBackColorTo;
+				return itemHoverBackColor;
 			}
 
 			set
 			{
-				if (captionBackColorTo != value)
+				if (itemHoverBackColor != value)
 				{
-					captionBackColorTo = value;
+					itemHoverBackColor = value;
 
 					ClearCachedImages(true, false);
 				}
@@ -992,7 +990,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemHoverBackColor()
 		{
-			return (captionBackColorTo != defaults.ItemHoverBackColor);
+			return (itemHoverBackColor != defaults.ItemHoverBackColor);
 		}
 
 		/// <summary>
@@ -1004,14 +1002,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionForeColor;
+				return itemHoverBackColorTo;
 			}
 
 			set
 			{
-				if (captionForeColor != value)
+				if (itemHoverBackColorTo != value)
 				{
-					captionForeColor = value;
+					itemHoverBackColorTo = value;
 
 					ClearCachedImages(true, false);
 				}
@@ -1021,13 +1019,13 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetItemHoverBackColorTo()
 		{
-			captionForeColor = captionBackColorTo;
+			itemHoverBackColorTo = itemHoverBackColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemHoverBackColorTo()
 		{
-			return (captionForeColor != captionBackColorTo);
+			return (itemHoverBackColorTo != itemHoverBackColor);
 		}
 
 		/// <summary>
@@ -1041,14 +1039,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionFillStyle;
+				return itemHoverBackFillStyle;
 			}
 
 			set
 			{
-				if (captionFillStyle != value)
+				if (itemHoverBackFillStyle != value)
 				{
-					captionFillStyle = value;
+					itemHoverBackFillStyle = value;
 
 					ClearCachedImages(true, false);
 				}
@@ -1076,14 +1074,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionSelectedBackColor;
+				return itemHoverForeColor;
 			}
 
 			set
 			{
-				if (captionSelectedBackColor != value)
+				if (itemHoverForeColor != value)
 				{
-					captionSelectedBackColor = value;
+					itemHoverForeColor = value;
 
 					ClearCachedImages(true, false);
 				}
@@ -1099,7 +1097,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemHoverForeColor()
 		{
-			return (captionSelectedBackColor != defaults.ItemHoverForeColor);
+			return (itemHoverForeColor != defaults.ItemHoverForeColor);
 		}
 
 		/// <summary>
@@ -1111,14 +1109,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionSelectedBackColorTo;
+				return itemHighlightColor;
 			}
 
 			set
 			{
-				if (captionSelectedBackColorTo != value)
+				if (itemHighlightColor != value)
 				{
-					captionSelectedBackColorTo = value;
+					itemHighlightColor = value;
 
 					ClearCachedImages(true, true);
 				}
@@ -1134,7 +1132,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemHighlightColor()
 		{
-			return (captionSelectedBackColorTo != defaults.ItemHighlightColor);
+			return (itemHighlightColor != defaults.ItemHighlightColor);
 		}
 
 		/// <summary>
@@ -1146,14 +1144,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionSelectedForeColor;
+				return itemShadowColor;
 			}
 
 			set
 			{
-				if (captionSelectedForeColor != value)
+				if (itemShadowColor != value)
 				{
-					captionSelectedForeColor = value;
+					itemShadowColor = value;
 
 					ClearCachedImages(true, true);
 				}
@@ -1169,7 +1167,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemShadowColor()
 		{
-			return (captionSelectedForeColor != defaults.ItemShadowColor);
+			return (itemShadowColor != defaults.ItemShadowColor);
 		}
 
 		/// <summary>
@@ -1200,15 +1198,15 @@ namespace GallaVio.Windows.Controls
 		public void ResetBackColorTo()
 		{
 			// This writes the field directly, so no repaint is triggered. The default here is
-			// defaultBackColor, not a separate fade-to default.
-			backColorTo = defaultBackColor;
+			// backColor, not a separate fade-to default.
+			backColorTo = backColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeBackColorTo()
 		{
-			// This is serialized only when it differs from defaultBackColor.
-			return (backColorTo != defaultBackColor);
+			// This is serialized only when it differs from backColor.
+			return (backColorTo != backColor);
 		}
 
 		/// <summary>
@@ -1317,22 +1315,22 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionSelectedBorderColor;
+				return scrollBackColor;
 			}
 
 			set
 			{
-				if (captionSelectedBorderColor != value)
+				if (scrollBackColor != value)
 				{
 					// A scroll fade-to color that still equals the old scroll color follows the
-					// new one. This must run before captionSelectedBorderColor is overwritten, or
+					// new one. This must run before scrollBackColor is overwritten, or
 					// the comparison would always fail.
-					if (captionHoverBorderColor == captionSelectedBorderColor)
+					if (scrollBackColorTo == scrollBackColor)
 					{
-						captionHoverBorderColor = value;
+						scrollBackColorTo = value;
 					}
 
-					captionSelectedBorderColor = value;
+					scrollBackColor = value;
 
 					ClearCachedImages(true, false);
 				}
@@ -1344,13 +1342,13 @@ namespace GallaVio.Windows.Controls
 		{
 			// This writes the field directly and skips the setter. The fade-to color that was
 			// tracking the old value is not carried along, and the cached images are not cleared.
-			captionSelectedBorderColor = groupBackColor;
+			scrollBackColor = groupBackColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeScrollBackColor()
 		{
-			return (captionSelectedBorderColor != groupBackColor);
+			return (scrollBackColor != groupBackColor);
 		}
 
 		/// <summary>
@@ -1363,14 +1361,14 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return captionHoverBorderColor;
+				return scrollBackColorTo;
 			}
 
 			set
 			{
-				if (captionHoverBorderColor != value)
+				if (scrollBackColorTo != value)
 				{
-					captionHoverBorderColor = value;
+					scrollBackColorTo = value;
 
 					ClearCachedImages(true, false);
 				}
@@ -1381,13 +1379,13 @@ namespace GallaVio.Windows.Controls
 		public void ResetScrollBackColorTo()
 		{
 			// This writes the field directly, so the cached images are not cleared.
-			captionHoverBorderColor = captionSelectedBorderColor;
+			scrollBackColorTo = scrollBackColor;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeScrollBackColorTo()
 		{
-			return (captionHoverBorderColor != captionSelectedBorderColor);
+			return (scrollBackColorTo != scrollBackColor);
 		}
 	}
 }

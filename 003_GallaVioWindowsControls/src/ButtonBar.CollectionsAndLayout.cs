@@ -643,7 +643,7 @@ namespace GallaVio.Windows.Controls {
 				// These are the defaults for the normal state. Hover and Pressed override all four
 				// colours for the Outlook and Office styles.
 				bg=parent.highlightColor;
-				sel=parent.itemSelectedForeColor;
+				sel=parent.shadowColor;
 				tbg=Color.Empty;
 				tsel=Color.Empty;
 				switch(Style) {
@@ -656,12 +656,12 @@ namespace GallaVio.Windows.Controls {
 								bg=parent.highlightColor;
 								sel=parent.darkShadowColor;
 								tbg=parent.groupBackColor;
-								tsel=parent.itemSelectedForeColor;
+								tsel=parent.shadowColor;
 								break;
 							case ItemState.Pressed:
 								bg=parent.darkShadowColor;
 								sel=parent.highlightColor;
-								tbg=parent.itemSelectedForeColor;
+								tbg=parent.shadowColor;
 								tsel=parent.groupBackColor;
 								break;
 						}
@@ -673,7 +673,7 @@ namespace GallaVio.Windows.Controls {
 						if(state==ItemState.Pressed) {
 							bg=parent.darkShadowColor;
 							sel=ControlPaint.Light(parent.groupBackColor);
-							tbg=parent.itemSelectedForeColor;
+							tbg=parent.shadowColor;
 							tsel=parent.groupBackColor;
 						}
 						break;
@@ -796,13 +796,13 @@ namespace GallaVio.Windows.Controls {
 				int imw=GetImageSize(parent,large);
 				int box=imw+LayoutMetric20;
 				// 0 lines means no text, -1 any number of lines.
-				int lines=large?parent.imageTextGap:parent.captionLines;
-				HorizontalAlignment imageAlignment=TextUtilities.MirrorHorizontalAlignment(large?parent.itemHorizontalAlignment:parent.captionHorizontalAlignment,parent.RightToLeft);
+				int lines=large?parent.largeItemMaxLines:parent.smallItemMaxLines;
+				HorizontalAlignment imageAlignment=TextUtilities.MirrorHorizontalAlignment(large?parent.largeItemImageAlignment:parent.smallItemImageAlignment,parent.RightToLeft);
 				format=new StringFormat(StringFormatFlags.LineLimit);
 				if(lines==1) format.FormatFlags|=StringFormatFlags.NoWrap;
-				format.Alignment=TextUtilities.MirrorStringAlignment(large?parent.itemAlignment:parent.captionAlignment,parent.RightToLeft);
+				format.Alignment=TextUtilities.MirrorStringAlignment(large?parent.largeItemAlignment:parent.smallItemAlignment,parent.RightToLeft);
 				format.LineAlignment=large?StringAlignment.Near:StringAlignment.Center;
-				format.Trimming=large?parent.itemTrimming:parent.captionTrimming;
+				format.Trimming=large?parent.largeItemTrimming:parent.smallItemTrimming;
 				int textWidth=large?width-2*LayoutMetric11:width-box-3*LayoutMetric11;
 				int textHeight=0;
 				if(lines!=0) {
@@ -904,12 +904,12 @@ namespace GallaVio.Windows.Controls {
 						normTop=parent.groupBackColor;
 						clickTop=parent.darkShadowColor;
 						normBott=parent.highlightColor;
-						clickBott=parent.itemSelectedForeColor;
+						clickBott=parent.shadowColor;
 						break;
 					// -----------------------------------------------------------------------------
 					case ButtonBarStyle.VisualStudio:
 						normTop=parent.highlightColor;
-						clickTop=parent.itemSelectedForeColor;
+						clickTop=parent.shadowColor;
 						// Transparent lower colours mean the Visual Studio arrows draw only a top
 						// edge.
 						normBott=Color.Transparent;

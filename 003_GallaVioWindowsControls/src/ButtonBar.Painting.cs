@@ -20,7 +20,7 @@ namespace GallaVio.Windows.Controls
 
             // Without captions, or with either index outside the collection, there is nothing to
             // animate and only the cached images are dropped so the next paint rebuilds them.
-            if (!showCaptions || previousIndex < 0 || index < 0 || index >= groupCollection.Count || previousIndex >= groupCollection.Count)
+            if (!smoothSlide || previousIndex < 0 || index < 0 || index >= groupCollection.Count || previousIndex >= groupCollection.Count)
             {
                 ClearCachedImages(true, false);
                 return;
@@ -91,7 +91,7 @@ namespace GallaVio.Windows.Controls
                             else if (grp.backColor != Color.Empty && grp.backColor != Color.Transparent)
                                 GraphicsHelper.FillGradient(bg, new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height), grp.backFillStyle, grp.backColor, grp.backColorTo);
                             else
-                                GraphicsHelper.FillGradient(bg, new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height), backFillStyle, defaultBackColor, backColorTo);
+                                GraphicsHelper.FillGradient(bg, new Rectangle(areaBounds.X, groupBounds.Height, areaBounds.Width, itemsBounds.Height), backFillStyle, backColor, backColorTo);
                             // Draw the background fill brush.
                             if (fillBrush != null)
                             {
@@ -192,7 +192,7 @@ namespace GallaVio.Windows.Controls
                             else if (grp.backColor != Color.Empty && grp.backColor != Color.Transparent)
                                 GraphicsHelper.FillGradient(item, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), grp.backFillStyle, grp.backColor, grp.backColorTo);
                             else
-                                GraphicsHelper.FillGradient(item, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), backFillStyle, defaultBackColor, backColorTo);
+                                GraphicsHelper.FillGradient(item, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), backFillStyle, backColor, backColorTo);
 
                             if (fillBrush != null)
                             {
@@ -302,7 +302,7 @@ namespace GallaVio.Windows.Controls
             Graphics g = Graphics.FromHwnd(this.Handle);
             // The scroll position is now updated..
             // now we should repaint the entire thing manually.
-            if(showCaptions)
+            if(smoothSlide)
             {         
 
                 Brush fillBrush = null;
@@ -323,7 +323,7 @@ namespace GallaVio.Windows.Controls
                 else
                 {
                     fillStyle = backFillStyle;
-                    fillColor1 = defaultBackColor;
+                    fillColor1 = backColor;
                     fillColor2 = backColorTo;
                 }  
 
@@ -352,7 +352,7 @@ namespace GallaVio.Windows.Controls
 
                 // A group with a non solid background needs its items image rebuilt.
                 if(grp.BackgroundImage != null || (grp.backColor != grp.backColorTo && grp.backFillStyle != FillStyle.Solid)
-                    || (grp.Parent.defaultBackColor != grp.Parent.BackColorTo && grp.Parent.backFillStyle != FillStyle.Solid))
+                    || (grp.Parent.backColor != grp.Parent.BackColorTo && grp.Parent.backFillStyle != FillStyle.Solid))
                 {
                     // The old image is disposed before being dropped, because it holds a GDI
                     // bitmap that would otherwise stay alive until finalization.
@@ -367,7 +367,7 @@ namespace GallaVio.Windows.Controls
             else
                 if(grp.BackgroundImage != null
                     || (grp.backColor != grp.backColorTo && grp.backFillStyle != FillStyle.Solid)
-                    || (grp.Parent.defaultBackColor != grp.Parent.BackColorTo && grp.Parent.backFillStyle != FillStyle.Solid))
+                    || (grp.Parent.backColor != grp.Parent.BackColorTo && grp.Parent.backFillStyle != FillStyle.Solid))
                 {
                     if(grp.groupImage != null)
                         grp.groupImage.Dispose();
@@ -511,9 +511,9 @@ namespace GallaVio.Windows.Controls
             {
                 // Get the number of text lines.
                 if (group.View == ButtonBarView.LargeIcons)
-                    itemsHeight = imageTextGap;
+                    itemsHeight = largeItemMaxLines;
                 else
-                    itemsHeight = captionLines;
+                    itemsHeight = smallItemMaxLines;
 
                 // A value of -1 is treated as four text lines.
                 if (itemsHeight == -1)
@@ -557,7 +557,7 @@ namespace GallaVio.Windows.Controls
         {
             // The theme is only used when the scroll buttons are shown as well. Otherwise the
             // custom colours apply even with an active theme.
-            return (this.showScrollButtons && 
+            return (this.useThemes && 
                 ThemeRenderer.IsThemeActive());
         }
 
@@ -654,7 +654,7 @@ namespace GallaVio.Windows.Controls
                     graphicsObject, 
                     new Rectangle(0, 0, Width, Height), 
                     backFillStyle, 
-                    defaultBackColor, 
+                    backColor, 
                     backColorTo);
 
                 return;
@@ -704,7 +704,7 @@ namespace GallaVio.Windows.Controls
 
             // The background need to be cleared.
             if(forceUpdate)
-                using (SolidBrush backBrush = new SolidBrush(this.defaultBackColor)) g.FillRectangle(backBrush, 0, 0, backBuffer.Width, backBuffer.Height);
+                using (SolidBrush backBrush = new SolidBrush(this.backColor)) g.FillRectangle(backBrush, 0, 0, backBuffer.Width, backBuffer.Height);
 
             // A background image of the group is used first, then a custom
             // group color, otherwise the control's own background.
@@ -717,7 +717,7 @@ namespace GallaVio.Windows.Controls
             else if (grp.backColor != Color.Empty && grp.backColor != Color.Transparent)
                 GraphicsHelper.FillGradient(g, rect, grp.backFillStyle, grp.backColor, grp.backColorTo);
             else
-                GraphicsHelper.FillGradient(g, rect, backFillStyle, defaultBackColor, backColorTo);
+                GraphicsHelper.FillGradient(g, rect, backFillStyle, backColor, backColorTo);
 
             /*
              * Draw the groups before the selected one
@@ -871,7 +871,7 @@ namespace GallaVio.Windows.Controls
             StringFormat strAlign = new StringFormat(StringFormatFlags.NoWrap);
 
             Color borderColorTop = highlightColor;
-            Color borderColorBottom = itemSelectedForeColor;
+            Color borderColorBottom = shadowColor;
             Color innerBorderColorTop = Color.Empty;
             Color innerBorderColorBottom = Color.Empty;
             Color fillColor1 = Color.Empty;
@@ -906,7 +906,7 @@ namespace GallaVio.Windows.Controls
                         break;
                     case ItemState.Pressed:
                         mode = ThemeRenderer.ButtonPart.Pressed;
-                        fillColor1 = defaultGroupDownBackColorTo;
+                        fillColor1 = groupDownBackColor;
                         fillColor2 = groupDownBackColorTo;
                         fillStyle = groupDownBackFillStyle;
                         textColorBrush = new SolidBrush(groupDownForeColor);
@@ -915,7 +915,7 @@ namespace GallaVio.Windows.Controls
                         fillColor1 = groupBackColor;
                         fillColor2 = groupBackColorTo;
                         fillStyle = groupBackFillStyle;
-                        textColorBrush = new SolidBrush(defaultGroupForeColor);
+                        textColorBrush = new SolidBrush(groupForeColor);
                         break;
                 }
             }
@@ -957,7 +957,7 @@ namespace GallaVio.Windows.Controls
                 strAlign,
                 group.Enabled,
                 highlightColor,
-                itemSelectedForeColor,
+                shadowColor,
                 renderingHint);
             textColorBrush.Dispose();
             strAlign.Dispose();
@@ -1018,7 +1018,7 @@ namespace GallaVio.Windows.Controls
         {
             // The frame is drawn only when there is a border distance to hold it.
             if (defaults.PrimaryDrawingDistance > 0)
-                GraphicsHelper.DrawTwoToneBorder(g, new Rectangle(new Point(0, 0), backBuffer.Size), itemSelectedForeColor, highlightColor);
+                GraphicsHelper.DrawTwoToneBorder(g, new Rectangle(new Point(0, 0), backBuffer.Size), shadowColor, highlightColor);
         }
 
         /// ---------------------------------------------------------------
@@ -1144,7 +1144,7 @@ namespace GallaVio.Windows.Controls
             // The checked look appears only in the normal state and only while keepItemSelection
             // is on.
             bool checkedItem = renderStyle == ItemState.Normal && item.selected && keepItemSelection;
-            bool hoverImage = renderStyle == ItemState.Hot && isItemHovered;
+            bool hoverImage = renderStyle == ItemState.Hot && itemsRaiseWithHover;
             Point location = defaults.GetItemCheckedOffset();
             bool actualTransparency = false;
             bool xpEnabled = IsVisualStyleActive();
@@ -1157,44 +1157,44 @@ namespace GallaVio.Windows.Controls
             {
                 case ItemState.Hot:
                     mode = ThemeRenderer.ToolBarPart.Hot;
-                    borderColorTop = captionSelectedBackColorTo;
-                    borderColorBottom = captionSelectedForeColor;
-                    fillColor1 = captionBackColorTo;
-                    fillColor2 = captionForeColor;
-                    fillStyle = captionFillStyle;
+                    borderColorTop = itemHighlightColor;
+                    borderColorBottom = itemShadowColor;
+                    fillColor1 = itemHoverBackColor;
+                    fillColor2 = itemHoverBackColorTo;
+                    fillStyle = itemHoverBackFillStyle;
 
-                    if(captionSelectedBackColor == disabledBackColor)
+                    if(itemHoverForeColor == itemForeColor)
                         textColor = item.ForeColor;
                     else
-                        textColor = captionSelectedBackColor;
+                        textColor = itemHoverForeColor;
                     break;
                 case ItemState.Pressed:
                     mode = ThemeRenderer.ToolBarPart.Pressed;
-                    borderColorTop = captionSelectedForeColor;
-                    borderColorBottom = captionSelectedBackColorTo;
-                    fillColor1 = disabledBackColorTo;
-                    fillColor2 = disabledForeColor;
-                    fillStyle = disabledFillStyle;
+                    borderColorTop = itemShadowColor;
+                    borderColorBottom = itemHighlightColor;
+                    fillColor1 = itemDownBackColor;
+                    fillColor2 = itemDownBackColorTo;
+                    fillStyle = itemDownBackFillStyle;
 
-                    if(captionBackColor == disabledBackColor)
+                    if(itemDownForeColor == itemForeColor)
                         textColor = item.ForeColor;
                     else
-                        textColor = captionBackColor;
+                        textColor = itemDownForeColor;
                     break;
                 default:
                     if(checkedItem)
                     {
                         mode = ThemeRenderer.ToolBarPart.Checked;
-                        fillColor1 = disabledBackColorTo;
-                        fillColor2 = disabledForeColor;
-                        fillStyle = disabledFillStyle;
-                        borderColorTop = captionSelectedForeColor;
-                        borderColorBottom = captionSelectedBackColorTo;
+                        fillColor1 = itemDownBackColor;
+                        fillColor2 = itemDownBackColorTo;
+                        fillStyle = itemDownBackFillStyle;
+                        borderColorTop = itemShadowColor;
+                        borderColorBottom = itemHighlightColor;
 
-                        if(captionBackColor == disabledBackColor)
+                        if(itemDownForeColor == itemForeColor)
                             textColor = item.ForeColor;
                         else
-                            textColor = captionBackColor;
+                            textColor = itemDownForeColor;
                     }
                     else
                     {
@@ -1269,7 +1269,7 @@ namespace GallaVio.Windows.Controls
             }
 
             // move the image (and maybe the text) of a checked or pressed item.
-            if(checkedItem || (keepItemSelection && item.selected && (renderStyle == ItemState.Hot || renderStyle == ItemState.Pressed)) || (isDragging && renderStyle == ItemState.Pressed))
+            if(checkedItem || (keepItemSelection && item.selected && (renderStyle == ItemState.Hot || renderStyle == ItemState.Pressed)) || (itemsMoveWithClick && renderStyle == ItemState.Pressed))
             {
                 // Checked items, checked items being hovered or pressed, and pressed items during
                 // dragging have their image shifted by the checked offset. Their text is shifted
@@ -1337,7 +1337,7 @@ namespace GallaVio.Windows.Controls
                     strAlign, 
                     item.Enabled,
                     highlightColor,
-                    itemSelectedForeColor,
+                    shadowColor,
                     renderingHint);
             item2.Dispose();
 

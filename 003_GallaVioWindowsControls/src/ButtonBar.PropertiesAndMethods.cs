@@ -26,8 +26,8 @@ namespace GallaVio.Windows.Controls
 		[EditorAttribute(typeof(FillStyleEditor), typeof(UITypeEditor)), RefreshProperties(RefreshProperties.All)]
 		public FillStyle ScrollBackFillStyle
 		{
-			get{return borderFillStyle;}
-			set{if (borderFillStyle != value) {borderFillStyle = value; ClearCachedImages(true, false);}}
+			get{return scrollBackFillStyle;}
+			set{if (scrollBackFillStyle != value) {scrollBackFillStyle = value; ClearCachedImages(true, false);}}
 		}
 
 		/// <summary>
@@ -37,8 +37,8 @@ namespace GallaVio.Windows.Controls
 		[RefreshProperties(RefreshProperties.All)]
 		public Color ScrollForeColor
 		{
-			get{return captionBorderColor;}
-			set{ if (captionBorderColor != value) {captionBorderColor = value; ClearCachedImages(true, false);}}
+			get{return scrollForeColor;}
+			set{ if (scrollForeColor != value) {scrollForeColor = value; ClearCachedImages(true, false);}}
 		}
 
 		/// <summary>
@@ -47,7 +47,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetScrollForeColor()
 		{
-			captionBorderColor = defaultGroupForeColor;
+			scrollForeColor = groupForeColor;
 		}
 
 		/// <summary>
@@ -56,7 +56,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeScrollForeColor()
 		{
-			return (captionBorderColor != defaultGroupForeColor);
+			return (scrollForeColor != groupForeColor);
 		}
 
 		/// <summary>
@@ -65,8 +65,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance"), DescriptionAttribute("Gets or sets the color of shadow lines.")]
 		public Color ShadowColor
 		{
-			get{return itemSelectedForeColor;}
-			set{if (itemSelectedForeColor != value) {itemSelectedForeColor = value; ClearCachedImages(true, true);}}
+			get{return shadowColor;}
+			set{if (shadowColor != value) {shadowColor = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>
@@ -84,7 +84,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeShadowColor()
 		{
-			return (itemSelectedForeColor != defaults.ShadowColor);
+			return (shadowColor != defaults.ShadowColor);
 		}
 
 		/// <summary>
@@ -313,10 +313,10 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Groups"), DescriptionAttribute("Gets or sets the cursor that is displayed when the mouse pointer is over a group.")]
 		public Cursor GroupCursor
 		{
-			get{return hoverCursor;}
+			get{return groupCursor;}
 			// If the mouse is already over a group, the new cursor is applied at once instead of
 			// waiting for the next mouse move.
-			set{hoverCursor = value; if (hoverGroupIndex > -1) this.Cursor = hoverCursor;}
+			set{groupCursor = value; if (hoverGroupIndex > -1) this.Cursor = groupCursor;}
 		}
 
 		/// <summary>
@@ -325,7 +325,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetGroupCursor()
 		{
-			hoverCursor = defaults.GroupCursor;
+			groupCursor = defaults.GroupCursor;
 		}
 
 		/// <summary>
@@ -334,7 +334,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeGroupCursor()
 		{
-			return (hoverCursor != defaults.GroupCursor);
+			return (groupCursor != defaults.GroupCursor);
 		}
 
 		/// <summary>
@@ -441,8 +441,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Behavior"), DescriptionAttribute("Gets or sets a value indicating whether holding the mouse down on items forces them to move diagonally down and to the right as a button would.")]
 		public bool ItemsMoveWithClick
 		{
-			get{return isDragging;}
-			set{isDragging = value;}
+			get{return itemsMoveWithClick;}
+			set{itemsMoveWithClick = value;}
 		}
 
 		/// <summary>
@@ -451,7 +451,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetItemsMoveWithClick()
 		{
-			isDragging = defaults.ItemsMoveWithClick;
+			itemsMoveWithClick = defaults.ItemsMoveWithClick;
 		}
 
 		/// <summary>
@@ -460,7 +460,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemsMoveWithClick()
 		{
-			return (isDragging != defaults.ItemsMoveWithClick);
+			return (itemsMoveWithClick != defaults.ItemsMoveWithClick);
 		}
 
 		/// <summary>
@@ -469,8 +469,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Behavior"), DescriptionAttribute("Gets or sets a value indicating whether item images raise when the mouse hovers over.")]
 		public bool ItemsRaiseWithHover
 		{
-			get{return isItemHovered;}
-			set{if (isItemHovered != value) {isItemHovered = value; ClearCachedImages(true, true);}}
+			get{return itemsRaiseWithHover;}
+			set{if (itemsRaiseWithHover != value) {itemsRaiseWithHover = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>
@@ -479,7 +479,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetItemsRaiseWithHover()
 		{
-			isItemHovered = defaults.ItemsRaiseWithHover;
+			itemsRaiseWithHover = defaults.ItemsRaiseWithHover;
 		}
 
 		/// <summary>
@@ -488,7 +488,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeItemsRaiseWithHover()
 		{
-			return (isItemHovered != defaults.ItemsRaiseWithHover);
+			return (itemsRaiseWithHover != defaults.ItemsRaiseWithHover);
 		}
 
 		/// <summary>
@@ -525,8 +525,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Items"), DescriptionAttribute("Gets or sets the horizontal alignment of text for Items in Large Icons view.")]
 		public StringAlignment LargeItemAlignment
 		{
-			get{return itemAlignment;}
-			set{if (itemAlignment != value) {itemAlignment = value; ClearCachedImages(true, true);}}
+			get{return largeItemAlignment;}
+			set{if (largeItemAlignment != value) {largeItemAlignment = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>
@@ -544,7 +544,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeLargeItemAlignment()
 		{
-			return (itemAlignment != defaults.LargeItemTextAlignment);
+			return (largeItemAlignment != defaults.LargeItemTextAlignment);
 		}
 
 		/// <summary>
@@ -553,8 +553,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Items"), DescriptionAttribute("Gets or sets the horizontal alignment of images for Items in Large Icons view.")]
 		public HorizontalAlignment LargeItemImageAlignment
 		{
-			get{return itemHorizontalAlignment;}
-			set{if (itemHorizontalAlignment != value) {itemHorizontalAlignment = value; ClearCachedImages(true, true);}}
+			get{return largeItemImageAlignment;}
+			set{if (largeItemImageAlignment != value) {largeItemImageAlignment = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>
@@ -572,7 +572,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeLargeItemImageAlignment()
 		{
-			return (itemHorizontalAlignment != defaults.LargeItemImageAlignment);
+			return (largeItemImageAlignment != defaults.LargeItemImageAlignment);
 		}
 
 		/// <summary>
@@ -581,8 +581,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Items"), DescriptionAttribute("Gets or sets the horizontal trimming of text for Items in Large Icons view.")]
 		public StringTrimming LargeItemTrimming
 		{
-			get{return itemTrimming;}
-			set{if (itemTrimming != value) {itemTrimming = value; ClearCachedImages(true, true);}}
+			get{return largeItemTrimming;}
+			set{if (largeItemTrimming != value) {largeItemTrimming = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>
@@ -600,7 +600,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeLargeItemTrimming()
 		{
-			return (itemTrimming != defaults.LargeItemTextTrimming);
+			return (largeItemTrimming != defaults.LargeItemTextTrimming);
 		}
 
 		/// <summary>
@@ -609,10 +609,10 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Items"), DescriptionAttribute("Gets or sets the maximum number of horizontal lines of text in Large Icons view. Setting to 0 means no text, -1 means no limit on lines.")]
 		public int LargeItemMaxLines
 		{
-			get{return imageTextGap;}
+			get{return largeItemMaxLines;}
 			set 
 			{
-				if (imageTextGap != value)
+				if (largeItemMaxLines != value)
 				{
 					// -1 means no limit and 0 means no text, so anything below -1 is rejected. The
 					// check runs only when the value changes.
@@ -620,7 +620,7 @@ namespace GallaVio.Windows.Controls
 					{
 						throw new ArgumentOutOfRangeException("value", value, "LargeItemMaxLines must be at least -1");
 					}
-					imageTextGap = value; 
+					largeItemMaxLines = value; 
 					ClearCachedImages(true, true);
 				}
 			}
@@ -641,7 +641,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeLargeItemMaxLines()
 		{
-			return (imageTextGap != defaults.LargeItemTextMaxLines);
+			return (largeItemMaxLines != defaults.LargeItemTextMaxLines);
 		}
 
 		/// <summary>
@@ -650,8 +650,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Items"), DescriptionAttribute("Gets or sets the horizontal alignment of text for Items in Small Icons view.")]
 		public StringAlignment SmallItemAlignment
 		{
-			get{return captionAlignment;}
-			set{if (captionAlignment != value) {captionAlignment = value; ClearCachedImages(true, true);}}
+			get{return smallItemAlignment;}
+			set{if (smallItemAlignment != value) {smallItemAlignment = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>
@@ -669,7 +669,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeSmallItemAlignment()
 		{
-			return (captionAlignment != defaults.SmallItemTextAlignment);
+			return (smallItemAlignment != defaults.SmallItemTextAlignment);
 		}
 
 		/// <summary>
@@ -678,8 +678,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Items"), DescriptionAttribute("Gets or sets the horizontal alignment of images for Items in Small Icons view.")]
 		public HorizontalAlignment SmallItemImageAlignment
 		{
-			get{return captionHorizontalAlignment;}
-			set{if (captionHorizontalAlignment != value) {captionHorizontalAlignment = value; ClearCachedImages(true, true);}}
+			get{return smallItemImageAlignment;}
+			set{if (smallItemImageAlignment != value) {smallItemImageAlignment = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>
@@ -697,7 +697,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeSmallItemImageAlignment()
 		{
-			return (captionHorizontalAlignment != defaults.SmallItemImageAlignment);
+			return (smallItemImageAlignment != defaults.SmallItemImageAlignment);
 		}
 
 		/// <summary>
@@ -706,8 +706,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Items"), DescriptionAttribute("Gets or sets the horizontal trimming of text for Items in Small Icons view.")]
 		public StringTrimming SmallItemTrimming
 		{
-			get{return captionTrimming;}
-			set{if (captionTrimming != value) {captionTrimming = value; ClearCachedImages(true, true);}}
+			get{return smallItemTrimming;}
+			set{if (smallItemTrimming != value) {smallItemTrimming = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>
@@ -725,7 +725,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeSmallItemTrimming()
 		{
-			return (captionTrimming != defaults.SmallItemTextTrimming);
+			return (smallItemTrimming != defaults.SmallItemTextTrimming);
 		}
 
 		/// <summary>
@@ -734,10 +734,10 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance - Items"), DescriptionAttribute("Gets or sets the maximum number of horizontal lines of text in Small Icons view. Setting to 0 means no text, -1 means no limit on lines.")]
 		public int SmallItemMaxLines
 		{
-			get{return captionLines;}
+			get{return smallItemMaxLines;}
 			set
 			{
-				if (captionLines != value)
+				if (smallItemMaxLines != value)
 				{
 					// The same rule applies as for large icons: -1 means no limit, 0 means no
 					// text, and anything below -1 throws.
@@ -745,7 +745,7 @@ namespace GallaVio.Windows.Controls
 					{
 						throw new ArgumentOutOfRangeException("value", value, "SmallItemMaxLines must be at least -1");
 					}
-					captionLines = value; 
+					smallItemMaxLines = value; 
 					ClearCachedImages(true, true);
 				}
 			}
@@ -766,7 +766,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeSmallItemMaxLines()
 		{
-			return (captionLines != defaults.SmallItemTextMaxLines);
+			return (smallItemMaxLines != defaults.SmallItemTextMaxLines);
 		}
 
 		/// <summary>
@@ -805,8 +805,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Behavior"), DefaultValue(true), DescriptionAttribute("Gets or sets a value indicating whether groups and items slide smoothly when the selection changes.")]
 		public bool SmoothSlide
 		{
-			get{return showCaptions;}
-			set{showCaptions = value;}
+			get{return smoothSlide;}
+			set{smoothSlide = value;}
 		}
 
 		/// <summary>
@@ -859,8 +859,8 @@ namespace GallaVio.Windows.Controls
 		[Category("Appearance"), DefaultValue(false), DescriptionAttribute("Gets or sets a value indicating whether groups and items are drawn using the current Windows XP theme (if available).")]
 		public bool UseThemes
 		{
-			get{return showScrollButtons;}
-			set{if (showScrollButtons != value) {showScrollButtons = value; ClearCachedImages(true, true);}}
+			get{return useThemes;}
+			set{if (useThemes != value) {useThemes = value; ClearCachedImages(true, true);}}
 		}
 
 		/// <summary>

@@ -55,7 +55,7 @@ namespace GallaVio.Windows.Controls
                 }
                 else
                 {
-                    GraphicsHelper.FillGradient(g, rect, this.backFillStyle, this.defaultBackColor, this.backColorTo);
+                    GraphicsHelper.FillGradient(g, rect, this.backFillStyle, this.backColor, this.backColorTo);
                 }
             }
 			g.Dispose();
@@ -112,7 +112,7 @@ namespace GallaVio.Windows.Controls
                 }
                 else
                 {
-                    GraphicsHelper.FillGradient(g, groupHeaderRect, this.backFillStyle, this.defaultBackColor, this.backColorTo);
+                    GraphicsHelper.FillGradient(g, groupHeaderRect, this.backFillStyle, this.backColor, this.backColorTo);
                 }
             }
 
@@ -404,13 +404,13 @@ namespace GallaVio.Windows.Controls
 
 					if (item.Parent.View == ButtonBarView.LargeIcons)
 					{
-						textAlignment = this.itemAlignment;
-						textLimit = this.imageTextGap;
+						textAlignment = this.largeItemAlignment;
+						textLimit = this.largeItemMaxLines;
 					}
 					else
 					{
-						textAlignment = this.captionAlignment;
-						textLimit = this.captionLines;
+						textAlignment = this.smallItemAlignment;
+						textLimit = this.smallItemMaxLines;
 					}
 					
 					editor.TextAlign = TextUtilities.ToHorizontalAlignment(textAlignment);
@@ -1220,11 +1220,11 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return this.defaultBackColor;
+				return this.backColor;
 			}
 			set
 			{
-				this.defaultBackColor = value;
+				this.backColor = value;
 				base.BackColor = value;
 				this.ClearCachedImages(true,true);
 			}
@@ -1243,7 +1243,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeBackColor()
 		{
-			return (this.defaultBackColor != this.defaults.BackColor);
+			return (this.backColor != this.defaults.BackColor);
 		}
 		#endregion
 
@@ -1383,11 +1383,11 @@ namespace GallaVio.Windows.Controls
 					// is set through its property so its own dependents follow too.
 					if (this.groupBackColorTo == this.groupBackColor) this.GroupBackColorTo = value;
 					
-					if (this.defaultGroupDownBackColorTo == this.groupBackColor) this.defaultGroupDownBackColorTo = value;
+					if (this.groupDownBackColor == this.groupBackColor) this.groupDownBackColor = value;
 					if (this.groupHoverBackColor == this.groupBackColor) this.groupHoverBackColor = value;
 					if (this.groupFlashBackColor == this.groupBackColor) this.groupFlashBackColor = value;
-					if (this.captionSelectedBorderColor == this.groupBackColor) this.captionSelectedBorderColor = value;
-					if (this.captionHoverBorderColor == this.groupBackColor) this.captionHoverBorderColor = value;
+					if (this.scrollBackColor == this.groupBackColor) this.scrollBackColor = value;
+					if (this.scrollBackColorTo == this.groupBackColor) this.scrollBackColorTo = value;
 					this.groupBackColor = value;
 					this.ClearCachedImages(true,false);
 				}
@@ -1498,17 +1498,17 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				return this.defaultGroupForeColor;
+				return this.groupForeColor;
 			}
 			set
 			{
-				if (this.defaultGroupForeColor != value)
+				if (this.groupForeColor != value)
 				{
-					if (this.groupDownForeColor == this.defaultGroupForeColor) this.groupDownForeColor = value;
-					if (this.groupHoverForeColor == this.defaultGroupForeColor) this.groupHoverForeColor = value;
-					if (this.groupFlashForeColor == this.defaultGroupForeColor) this.groupFlashForeColor = value;
-					if (this.captionBorderColor == this.defaultGroupForeColor) this.captionBorderColor = value;
-					this.defaultGroupForeColor = value;
+					if (this.groupDownForeColor == this.groupForeColor) this.groupDownForeColor = value;
+					if (this.groupHoverForeColor == this.groupForeColor) this.groupHoverForeColor = value;
+					if (this.groupFlashForeColor == this.groupForeColor) this.groupFlashForeColor = value;
+					if (this.scrollForeColor == this.groupForeColor) this.scrollForeColor = value;
+					this.groupForeColor = value;
 					this.ClearCachedImages(true,false);
 				}
 			}
@@ -1525,7 +1525,7 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeGroupForeColor()
 		{
-			return (this.defaultGroupForeColor != this.defaults.GroupForeColor);
+			return (this.groupForeColor != this.defaults.GroupForeColor);
 		}
 		#endregion
 
@@ -1538,15 +1538,15 @@ namespace GallaVio.Windows.Controls
 		{
 			get
 			{
-				// Reads and writes defaultGroupDownBackColorTo, and defaults to the group
+				// Reads and writes groupDownBackColor, and defaults to the group
 				// background color.
-				return this.defaultGroupDownBackColorTo;
+				return this.groupDownBackColor;
 			}
 			set
 			{
-				if (this.defaultGroupDownBackColorTo != value)
+				if (this.groupDownBackColor != value)
 				{
-					this.defaultGroupDownBackColorTo = value;
+					this.groupDownBackColor = value;
 					this.ClearCachedImages(true,false);
 				}
 			}

@@ -875,7 +875,7 @@ namespace GallaVio.Windows.Controls
 
 				// The Color.Empty test also catches values that were never assigned, so a fresh
 				// bar picks up every default on its first style application.
-				if (b.defaultBackColor == style1.BackColor || b.defaultBackColor == System.Drawing.Color.Empty)
+				if (b.backColor == style1.BackColor || b.backColor == System.Drawing.Color.Empty)
 					b.BackColor = this.BackColor;
 				
 				if (b.darkShadowColor == style1.DarkShadowColor || b.darkShadowColor == System.Drawing.Color.Empty)
@@ -884,13 +884,13 @@ namespace GallaVio.Windows.Controls
 				if (b.highlightColor == style1.HighlightColor || b.highlightColor == System.Drawing.Color.Empty)
 					b.HighlightColor = this.HighlightColor;
 
-				if (b.itemSelectedForeColor == style1.ShadowColor || b.itemSelectedForeColor == System.Drawing.Color.Empty)
+				if (b.shadowColor == style1.ShadowColor || b.shadowColor == System.Drawing.Color.Empty)
 					b.ShadowColor = this.ShadowColor;
 
-				if (b.defaultGroupForeColor == style1.GroupForeColor || b.defaultGroupForeColor == System.Drawing.Color.Empty)
+				if (b.groupForeColor == style1.GroupForeColor || b.groupForeColor == System.Drawing.Color.Empty)
 					b.GroupForeColor = this.GroupForeColor;
 
-				if (b.defaultGroupDownBackColorTo == style1.GroupBackColor || b.defaultGroupDownBackColorTo == System.Drawing.Color.Empty)
+				if (b.groupDownBackColor == style1.GroupBackColor || b.groupDownBackColor == System.Drawing.Color.Empty)
 					b.GroupDownBackColor = this.GroupBackColor;
 
 				if (b.groupDownBackColorTo == style1.GroupBackColor || b.groupDownBackColorTo == System.Drawing.Color.Empty)
@@ -917,31 +917,31 @@ namespace GallaVio.Windows.Controls
 				if (b.itemBackColor == style1.ItemBackColor || b.itemBackColor == System.Drawing.Color.Empty)
 					b.ItemBackColor = this.ItemBackColor;
 
-				if (b.disabledBackColor == style1.ItemForeColor || b.disabledBackColor == System.Drawing.Color.Empty)
+				if (b.itemForeColor == style1.ItemForeColor || b.itemForeColor == System.Drawing.Color.Empty)
 					b.ItemForeColor = this.ItemForeColor;
 
-				if (b.disabledBackColorTo == style1.ItemDownBackColor || b.disabledBackColorTo == System.Drawing.Color.Empty)
+				if (b.itemDownBackColor == style1.ItemDownBackColor || b.itemDownBackColor == System.Drawing.Color.Empty)
 					b.ItemDownBackColor = this.ItemDownBackColor;
 
-				if (b.captionBackColor == style1.ItemDownForeColor || b.captionBackColor == System.Drawing.Color.Empty)
+				if (b.itemDownForeColor == style1.ItemDownForeColor || b.itemDownForeColor == System.Drawing.Color.Empty)
 					b.ItemDownForeColor = this.ItemDownForeColor;
 
-				if (b.captionBackColorTo == style1.ItemHoverBackColor || b.captionBackColorTo == System.Drawing.Color.Empty)
+				if (b.itemHoverBackColor == style1.ItemHoverBackColor || b.itemHoverBackColor == System.Drawing.Color.Empty)
 					b.ItemHoverBackColor = this.ItemHoverBackColor;
 
-				if (b.captionSelectedBackColor == style1.ItemHoverForeColor || b.captionSelectedBackColor == System.Drawing.Color.Empty)
+				if (b.itemHoverForeColor == style1.ItemHoverForeColor || b.itemHoverForeColor == System.Drawing.Color.Empty)
 					b.ItemHoverForeColor = this.ItemHoverForeColor;
 
-				if (b.captionSelectedBackColorTo == style1.ItemHighlightColor || b.captionSelectedBackColorTo == System.Drawing.Color.Empty)
+				if (b.itemHighlightColor == style1.ItemHighlightColor || b.itemHighlightColor == System.Drawing.Color.Empty)
 					b.ItemHighlightColor = this.ItemHighlightColor;
 
-				if (b.captionSelectedForeColor == style1.ItemShadowColor || b.captionSelectedForeColor == System.Drawing.Color.Empty)
+				if (b.itemShadowColor == style1.ItemShadowColor || b.itemShadowColor == System.Drawing.Color.Empty)
 					b.ItemShadowColor = this.ItemShadowColor;
 
 				// Cursors, enums, alignments, booleans and integers have no "unset" value, so they
 				// are replaced only when they equal the old style's default.
-				if (b.hoverCursor == style1.GroupCursor)
-					b.hoverCursor = this.GroupCursor;
+				if (b.groupCursor == style1.GroupCursor)
+					b.groupCursor = this.GroupCursor;
 
 				if (b.itemCursor == style1.ItemCursor)
 					b.itemCursor = this.ItemCursor;
@@ -952,11 +952,11 @@ namespace GallaVio.Windows.Controls
 				// Equality with a boolean default means an explicitly set value that happens to
 				// match the old default is indistinguishable from an untouched one and is
 				// overwritten too.
-				if (b.isDragging == style1.ItemsMoveWithClick)
-					b.isDragging = this.ItemsMoveWithClick;
+				if (b.itemsMoveWithClick == style1.ItemsMoveWithClick)
+					b.itemsMoveWithClick = this.ItemsMoveWithClick;
 
-				if (b.isItemHovered == style1.ItemsRaiseWithHover)
-					b.isItemHovered = this.ItemsRaiseWithHover;
+				if (b.itemsRaiseWithHover == style1.ItemsRaiseWithHover)
+					b.itemsRaiseWithHover = this.ItemsRaiseWithHover;
 
 				if (b.keepItemSelection == style1.ItemsStayDownWithClick)
 					b.keepItemSelection = this.ItemsStayDownWithClick;
@@ -964,29 +964,29 @@ namespace GallaVio.Windows.Controls
 				if (b.groupAlignment == style1.DrawingAlignment)
 					b.groupAlignment = this.DrawingAlignment;
 
-				if (b.itemAlignment == style1.LargeItemTextAlignment)
-					b.itemAlignment = this.LargeItemTextAlignment;
+				if (b.largeItemAlignment == style1.LargeItemTextAlignment)
+					b.largeItemAlignment = this.LargeItemTextAlignment;
 
-				if (b.itemHorizontalAlignment == style1.LargeItemImageAlignment)
-					b.itemHorizontalAlignment = this.LargeItemImageAlignment;
+				if (b.largeItemImageAlignment == style1.LargeItemImageAlignment)
+					b.largeItemImageAlignment = this.LargeItemImageAlignment;
 
-				if (b.itemTrimming == style1.LargeItemTextTrimming)
-					b.itemTrimming = this.LargeItemTextTrimming;
+				if (b.largeItemTrimming == style1.LargeItemTextTrimming)
+					b.largeItemTrimming = this.LargeItemTextTrimming;
 
-				if (b.imageTextGap == style1.LargeItemTextMaxLines)
-					b.imageTextGap = this.LargeItemTextMaxLines;
+				if (b.largeItemMaxLines == style1.LargeItemTextMaxLines)
+					b.largeItemMaxLines = this.LargeItemTextMaxLines;
 
-				if (b.captionAlignment == style1.SmallItemTextAlignment)
-					b.captionAlignment = this.SmallItemTextAlignment;
+				if (b.smallItemAlignment == style1.SmallItemTextAlignment)
+					b.smallItemAlignment = this.SmallItemTextAlignment;
 
-				if (b.captionHorizontalAlignment == style1.SmallItemImageAlignment)
-					b.captionHorizontalAlignment = this.SmallItemImageAlignment;
+				if (b.smallItemImageAlignment == style1.SmallItemImageAlignment)
+					b.smallItemImageAlignment = this.SmallItemImageAlignment;
 
-				if (b.captionTrimming == style1.SmallItemTextTrimming)
-					b.captionTrimming = this.SmallItemTextTrimming;
+				if (b.smallItemTrimming == style1.SmallItemTextTrimming)
+					b.smallItemTrimming = this.SmallItemTextTrimming;
 
-				if (b.captionLines == style1.SmallItemTextMaxLines)
-					b.captionLines = this.SmallItemTextMaxLines;
+				if (b.smallItemMaxLines == style1.SmallItemTextMaxLines)
+					b.smallItemMaxLines = this.SmallItemTextMaxLines;
 
 				if (b.showSingleGroupHeader == style1.ShowSingleGroup)
 					b.showSingleGroupHeader = this.ShowSingleGroup;

@@ -154,7 +154,7 @@ namespace GallaVio.Windows.Controls
 				{
 					if (group == null)
 					{
-						back1 = buttonBar.defaultBackColor;
+						back1 = buttonBar.backColor;
 						back2 = buttonBar.backColorTo;
 					}
 					else
@@ -170,12 +170,12 @@ namespace GallaVio.Windows.Controls
 				{
 					back1 = buttonBar.groupBackColor;
 					back2 = buttonBar.groupBackColorTo;
-					fore = buttonBar.defaultGroupForeColor;
+					fore = buttonBar.groupForeColor;
 				}
 
 				if (pd.DisplayName.StartsWith("GroupDownBack"))
 				{
-					back1 = buttonBar.defaultGroupDownBackColorTo;
+					back1 = buttonBar.groupDownBackColor;
 					back2 = buttonBar.groupDownBackColorTo;
 					fore = buttonBar.groupDownForeColor;
 				}
@@ -198,28 +198,28 @@ namespace GallaVio.Windows.Controls
 				{
 					back1 = buttonBar.itemBackColor;
 					back2 = buttonBar.itemBackColorTo;
-					fore = buttonBar.disabledBackColor;
+					fore = buttonBar.itemForeColor;
 				}
 
 				if (pd.DisplayName.StartsWith("ItemDownBack"))
 				{
-					back1 = buttonBar.disabledBackColorTo;
-					back2 = buttonBar.disabledForeColor;
-					fore = buttonBar.captionBackColor;
+					back1 = buttonBar.itemDownBackColor;
+					back2 = buttonBar.itemDownBackColorTo;
+					fore = buttonBar.itemDownForeColor;
 				}
 
 				if (pd.DisplayName.StartsWith("ItemHoverBack"))
 				{
-					back1 = buttonBar.captionBackColorTo;
-					back2 = buttonBar.captionForeColor;
-					fore = buttonBar.captionSelectedBackColor;
+					back1 = buttonBar.itemHoverBackColor;
+					back2 = buttonBar.itemHoverBackColorTo;
+					fore = buttonBar.itemHoverForeColor;
 				}
 
 				if (pd.DisplayName.StartsWith("ScrollBack"))
 				{
-					back1 = buttonBar.captionSelectedBorderColor;
-					back2 = buttonBar.captionHoverBorderColor;
-					fore = buttonBar.captionBorderColor;
+					back1 = buttonBar.scrollBackColor;
+					back2 = buttonBar.scrollBackColorTo;
+					fore = buttonBar.scrollForeColor;
 				}
 
 				Brush brush = new SolidBrush(fore);

@@ -83,23 +83,23 @@ namespace GallaVio.Windows.Controls {
 		private ButtonBarDefaults defaults = null;
 		private object designTimeState = null;
 		private License license = null;
-		internal bool showScrollButtons = false;
+		internal bool useThemes = false;
 		internal int visibleItemCount = 2;
 		internal int gapSize = 3;
 		#region Background
-		private Color defaultBackColor = Color.Empty;
+		private Color backColor = Color.Empty;
 		private Color backColorTo = Color.Empty;
 		private FillStyle backFillStyle = FillStyle.Solid;
 		private Color darkShadowColor = Color.Empty;
 		private Color highlightColor = Color.Empty;
-		private Color itemSelectedForeColor = Color.Empty;
+		private Color shadowColor = Color.Empty;
 		#endregion
 		#region Group
 		private Color groupBackColor = Color.Empty;
 		private Color groupBackColorTo = Color.Empty;
 		private FillStyle groupBackFillStyle = FillStyle.Solid;
-		private Color defaultGroupForeColor = Color.Empty;
-		private Color defaultGroupDownBackColorTo = Color.Empty;
+		private Color groupForeColor = Color.Empty;
+		private Color groupDownBackColor = Color.Empty;
 		private Color groupDownBackColorTo = Color.Empty;
 		private FillStyle groupDownBackFillStyle = FillStyle.Solid;
 		private Color groupDownForeColor = Color.Empty;
@@ -117,24 +117,24 @@ namespace GallaVio.Windows.Controls {
 		private Color itemBackColorTo = Color.Empty;
 		private FillStyle itemBackFillStyle = FillStyle.Solid;
 		#endregion
-		#region Disabled
-		private Color disabledBackColor = Color.Empty;
-		private Color disabledBackColorTo = Color.Empty;
-		private Color disabledForeColor = Color.Empty;
-		private FillStyle disabledFillStyle = FillStyle.Solid;
+		#region Item Text and Down
+		private Color itemForeColor = Color.Empty;
+		private Color itemDownBackColor = Color.Empty;
+		private Color itemDownBackColorTo = Color.Empty;
+		private FillStyle itemDownBackFillStyle = FillStyle.Solid;
 		#endregion
-		#region Caption
-		private Color captionBackColor = Color.Empty;
-		private Color captionBackColorTo = Color.Empty;
-		private Color captionForeColor = Color.Empty;
-		private FillStyle captionFillStyle = FillStyle.Solid;
-		private Color captionSelectedBackColor = Color.Empty;
-		private Color captionSelectedBackColorTo = Color.Empty;
-		private Color captionSelectedForeColor = Color.Empty;
-		private Color captionSelectedBorderColor = Color.Empty;
-		private Color captionHoverBorderColor = Color.Empty;
-		private Color captionBorderColor = Color.Empty;
-		private FillStyle borderFillStyle = FillStyle.Solid;
+		#region Item Hover and Scroll
+		private Color itemDownForeColor = Color.Empty;
+		private Color itemHoverBackColor = Color.Empty;
+		private Color itemHoverBackColorTo = Color.Empty;
+		private FillStyle itemHoverBackFillStyle = FillStyle.Solid;
+		private Color itemHoverForeColor = Color.Empty;
+		private Color itemHighlightColor = Color.Empty;
+		private Color itemShadowColor = Color.Empty;
+		private Color scrollBackColor = Color.Empty;
+		private Color scrollBackColorTo = Color.Empty;
+		private Color scrollForeColor = Color.Empty;
+		private FillStyle scrollBackFillStyle = FillStyle.Solid;
 		#endregion
 		#region Sound
 		private bool playSounds = true;
@@ -143,7 +143,7 @@ namespace GallaVio.Windows.Controls {
 		#endregion
 		#region Group View
 		private ContextMenu	groupContextMenu = null;
-		private Cursor hoverCursor = Cursors.Hand;
+		private Cursor groupCursor = Cursors.Hand;
 		internal int groupFlashTime = 1000;
 		internal Font groupFont = null;
 		internal StringAlignment groupAlignment = StringAlignment.Center;
@@ -155,19 +155,19 @@ namespace GallaVio.Windows.Controls {
 		private ButtonBarItemBorder itemBorderStyle = ButtonBarItemBorder.Image;
 		private Cursor itemCursor = Cursors.Arrow;
 		internal Font itemFont = null;
-		private bool isDragging = false;
-		private bool isItemHovered = false;
+		private bool itemsMoveWithClick = false;
+		private bool itemsRaiseWithHover = false;
 		private bool keepItemSelection = false;
-		internal StringAlignment itemAlignment = StringAlignment.Center;
-		internal HorizontalAlignment itemHorizontalAlignment = HorizontalAlignment.Center;
-		internal StringTrimming itemTrimming = StringTrimming.EllipsisCharacter;
-		internal int imageTextGap = 2;
+		internal StringAlignment largeItemAlignment = StringAlignment.Center;
+		internal HorizontalAlignment largeItemImageAlignment = HorizontalAlignment.Center;
+		internal StringTrimming largeItemTrimming = StringTrimming.EllipsisCharacter;
+		internal int largeItemMaxLines = 2;
 		private bool showSingleGroupHeader = true;
-		internal StringAlignment captionAlignment = StringAlignment.Near;
-		internal HorizontalAlignment captionHorizontalAlignment = HorizontalAlignment.Left;
-		internal StringTrimming captionTrimming = StringTrimming.None;
-		internal int captionLines = 1;
-		private bool showCaptions = true;
+		internal StringAlignment smallItemAlignment = StringAlignment.Near;
+		internal HorizontalAlignment smallItemImageAlignment = HorizontalAlignment.Left;
+		internal StringTrimming smallItemTrimming = StringTrimming.None;
+		internal int smallItemMaxLines = 1;
+		private bool smoothSlide = true;
 		#endregion
 		#region Style
 		private ButtonBarStyle barStyle = ButtonBarStyle.OutlookXP;
@@ -615,7 +615,7 @@ namespace GallaVio.Windows.Controls {
 							if (backBuffer == _buffer)
 								PaintGroup(graphics, _hitGroup, _hitGroup.cachedBounds.Y, itemState, false);
 							_newHover = groupCollection.IndexOf(_hitGroup);
-							base.Cursor = hoverCursor;
+							base.Cursor = groupCursor;
 						}
 						if (_hitGroup != null) {
 							SetToolTipText(_hitGroup.toolTipText);

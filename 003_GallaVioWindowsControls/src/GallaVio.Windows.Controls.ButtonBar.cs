@@ -949,7 +949,7 @@ namespace GallaVio.Windows.Controls
 							// redraws only during a drag or when the control keeps item selection.
 							if(parent != null)
 							{
-								if(parent.isDragging || parent.keepItemSelection)
+								if(parent.itemsMoveWithClick || parent.keepItemSelection)
 								{
 									RefreshGroup(true);
 								}
@@ -1282,8 +1282,8 @@ namespace GallaVio.Windows.Controls
 							}
 
 							// The item colour is written only when it differs from the parent's
-							// disabledBackColor, which matches ShouldSerializeForeColor.
-							if(item.ForeColor != parent.disabledBackColor)
+							// itemForeColor, which matches ShouldSerializeForeColor.
+							if(item.ForeColor != parent.itemForeColor)
 							{
 								itemElement.SetAttribute("foreColor", item.ForeColor.ToArgb().ToString());
 							}
@@ -1922,9 +1922,9 @@ namespace GallaVio.Windows.Controls
 			{
 				if(parent != null && parent.Parent != null)
 				{
-					// Resetting sets the colour back to the control's disabledBackColor, which is
+					// Resetting sets the colour back to the control's itemForeColor, which is
 					// the same value ShouldSerializeForeColor compares against.
-					ForeColor = parent.Parent.disabledBackColor;
+					ForeColor = parent.Parent.itemForeColor;
 				}
 			}
 
@@ -1936,7 +1936,7 @@ namespace GallaVio.Windows.Controls
 			{
 				if(parent != null && parent.Parent != null)
 				{
-					return (foreColor != parent.Parent.disabledBackColor);
+					return (foreColor != parent.Parent.itemForeColor);
 				}
 				else
 				{
