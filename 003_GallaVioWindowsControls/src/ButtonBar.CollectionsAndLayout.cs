@@ -112,7 +112,7 @@ namespace GallaVio.Windows.Controls {
 				// During a range add, selection sync and image cache clearing are left to the
 				// caller so they run once, not per group.
 				if(!isAddingRange) {
-					owner.TrySelectGroup(null);
+					owner.EnsureGroupSelected(null);
 					owner.ClearCachedImages(true,false);
 				}
 			}

@@ -696,7 +696,7 @@ namespace GallaVio.Windows.Controls
             this.groupHeight = defaults.DrawingPadding + (int)GroupFont.GetHeight() + defaults.DrawingSpacing;
 
             if (this.IsVisualStyleActive())
-                this.groupHeight += 2 * ThemeRenderer.DrawPushButton(g, this.Handle);
+                this.groupHeight += 2 * ThemeRenderer.GetPushButtonPadding(g, this.Handle);
 
             GetScrollAreaBounds(false);
             Rectangle rect = GetScrollAreaBounds(true);
@@ -859,7 +859,7 @@ namespace GallaVio.Windows.Controls
             if (xpEnabled)
             {
                 // add the visual styles padding
-                blackBorderSize += ThemeRenderer.DrawPushButton(graphicsObj, this.Handle);
+                blackBorderSize += ThemeRenderer.GetPushButtonPadding(graphicsObj, this.Handle);
             }
             
             Rectangle availableSpace = new Rectangle(
@@ -1061,7 +1061,7 @@ namespace GallaVio.Windows.Controls
                         if (item != null)
                         {
                             ItemState state = ItemState.Normal;
-                            if (item.markFlag)
+                            if (item.mouseOver)
                                 state = ItemState.Hot;
 
                             // PaintItem lays out the item and updates its bounds. Items are
@@ -1371,7 +1371,7 @@ namespace GallaVio.Windows.Controls
                     if(whiteGroup.groupImage == null)
                     {
                         foreach(Item item in whiteGroup.items)
-                            item.markFlag = false;
+                            item.mouseOver = false;
                         return;
                     }
 
@@ -1379,7 +1379,7 @@ namespace GallaVio.Windows.Controls
                     {
                         Item itm = whiteGroup.items[hoverItemIndex];
 
-                        itm.markFlag = false;
+                        itm.mouseOver = false;
                         // The item is redrawn at its current bounds with its area cleared. This
                         // may replace the group's itemsImage through the ref parameter.
                         PaintItem(itm, itm.bounds.Y, itm.bounds.Width, ItemState.Normal, true, ref whiteGroup.groupImage, true);

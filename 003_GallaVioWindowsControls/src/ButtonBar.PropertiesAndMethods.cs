@@ -133,7 +133,7 @@ namespace GallaVio.Windows.Controls
 					selectSoundPath = value;
 					if (playSounds)
 					{
-						PlaySoundA(string.Empty, IntPtr.Zero, 8192u);
+						PlaySoundA(string.Empty, IntPtr.Zero, SoundNoWait);
 					}
 				}
 				else
@@ -159,7 +159,7 @@ namespace GallaVio.Windows.Controls
 					itemSelectSoundPath = value;
 					if (playSounds)
 					{
-						PlaySoundA(string.Empty, IntPtr.Zero, 8192u);
+						PlaySoundA(string.Empty, IntPtr.Zero, SoundNoWait);
 					}
 				}
 				else
@@ -1156,7 +1156,7 @@ namespace GallaVio.Windows.Controls
 				this.isAddingRange = false;
 				// Selection and the image cache are refreshed once, after the whole range has been
 				// added, rather than once for each group.
-				this.owner.TrySelectGroup((Group)null);
+				this.owner.EnsureGroupSelected(null);
 				owner.ClearCachedImages(true, true);
 			}
 		}

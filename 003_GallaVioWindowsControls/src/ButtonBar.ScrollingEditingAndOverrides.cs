@@ -341,7 +341,7 @@ namespace GallaVio.Windows.Controls
 
 		#endregion
 
-		#region BeginEdit2
+		#region BeginEdit
 
 		/// <summary>
 		/// The name of the in-place editor. Only the control of that name is removed when editing
@@ -351,12 +351,12 @@ namespace GallaVio.Windows.Controls
 
 		/// <summary>
 		/// Opens an in-place TextBox over a group header or an item caption. Any other argument
-		/// just clears designTimeState. designTimeState holds the object being renamed until the
+		/// just clears editTarget. editTarget holds the object being renamed until the
 		/// editor is removed.
 		/// </summary>
-		internal void BeginEdit2(object control)
+		internal void BeginEdit(object target)
 		{
-			if (control is Item || control is Group) 
+			if (target is Item || target is Group) 
 			{
 				TextBox editor = new TextBox();
 				editor.Name = EditorName;
@@ -366,9 +366,9 @@ namespace GallaVio.Windows.Controls
 
 				editor.RightToLeft = this.RightToLeft;
 
-				if (control is Group)
+				if (target is Group)
 				{
-					Group group = (Group)control;
+					Group group = (Group)target;
 					text = group.Text;
 					rect = group.cachedBounds;
 					editor.Font = this.GroupFont;
@@ -387,9 +387,9 @@ namespace GallaVio.Windows.Controls
 							break;
 					}
 				}
-				if (control is Item)
+				if (target is Item)
 				{
-					Item item = (Item)control;
+					Item item = (Item)target;
 					Rectangle groupRect = this.GetScrollAreaBounds(false);
 					StringAlignment textAlignment = StringAlignment.Center;
 					int textLimit = 0;
@@ -445,7 +445,7 @@ namespace GallaVio.Windows.Controls
 				// child editor.
 				this.Controls.RemoveByKey(EditorName);
 
-				this.designTimeState = control;
+				this.editTarget = target;
 				
 				editor.BorderStyle = BorderStyle.FixedSingle;
 				editor.Text = text;
@@ -457,7 +457,7 @@ namespace GallaVio.Windows.Controls
 				editor.KeyUp += delegate(object sender, KeyEventArgs e)
 				{
 					bool removeControl = false;
-					if (this.designTimeState != null && sender is TextBox)
+					if (this.editTarget != null && sender is TextBox)
 					{
 						TextBox localEditor = (TextBox)sender;
 						// On Enter, the text is trimmed at the end and then applied. If a rename
@@ -470,9 +470,9 @@ namespace GallaVio.Windows.Controls
 							// also run OnEditLeave.
 							localEditor.Leave -= new EventHandler(this.OnEditLeave);
 
-							if (this.designTimeState is Group) //...and a group is in edit mode..
+							if (this.editTarget is Group) //...and a group is in edit mode..
 							{
-								Group group = (Group)this.designTimeState;
+								Group group = (Group)this.editTarget;
 								if (this.groupRenamed == null)
 								{
 									group.Text = localEditor.Text;
@@ -488,9 +488,9 @@ namespace GallaVio.Windows.Controls
 								}
 							}
 
-							if (this.designTimeState is Item) //...and an item is in edit mode..
+							if (this.editTarget is Item) //...and an item is in edit mode..
 							{
-								Item item = (Item)this.designTimeState;
+								Item item = (Item)this.editTarget;
 								if (this._itemRenamed == null)
 								{
 									item.Text = localEditor.Text;
@@ -518,7 +518,7 @@ namespace GallaVio.Windows.Controls
 					{
 						removeControl = true;
 					}
-					// designTimeState is reset in finally so it is cleared even if removing the
+					// editTarget is reset in finally so it is cleared even if removing the
 					// editor throws.
 					if (removeControl) 
 					{
@@ -528,7 +528,7 @@ namespace GallaVio.Windows.Controls
 						}
 						finally
 						{
-							this.designTimeState = null;
+							this.editTarget = null;
 						}
 					}
 				};
@@ -540,7 +540,7 @@ namespace GallaVio.Windows.Controls
 			}
 			else
 			{
-				this.designTimeState = null;
+				this.editTarget = null;
 			}
 		}
 
@@ -555,19 +555,19 @@ namespace GallaVio.Windows.Controls
 			}
 			finally
 			{
-				this.designTimeState = null;
+				this.editTarget = null;
 			}
 		}
 
 		#endregion
 		/// <summary>
 		/// Has the same Enter, Escape and cleanup rules as the editor's KeyUp handler in
-		/// BeginEdit2.
+		/// BeginEdit.
 		/// </summary>
 		internal void CommitEdit(object sender, System.Windows.Forms.KeyEventArgs e)
 		{
 			bool removeControl = false;
-			if (this.designTimeState != null && sender is TextBox)
+			if (this.editTarget != null && sender is TextBox)
 			{
 				TextBox localEditor = (TextBox)sender;
 				if (e.KeyCode == Keys.Enter) // When enter is pressed..
@@ -575,9 +575,9 @@ namespace GallaVio.Windows.Controls
 					localEditor.Text = localEditor.Text.TrimEnd();
 					localEditor.Leave -= new EventHandler(this.OnEditLeave);
 
-					if (this.designTimeState is Group) //...and a group is in edit mode..
+					if (this.editTarget is Group) //...and a group is in edit mode..
 					{
-						Group group = (Group)this.designTimeState;
+						Group group = (Group)this.editTarget;
 						if (this.groupRenamed == null)
 						{
 							group.Text = localEditor.Text;
@@ -593,9 +593,9 @@ namespace GallaVio.Windows.Controls
 						}
 					}
 
-					if (this.designTimeState is Item) //...and an item is in edit mode..
+					if (this.editTarget is Item) //...and an item is in edit mode..
 					{
-						Item item = (Item)this.designTimeState;
+						Item item = (Item)this.editTarget;
 						if (this._itemRenamed == null)
 						{
 							item.Text = localEditor.Text;
@@ -631,7 +631,7 @@ namespace GallaVio.Windows.Controls
 				}
 				finally
 				{
-					this.designTimeState = null;
+					this.editTarget = null;
 				}
 			}
 		}
@@ -930,7 +930,7 @@ namespace GallaVio.Windows.Controls
 				this.RefreshDisplay();
 			}
 
-			this.hoverTimer.Enabled = false;
+			this.scrollRepeatTimer.Enabled = false;
 		}
 		#endregion
 
@@ -938,7 +938,7 @@ namespace GallaVio.Windows.Controls
 
 		/// <summary>
 		/// Drives auto-scroll, delayed group selection and the insertion mark while something is
-		/// dragged over the bar. dragSourceIndex holds the Y of the mark drawn last time, and 0
+		/// dragged over the bar. insertionMarkY holds the Y of the mark drawn last time, and 0
 		/// means no mark is on screen.
 		/// </summary>
 		protected override void OnDragOver(DragEventArgs e)
@@ -996,14 +996,14 @@ namespace GallaVio.Windows.Controls
 								// dragTimerTick 0 means no hover has started. Holding the drag
 								// over a header for more than 800 ms of Environment.TickCount
 								// selects that group.
-								if (hitgroup.cacheStamp == 0)
+								if (hitgroup.dragTimerTick == 0)
 								{
-									hitgroup.cacheStamp = Environment.TickCount;
+									hitgroup.dragTimerTick = Environment.TickCount;
 								}
 
-								if ((Environment.TickCount - hitgroup.cacheStamp) > 800)
+								if ((Environment.TickCount - hitgroup.dragTimerTick) > 800)
 								{
-									hitgroup.cacheStamp = 0;
+									hitgroup.dragTimerTick = 0;
 									hitgroup.Selected = true;
 								}
 								
@@ -1100,20 +1100,20 @@ namespace GallaVio.Windows.Controls
 
 			// Puts back the 7-pixel strip saved under the previous mark, which erases that mark
 			// before a new one is drawn.
-			if (this.dragSourceIndex != offsetTo && this.dragSourceIndex > 0 && this.cachedImage != null)
+			if (this.insertionMarkY != offsetTo && this.insertionMarkY > 0 && this.insertionMarkBackground != null)
 			{
-				g.DrawImage(this.cachedImage, groupRect.X, this.dragSourceIndex - 3);
-				this.cachedImage.Dispose();
-				this.cachedImage = null;
+				g.DrawImage(this.insertionMarkBackground, groupRect.X, this.insertionMarkY - 3);
+				this.insertionMarkBackground.Dispose();
+				this.insertionMarkBackground = null;
 				
 			}
 			
-			if (this.dragSourceIndex != offsetTo && offsetTo > 0)
+			if (this.insertionMarkY != offsetTo && offsetTo > 0)
 			{
 				// Saves the 7 rows from offsetTo - 3 to offsetTo + 3 of the back buffer, which is
 				// the area the mark and its arrowheads cover. This lets the next call erase it.
-				this.cachedImage = new Bitmap(groupRect.Width, 7);
-				Graphics g1 = Graphics.FromImage(this.cachedImage);
+				this.insertionMarkBackground = new Bitmap(groupRect.Width, 7);
+				Graphics g1 = Graphics.FromImage(this.insertionMarkBackground);
 				g1.DrawImage(this.backBuffer, 0, 0, new Rectangle(groupRect.X, offsetTo - 3, groupRect.Width, 7), GraphicsUnit.Pixel);
 				g1.Dispose();
 				g1 = null;
@@ -1159,7 +1159,7 @@ namespace GallaVio.Windows.Controls
 			}
 
 			// Recorded even when offsetTo is 0, so a later call knows no mark is showing.
-			this.dragSourceIndex = offsetTo;
+			this.insertionMarkY = offsetTo;
 
 			g.Dispose();
 			g = null;

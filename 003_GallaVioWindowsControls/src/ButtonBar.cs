@@ -36,10 +36,10 @@ namespace GallaVio.Windows.Controls {
 		private const string ViewName = "view";
 		private const string VisibleName = "visible";
 
-		internal const int NormalFlag       = 1;
-		internal const int HotFlag          = 2;
-		internal const int ClipChildrenFlag = 0x2000;
-		internal const int ExtendedFlag     = 0x20000;
+		internal const int SoundAsync     = 1;
+		internal const int SoundNoDefault = 2;
+		internal const int SoundNoWait    = 0x2000;
+		internal const int SoundFileName  = 0x20000;
 
 		private GroupCollection groupCollection;
 		private ImageList largeImageList;
@@ -67,9 +67,9 @@ namespace GallaVio.Windows.Controls {
 		private int hoverItemIndex = -1;
 		private string currentToolTip = "";
 		private int mouseDownX = 0;
-		private int layoutState = 0;
-		private int dragSourceIndex = 0;
-		private Bitmap cachedImage = null;
+		private int mouseDownY = 0;
+		private int insertionMarkY = 0;
+		private Bitmap insertionMarkBackground = null;
 		private int lastWidth = 0;
 		private int lastHeight = 0;
 		private bool needsRepaint = false;
@@ -79,9 +79,9 @@ namespace GallaVio.Windows.Controls {
 		private int firstVisibleIndex = -1;
 		private Rectangle upArrowBounds = Rectangle.Empty;
 		private Rectangle downArrowBounds = Rectangle.Empty;
-		internal System.Windows.Forms.Timer hoverTimer = null;
+		internal System.Windows.Forms.Timer scrollRepeatTimer = null;
 		private ButtonBarDefaults defaults = null;
-		private object designTimeState = null;
+		private object editTarget = null;
 		private License license = null;
 		internal bool useThemes = false;
 		internal int visibleItemCount = 2;
@@ -188,9 +188,9 @@ namespace GallaVio.Windows.Controls {
 			Dock = DockStyle.Left;
 			SetStyle(ControlStyles.ResizeRedraw, true);
 			license = LicenseManager.Validate(typeof(ButtonBar), this);
-			hoverTimer = new System.Windows.Forms.Timer();
-			hoverTimer.Interval = 250;
-			hoverTimer.Tick += new EventHandler(delegate(object sender, EventArgs e) {
+			scrollRepeatTimer = new System.Windows.Forms.Timer();
+			scrollRepeatTimer.Interval = 250;
+			scrollRepeatTimer.Tick += new EventHandler(delegate(object sender, EventArgs e) {
 				MouseButtons _mouseButtons = MouseButtons;
 				Point clientMousePoint = PointToClient(MousePosition);
 				// The call below scrolls up while the pointer is on the up arrow, down otherwise.
@@ -202,7 +202,7 @@ namespace GallaVio.Windows.Controls {
 						return;
 					}
 				} else {
-					hoverTimer.Enabled = false;
+					scrollRepeatTimer.Enabled = false;
 				}
 				return;
 			});
@@ -216,7 +216,7 @@ namespace GallaVio.Windows.Controls {
 				license = null;
 			}
 			if (disposing)
-				hoverTimer.Dispose();
+				scrollRepeatTimer.Dispose();
 			base.Dispose(disposing);
 		}
 		#endregion
@@ -376,7 +376,7 @@ namespace GallaVio.Windows.Controls {
 		/// Makes sure some group is selected, choosing the first one when none is, then reports
 		/// whether the given group is the selected one. Returns false for an empty collection.
 		/// </summary>
-		internal bool TrySelectGroup(Group group) {
+		internal bool EnsureGroupSelected(Group group) {
 			if (groupCollection.Count == 0)
 				return false;
 			bool _groupSelected = false;
@@ -401,9 +401,9 @@ namespace GallaVio.Windows.Controls {
 		internal void ClearCachedImages(bool clearOld, bool clearItems) {
 			if (suspendPaint)
 				return;
-			if (cachedImage != null) {
-				cachedImage.Dispose();
-				cachedImage = null;
+			if (insertionMarkBackground != null) {
+				insertionMarkBackground.Dispose();
+				insertionMarkBackground = null;
 			}
 			// The back buffer and the arrow rectangles are reset together, so arrow hit tests fail
 			// until the next paint lays them out again.
@@ -522,12 +522,12 @@ namespace GallaVio.Windows.Controls {
 								// The repeat timer starts only on press, so moves over the arrow
 								// scroll once without restarting it. Releasing the left button
 								// stops it.
-								hoverTimer.Enabled = true;
+								scrollRepeatTimer.Enabled = true;
 							}
 						}
 					}
 					if (e.Button == MouseButtons.Left && action == MouseAction.Up) {
-						hoverTimer.Enabled = false;
+						scrollRepeatTimer.Enabled = false;
 					}
 				} else {
 					if (_objectHit is Group) {
@@ -552,7 +552,7 @@ namespace GallaVio.Windows.Controls {
 								// either axis from where the button went down. For example, a
 								// press at (10, 20) and a move to (14, 20) gives a distance of 4
 								// and starts the drag; (13, 22) does not.
-								if (Math.Abs(mouseDownX - e.X) > 3 || Math.Abs(layoutState - e.Y) > 3) {
+								if (Math.Abs(mouseDownX - e.X) > 3 || Math.Abs(mouseDownY - e.Y) > 3) {
 									if (this.groupDragStart != null) {
 										groupDragStart(this, new GroupDragStartEventArgs(_hitGroup, e.Button));
 										// Once a drag-start handler has run, the rest of the move
@@ -566,18 +566,18 @@ namespace GallaVio.Windows.Controls {
 							// Skips the repaint when nothing visible changed. That covers a hover
 							// that stays on the same zone, or a left-button move while the header
 							// is already drawn pressed.
-							if ((e.Button == MouseButtons.None && _hitGroup.state == ItemState.Hover && _hitGroup.optionFlag != _insideHit) || (e.Button == MouseButtons.Left && _hitGroup.state == ItemState.Pressed)) {
+							if ((e.Button == MouseButtons.None && _hitGroup.state == ItemState.Hover && _hitGroup.hoverOnHeader != _insideHit) || (e.Button == MouseButtons.Left && _hitGroup.state == ItemState.Pressed)) {
 								graphics.Dispose();
 								return;
 							}
-							_hitGroup.optionFlag = !_insideHit;
+							_hitGroup.hoverOnHeader = !_insideHit;
 							itemState = ItemState.Hover;
 							break;
 						case MouseAction.Down:
 							if (e.Button == MouseButtons.Left && _hitGroup.state != ItemState.Pressed) {
 								itemState = ItemState.Pressed;
 								mouseDownX = e.X;
-								layoutState = e.Y;
+								mouseDownY = e.Y;
 							} else {
 								itemState = ItemState.Hover;
 							}
@@ -590,7 +590,7 @@ namespace GallaVio.Windows.Controls {
 							// GroupMouseUp is still raised.
 							if (_hitGroup.Enabled && !_hitGroup.Selected && e.Button == MouseButtons.Left && !_insideHit) {
 								if (playSounds && selectSoundPath.Length > 0)
-									PlaySoundA(selectSoundPath, IntPtr.Zero, 0x22003);
+									PlaySoundA(selectSoundPath, IntPtr.Zero, SoundAsync | SoundNoDefault | SoundNoWait | SoundFileName);
 								_hitGroup.Selected = true;
 								if (groupClickHandler != null)
 									groupClickHandler(this, new GroupEventArgs(_hitGroup));
@@ -627,14 +627,14 @@ namespace GallaVio.Windows.Controls {
 						_newHoverItem = _hitItem.Parent.items.IndexOf(_hitItem);
 						// Hidden items never take the hover flag.
 						if (_hitItem.visible)
-							_hitItem.markFlag = true;
+							_hitItem.mouseOver = true;
 						switch (action)
 						{
 						case MouseAction.Move:
 							if (itemMouseMove != null)
 								itemMouseMove(this, new ItemMouseEventArgs(_hitItem, e));
 							if (e.Button != MouseButtons.None) { // Drag & Drop for items
-								if (Math.Abs(mouseDownX - e.X) > 3 || Math.Abs(layoutState - e.Y) > 3) {
+								if (Math.Abs(mouseDownX - e.X) > 3 || Math.Abs(mouseDownY - e.Y) > 3) {
 									// Without an ItemDragStart handler the move falls through and
 									// is treated as an ordinary hover.
 									if (itemDragStart != null) {
@@ -657,7 +657,7 @@ namespace GallaVio.Windows.Controls {
 							if (e.Button == MouseButtons.Left && _hitItem.state != ItemState.Pressed) {
 								itemState = ItemState.Pressed;
 								mouseDownX = e.X;
-								layoutState = e.Y;
+								mouseDownY = e.Y;
 							} else {
 								itemState = ItemState.Hover;
 							}
@@ -671,7 +671,7 @@ namespace GallaVio.Windows.Controls {
 								// left click on an enabled item does.
 								if (!keepItemSelection || (keepItemSelection && !_hitItem.Selected)) {
 									if (playSounds && itemSelectSoundPath.Length > 0)
-										PlaySoundA(itemSelectSoundPath, IntPtr.Zero, 0x22003);
+										PlaySoundA(itemSelectSoundPath, IntPtr.Zero, SoundAsync | SoundNoDefault | SoundNoWait | SoundFileName);
 									_hitItem.Selected = true;
 									if (itemClickHandler != null)
 										itemClickHandler(this, new ItemEventArgs(_hitItem));

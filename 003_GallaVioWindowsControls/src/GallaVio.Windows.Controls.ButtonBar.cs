@@ -176,7 +176,7 @@ namespace GallaVio.Windows.Controls
 				childControl = null;
 				cachedBitmap = null;
 				cachedBounds = Rectangle.Empty;
-				cacheStamp = 0;
+				dragTimerTick = 0;
 				enabled = true;
 				flashOn = false;
 				flashTimer = null;
@@ -184,7 +184,7 @@ namespace GallaVio.Windows.Controls
 				items = null;
 				selectedIndex = -1;
 				state = ItemState.None;
-				optionFlag = true;
+				hoverOnHeader = true;
 				parent = null;
 				selected = false;
 				tag = null;
@@ -431,7 +431,7 @@ namespace GallaVio.Windows.Controls
 			{
 				// This requires the group to be attached to a control, because parent is
 				// dereferenced directly.
-				parent.BeginEdit2(this);
+				parent.BeginEdit(this);
 			}
 
 			#endregion
@@ -859,12 +859,12 @@ namespace GallaVio.Windows.Controls
 								if(selected)
 								{
 									// The control is told about the new selection before
-									// TrySelectGroup runs. TrySelectGroup runs for deselection as
+									// EnsureGroupSelected runs. It runs for deselection as
 									// well.
 									parent.SelectedGroup = this;
 								}
 
-								parent.TrySelectGroup(this);
+								parent.EnsureGroupSelected(this);
 							}
 						}
 					}
@@ -1484,7 +1484,7 @@ namespace GallaVio.Windows.Controls
 
 			internal Bitmap cachedBitmap;
 			internal Rectangle cachedBounds;
-			internal long cacheStamp;
+			internal long dragTimerTick;
 
 			// Whether the group is enabled or disabled.
 			internal bool enabled;
@@ -1503,7 +1503,7 @@ namespace GallaVio.Windows.Controls
 			internal int selectedIndex;
 			internal ItemState state;
 
-			internal bool optionFlag;
+			internal bool hoverOnHeader;
 
 			// Set while the Visual Studio style scroll arrow sits beside this group's header.
 			internal bool hasScrollArrows;
@@ -1562,7 +1562,7 @@ namespace GallaVio.Windows.Controls
 				enabled = true;
 				foreColor = Color.Empty;
 				largeImageIndex = -1;
-				markFlag = false;
+				mouseOver = false;
 				parent = null;
 				smallImageIndex = -1;
 				selected = false;
@@ -1588,7 +1588,7 @@ namespace GallaVio.Windows.Controls
 				enabled = true;
 				foreColor = Color.Empty;
 				largeImageIndex = -1;
-				markFlag = false;
+				mouseOver = false;
 				parent = null;
 				smallImageIndex = -1;
 				selected = false;
@@ -1744,7 +1744,7 @@ namespace GallaVio.Windows.Controls
 				// The item is scrolled into view before the editor opens. Both calls need the item
 				// to be in a group that is attached to a control.
 				this.EnsureVisible();
-				parent.Parent.BeginEdit2(this);
+				parent.Parent.BeginEdit(this);
 			}
 
 			#endregion
@@ -2325,7 +2325,7 @@ namespace GallaVio.Windows.Controls
 			internal int largeImageIndex;
 
 			// Whether the mouse is over the item.
-			internal bool markFlag;
+			internal bool mouseOver;
 
 			// A reference to the group that the item is in.
 			internal Group parent;

@@ -34,21 +34,21 @@ namespace GallaVio.Windows.Controls
            int RasterOp);
         
         /// <summary>
-        /// Copies the area DestRectangle of the given window's client surface into a new bitmap of
+        /// Copies the area sourceRect of the given window's client surface into a new bitmap of
         /// the same size. The caller owns the returned bitmap and must dispose it.
         /// </summary>
         internal static Bitmap CaptureWindow(
             IntPtr BackgroundWindowHandle,
-            Rectangle DestRectangle
+            Rectangle sourceRect
             )
         {
             // Get an image of the background
 
-            Bitmap BackgroundImage = new Bitmap(DestRectangle.Width,
-              DestRectangle.Height);
+            Bitmap BackgroundImage = new Bitmap(sourceRect.Width,
+              sourceRect.Height);
             Graphics BackgroundGraphics = Graphics.FromImage(BackgroundImage);
 
-            // DestRectangle.X and Y are read in this window's coordinates, while the copy always
+            // sourceRect.X and Y are read in this window's coordinates, while the copy always
             // lands at 0,0 in the bitmap.
             Graphics g = Graphics.FromHwnd(BackgroundWindowHandle);
 
@@ -57,8 +57,8 @@ namespace GallaVio.Windows.Controls
             // released before its Graphics is disposed, so the release calls come first.
             IntPtr hdcDest = BackgroundGraphics.GetHdc();
 
-            BitBlt(hdcDest, 0, 0, DestRectangle.Width, DestRectangle.Height,
-                hdcSrc, DestRectangle.X, DestRectangle.Y, SourceCopy);
+            BitBlt(hdcDest, 0, 0, sourceRect.Width, sourceRect.Height,
+                hdcSrc, sourceRect.X, sourceRect.Y, SourceCopy);
             g.ReleaseHdc(hdcSrc);
             BackgroundGraphics.ReleaseHdc(hdcDest);
             g.Dispose();
@@ -96,10 +96,10 @@ namespace GallaVio.Windows.Controls
                     case FillStyle.ForwardDiagonal:
                     case FillStyle.BackwardDiagonal:
                         {
-                            // Small areas and plain Vertical fills get a brush one pixel larger on
-                            // every side. For example, a 20x20 rect at 10,10 gets a brush over 9,9
-                            // to 30,30, which keeps the edge colours away from the filled pixels.
-                            if (rect.Width <= 25 || rect.Height <= 25 || fillStyle == 0 || fillStyle == FillStyle.Vertical)
+                            // Small areas and plain Horizontal and Vertical fills get a brush one pixel
+                            // larger on every side. For example, a 20x20 rect at 10,10 gets a brush over
+                            // 9,9 to 30,30, which keeps the edge colours away from the filled pixels.
+                            if (rect.Width <= 25 || rect.Height <= 25 || fillStyle == FillStyle.Horizontal || fillStyle == FillStyle.Vertical)
                             {
                                 Rectangle BigRect = rect;
                                 BigRect.X -= 1;

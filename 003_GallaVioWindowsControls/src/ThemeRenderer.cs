@@ -115,14 +115,13 @@ namespace GallaVio.Windows.Controls
         #endregion
 
         /// <summary>
-        /// Draws the default button part in state 2 over the whole window. Without a bounds
-        /// argument this needs an overload of DrawThemeElement that returns int.
+        /// Returns the padding of the default button part in state 2.
         /// </summary>
-        internal static int DrawPushButton(
+        internal static int GetPushButtonPadding(
             Graphics g, 
             IntPtr hWnd)
         {
-            return DrawThemeElement(
+            return GetThemeContentPadding(
                 g,
                 hWnd,
                 ButtonClassName,
@@ -150,11 +149,11 @@ namespace GallaVio.Windows.Controls
                 true);
         }
 
-        internal static int DrawToolBar(
+        internal static int GetToolBarPadding(
             Graphics g, 
             IntPtr hWnd)
         {
-            return DrawThemeElement(
+            return GetThemeContentPadding(
                 g,
                 hWnd,
                 ToolBarClassName,
@@ -178,11 +177,11 @@ namespace GallaVio.Windows.Controls
                 false);
         }
 
-        internal static int DrawScrollBar(
+        internal static int GetScrollBarPadding(
             Graphics g, 
             IntPtr hWnd)
         {
-            return DrawThemeElement(
+            return GetThemeContentPadding(
                 g,
                 hWnd,
                 ScrollBarClassName,
@@ -230,10 +229,10 @@ namespace GallaVio.Windows.Controls
         /// Returns the padding of a themed part, the distance from its edge to its content, or 0
         /// when themes are off or the theme cannot be opened.
         /// </summary>
-        internal static int DrawThemeElement(
+        internal static int GetThemeContentPadding(
             Graphics g,
             IntPtr hWnd,
-            string Control,
+            string className,
             Int16 partID,
             Int16 stateID)
         {
@@ -241,7 +240,7 @@ namespace GallaVio.Windows.Controls
 
             if (IsThemeActive())
             {
-                IntPtr theme = OpenThemeData(hWnd, Control);
+                IntPtr theme = OpenThemeData(hWnd, className);
 
                 if (theme != IntPtr.Zero)
                 {
@@ -267,7 +266,7 @@ namespace GallaVio.Windows.Controls
         internal static bool DrawThemeElement(
             Graphics g, 
             IntPtr hWnd, 
-            string Control,
+            string className,
             Int16 partID,
             Int16 stateID,
             Rectangle bounds, 
@@ -279,7 +278,7 @@ namespace GallaVio.Windows.Controls
 
                 System.IntPtr theme = OpenThemeData(
                     hWnd,
-                    Control);
+                    className);
 
                 if (theme != System.IntPtr.Zero)
                 {

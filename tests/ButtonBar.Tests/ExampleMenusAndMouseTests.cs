@@ -80,9 +80,9 @@ namespace GallaVio.Windows.Controls.Tests
 				Assert.NotEqual(Rectangle.Empty, down);
 				Point p = new Point(down.X + down.Width / 2, down.Y + down.Height / 2);
 				Call(bar, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0));
-				Assert.True(Field<Timer>(bar, "hoverTimer").Enabled);
+				Assert.True(Field<Timer>(bar, "scrollRepeatTimer").Enabled);
 				Call(bar, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0));
-				Assert.False(Field<Timer>(bar, "hoverTimer").Enabled);
+				Assert.False(Field<Timer>(bar, "scrollRepeatTimer").Enabled);
 				Assert.Equal("Inbox (1)", bar.GetFirstVisible().Text);
 				Assert.Equal("ButtonBar Shortcuts items scrolled down - top item now 'Inbox (1)'", LastLog(form));
 
