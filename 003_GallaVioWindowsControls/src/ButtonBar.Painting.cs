@@ -10,16 +10,16 @@ namespace GallaVio.Windows.Controls
 {
     public sealed partial class ButtonBar : Control
     {
-        // Access to MoveGroup must ALWAYS be done from the main thread.
-        internal void MoveGroup(int index, int previousIndex)
+        // Access to SlideToGroup must ALWAYS be done from the main thread.
+        internal void SlideToGroup(int index, int previousIndex)
         {
             // A newly selected group always starts scrolled to its first item, so the scroll state
             // of the previous group must not carry over.
             scrollBias = 0;
             firstVisibleIndex = 0;
 
-            // Without captions, or with either index outside the collection, there is nothing to
-            // animate and only the cached images are dropped so the next paint rebuilds them.
+            // Without smooth sliding, or with either index outside the collection, there is nothing
+            // to animate and only the cached images are dropped so the next paint rebuilds them.
             if (!smoothSlide || previousIndex < 0 || index < 0 || index >= groupCollection.Count || previousIndex >= groupCollection.Count)
             {
                 ClearCachedImages(true, false);
@@ -69,9 +69,9 @@ namespace GallaVio.Windows.Controls
                         {
                             // The hosted control is captured before it is hidden, so the animation
                             // shows its last content and not an empty area.
-                            Bitmap ii = GraphicsHelper.CaptureWindow(previousGroup.childControl.Handle, new Rectangle(0, 0, previousGroup.childControl.Width, previousGroup.childControl.Height));
-                            bg.DrawImage(ii, 0, 0);
-                            ii.Dispose();
+                            Bitmap childImage = GraphicsHelper.CaptureWindow(previousGroup.childControl.Handle, new Rectangle(0, 0, previousGroup.childControl.Width, previousGroup.childControl.Height));
+                            bg.DrawImage(childImage, 0, 0);
+                            childImage.Dispose();
 
                             // The control stays hidden here. RenderButtonBar only makes the hosted
                             // control of the selected group visible again.
@@ -163,9 +163,9 @@ namespace GallaVio.Windows.Controls
 
                         if (previousGroup.childControl != null)
                         {
-                            Bitmap ii = GraphicsHelper.CaptureWindow(previousGroup.childControl.Handle, new Rectangle(0, 0, previousGroup.childControl.Width, previousGroup.childControl.Height));
-                            bg.DrawImage(ii, 0, previousGroup.cachedBounds.Height);
-                            ii.Dispose();
+                            Bitmap childImage = GraphicsHelper.CaptureWindow(previousGroup.childControl.Handle, new Rectangle(0, 0, previousGroup.childControl.Width, previousGroup.childControl.Height));
+                            bg.DrawImage(childImage, 0, previousGroup.cachedBounds.Height);
+                            childImage.Dispose();
 
                             previousGroup.childControl.Visible = false;
                         }
@@ -175,7 +175,7 @@ namespace GallaVio.Windows.Controls
                         // The items image leaves out one header height, because the header of the
                         // new group stays fixed above the area that slides open.
                         Bitmap groupsButtonsImage = new Bitmap(groupBounds.Width, groupBounds.Height - this.groupHeight);
-                        Graphics item = Graphics.FromImage(groupsButtonsImage);
+                        Graphics itemsGraphics = Graphics.FromImage(groupsButtonsImage);
                         
                         // This is the items area relative to the bottom of the new header, used to
                         // place the cached items image inside the sliding image.
@@ -190,28 +190,28 @@ namespace GallaVio.Windows.Controls
                             if (grp.BackgroundImage != null)
                                 fillBrush = new TextureBrush(grp.BackgroundImage, WrapMode.Tile);
                             else if (grp.backColor != Color.Empty && grp.backColor != Color.Transparent)
-                                GraphicsHelper.FillGradient(item, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), grp.backFillStyle, grp.backColor, grp.backColorTo);
+                                GraphicsHelper.FillGradient(itemsGraphics, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), grp.backFillStyle, grp.backColor, grp.backColorTo);
                             else
-                                GraphicsHelper.FillGradient(item, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), backFillStyle, backColor, backColorTo);
+                                GraphicsHelper.FillGradient(itemsGraphics, new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height), backFillStyle, backColor, backColorTo);
 
                             if (fillBrush != null)
                             {
-                                item.FillRectangle(fillBrush, 0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height);
+                                itemsGraphics.FillRectangle(fillBrush, 0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height);
                                 fillBrush.Dispose();
                             }
 
                             if (grp.groupImage != null)
-                                item.DrawImage(grp.groupImage, 
+                                itemsGraphics.DrawImage(grp.groupImage, 
                                     itemOffset, 
                                     0, 0, 
                                     itemOffset.Width, itemOffset.Height, 
                                     GraphicsUnit.Pixel);
                         }
                         else
-                            using (SolidBrush childBrush = new SolidBrush(grp.childControl.BackColor)) item.FillRectangle(childBrush, 
+                            using (SolidBrush childBrush = new SolidBrush(grp.childControl.BackColor)) itemsGraphics.FillRectangle(childBrush, 
                                 new Rectangle(0, 0, groupsButtonsImage.Width, groupsButtonsImage.Height));
 
-                        item.Dispose();
+                        itemsGraphics.Dispose();
 
                         // The slide covers the whole strip height, starting at the strip's top.
                         DrawScrollAnimation(g, groupBounds, groupsImage, groupsButtonsImage, groupBounds.Height, groupBounds.Top, Rectangle.Empty, null, FillStyle.Solid, Color.Empty, Color.Empty, false);
@@ -250,9 +250,9 @@ namespace GallaVio.Windows.Controls
         /// Scrolls the selected group by exactly one item, animates the move and raises
         /// GroupScrolled.
         /// </summary>
-        internal void ScrollSelectedItem(bool up)
+        internal void ScrollSelectedGroup(bool up)
         {
-            ButtonBar.Item openGroupItem = null;
+            ButtonBar.Item newFirstItem = null;
 
             //temporarily save the current group for later use/reference
             Group grp = this.SelectedGroup;
@@ -264,7 +264,7 @@ namespace GallaVio.Windows.Controls
                 if(firstVisibleIndex <= 0)
                     return;
 
-                openGroupItem = SelectedGroup.items[firstVisibleIndex-1];
+                newFirstItem = SelectedGroup.items[firstVisibleIndex-1];
             }
             else // scroll downwards...
             {
@@ -273,7 +273,7 @@ namespace GallaVio.Windows.Controls
                 if (firstVisibleIndex >= SelectedGroup.items.Count-1 || SelectedGroup.groupImage == null)
                     return;
 
-                openGroupItem = SelectedGroup.items[firstVisibleIndex+1];
+                newFirstItem = SelectedGroup.items[firstVisibleIndex+1];
 
                 groupSize = GetGroupBounds(selectedGroupIndex, false);
                 // This stops once the visible height plus the current offset already reaches the
@@ -282,20 +282,20 @@ namespace GallaVio.Windows.Controls
                     return;
             }
 
-            int oldScrollIndex = this.scrollBias;
+            int oldScrollOffset = this.scrollBias;
 
             if(up)
             {
                 firstVisibleIndex--;
                 // The offset is aligned to the top of the new first item, less the gap kept above
                 // the first item.
-                scrollBias = openGroupItem.bounds.Top - defaults.DrawingGap;
+                scrollBias = newFirstItem.bounds.Top - defaults.DrawingGap;
             }
             else
             {
                 firstVisibleIndex++;
 
-                scrollBias = openGroupItem.bounds.Top - defaults.DrawingGap;
+                scrollBias = newFirstItem.bounds.Top - defaults.DrawingGap;
             }
 
             // The animation is drawn straight onto the window, outside the usual paint cycle.
@@ -333,16 +333,16 @@ namespace GallaVio.Windows.Controls
                     // to 40 moves the image by -40, starting from 80.
                     DrawScrollAnimation(g, GetScrollAreaBounds(false), 
                         grp.groupImage, null, 
-                        -(oldScrollIndex - scrollBias), 
-                        oldScrollIndex, 
+                        -(oldScrollOffset - scrollBias), 
+                        oldScrollOffset, 
                         GetScrollAreaBounds(true), fillBrush, fillStyle, fillColor1, fillColor2, true);
                 }
                 else
                 {
                     DrawScrollAnimation(g, GetScrollAreaBounds(false), 
                         grp.groupImage, null, 
-                        scrollBias - oldScrollIndex, 
-                        oldScrollIndex, 
+                        scrollBias - oldScrollOffset, 
+                        oldScrollOffset, 
                         GetScrollAreaBounds(true), fillBrush, fillStyle, fillColor1, fillColor2, true);
                 }
 
@@ -492,16 +492,14 @@ namespace GallaVio.Windows.Controls
         {
             // Returns a height of zero for a group without items. BuildGroupImage relies on this
             // to skip building an image.
-            int itemsHeight = 1;
+            int textLines = 1;
             int itemMargin = 0, itemPadding = 0, itemsPadding = 0;
 
-            int currentItem = 0;
-            int offsetFactor = 0;
+            int itemCount = 0;
+            int height = 0;
 
             Graphics gfx = this.CreateGraphics();
             int titleHeight = (int)TextUtilities.MeasureTextHeight(gfx, ItemFont);
-
-            int borderDistanceSpace = defaults.PrimaryDrawingDistance;
 
             gfx.Dispose();
 
@@ -511,41 +509,41 @@ namespace GallaVio.Windows.Controls
             {
                 // Get the number of text lines.
                 if (group.View == ButtonBarView.LargeIcons)
-                    itemsHeight = largeItemMaxLines;
+                    textLines = largeItemMaxLines;
                 else
-                    itemsHeight = smallItemMaxLines;
+                    textLines = smallItemMaxLines;
 
                 // A value of -1 is treated as four text lines.
-                if (itemsHeight == -1)
-                    itemsHeight = 4;
+                if (textLines == -1)
+                    textLines = 4;
                 
                 // calculate padding, margins & space
                 defaults.GetItemDistances(group, out itemMargin, out itemPadding, out itemsPadding);
 
                 // set item margins.
-                currentItem = group.items.Count;
+                itemCount = group.items.Count;
 
                 // Set the calculated height, by
                 // The number of text rows.
-                offsetFactor = itemsHeight * titleHeight;
+                height = textLines * titleHeight;
 
                 // Set the maximum height of an item with the margin
                 // and the padding.
-                offsetFactor += itemMargin + itemPadding + itemsPadding;
+                height += itemMargin + itemPadding + itemsPadding;
 
                 // Calculate the size of the group.
-                offsetFactor = (currentItem * offsetFactor) - itemsPadding;
+                height = (itemCount * height) - itemsPadding;
                 // The result is scaled by 1.5. For example, 3 items with 2 lines of 13 pixels and
                 // distances 4, 2 and 3 give 3*35-3 = 102, which becomes 153. BuildGroupImage trims
                 // or rebuilds to the laid-out height afterwards.
-                offsetFactor = (int)( (double)(offsetFactor) * 1.5 );
+                height = (int)(height * 1.5);
             }
 
             return new Rectangle(
                 0, 
                 0, 
-                this.Width - 2 * (borderDistanceSpace + defaults.SecondaryDrawingDistance), 
-                offsetFactor);      
+                this.Width - 2 * (defaults.PrimaryDrawingDistance + defaults.SecondaryDrawingDistance), 
+                height);      
         }
 
         /// ---------------------------------------------------------------
@@ -589,10 +587,10 @@ namespace GallaVio.Windows.Controls
             }
 
             // The array is built from the list in collection order. Hidden groups are skipped.
-            Group[] group = new Group[(uint)groupsBefore.Count];
-            groupsBefore.CopyTo(group);
+            Group[] groups = new Group[groupsBefore.Count];
+            groupsBefore.CopyTo(groups);
 
-            return group;
+            return groups;
         }
 
         /// ---------------------------------------------------------------
@@ -625,10 +623,10 @@ namespace GallaVio.Windows.Controls
                 groupsAfter.Add(grp);
             }
 
-            Group[] group = new Group[(uint)groupsAfter.Count];
-            groupsAfter.CopyTo(group);
+            Group[] groups = new Group[groupsAfter.Count];
+            groupsAfter.CopyTo(groups);
 
-            return group;
+            return groups;
         }
 
         /// ---------------------------------------------------------------
@@ -878,7 +876,7 @@ namespace GallaVio.Windows.Controls
             Color fillColor2 = Color.Empty;
             FillStyle fillStyle = FillStyle.Solid;
 
-            // The header bounds are stored here. MoveGroup and RedrawGroup later use them to find
+            // The header bounds are stored here. SlideToGroup and RedrawGroup later use them to find
             // the header's position.
             group.cachedBounds = itemBounds;
             SolidBrush textColorBrush;
@@ -1007,8 +1005,7 @@ namespace GallaVio.Windows.Controls
             if (backBuffer == null || hoverGroupIndex == -1)
                 return;
 
-            Group group = groupCollection[hoverGroupIndex];
-            RedrawGroup(group, enableRefresh);
+            RedrawGroup(groupCollection[hoverGroupIndex], enableRefresh);
             // The index is cleared only after the header has been redrawn, because RedrawGroup
             // needs the group.
             hoverGroupIndex = -1;
@@ -1129,7 +1126,7 @@ namespace GallaVio.Windows.Controls
             if(item.state == renderStyle && !forceUpdate)
                 return;
 
-            Rectangle rect, strSize;
+            Rectangle rect, imageBounds;
             StringFormat strAlign;
 
             Color borderColorTop = Color.Transparent;
@@ -1139,19 +1136,19 @@ namespace GallaVio.Windows.Controls
             Color textColor;
 
             // This graphics is replaced below when the target image itself is swapped.
-            Graphics item2 = Graphics.FromImage(targetImage);
+            Graphics g = Graphics.FromImage(targetImage);
 
             // The checked look appears only in the normal state and only while keepItemSelection
             // is on.
             bool checkedItem = renderStyle == ItemState.Normal && item.selected && keepItemSelection;
             bool hoverImage = renderStyle == ItemState.Hot && itemsRaiseWithHover;
-            Point location = defaults.GetItemCheckedOffset();
+            Point checkedOffset = defaults.GetItemCheckedOffset();
             bool actualTransparency = false;
             bool xpEnabled = IsVisualStyleActive();
             ThemeRenderer.ToolBarPart mode = ThemeRenderer.ToolBarPart.Normal;
 
             // get the item bounds, image bounds and text format
-            defaults.GetItemLayout(item2, y, x, ref item, out rect, out strSize, out strAlign);
+            defaults.GetItemLayout(g, y, x, ref item, out rect, out imageBounds, out strAlign);
 
             switch (renderStyle)
             {
@@ -1217,8 +1214,8 @@ namespace GallaVio.Windows.Controls
                 // The item's area is cleared by copying everything above and below it into a new
                 // bitmap. The caller's image is replaced through the ref parameter and the old one
                 // is disposed.
-                Bitmap notNewImage = new Bitmap(targetImage.Width, targetImage.Height);
-                Graphics copyGraphics = Graphics.FromImage(notNewImage);
+                Bitmap clearedImage = new Bitmap(targetImage.Width, targetImage.Height);
+                Graphics copyGraphics = Graphics.FromImage(clearedImage);
                 
                 Rectangle rectAbove = new Rectangle(0, 0, targetImage.Width, item.bounds.Top);
                 Rectangle rectBelow = new Rectangle(0, item.bounds.Bottom, targetImage.Width, targetImage.Height - item.bounds.Bottom);
@@ -1230,12 +1227,12 @@ namespace GallaVio.Windows.Controls
                 copyGraphics.Dispose();
 
                 targetImage.Dispose();
-                targetImage = notNewImage;
+                targetImage = clearedImage;
 
-                item2.Dispose();
+                g.Dispose();
                 // The graphics is reopened on the new bitmap, because the old one belonged to the
                 // disposed image.
-                item2 = Graphics.FromImage(targetImage);
+                g = Graphics.FromImage(targetImage);
             }
 
             // draw the group background behind a transparent item.
@@ -1247,7 +1244,7 @@ namespace GallaVio.Windows.Controls
                 // area rather than the top of the items image.
                 sourceRect.Y = sourceRect.Y - scrollBias + defaults.SecondaryDrawingDistance;
 
-                item2.DrawImage(item.Parent.cachedBitmap, 
+                g.DrawImage(item.Parent.cachedBitmap, 
                     item.bounds, 
                     sourceRect, 
                     GraphicsUnit.Pixel);
@@ -1255,14 +1252,14 @@ namespace GallaVio.Windows.Controls
 
             if(!xpEnabled)
             {
-                GraphicsHelper.FillGradient(item2, rect, fillStyle, fillColor1, fillColor2);
+                GraphicsHelper.FillGradient(g, rect, fillStyle, fillColor1, fillColor2);
 
                 // Checked items get a 50 percent hatch over the fill when ItemsCheckWhenDown is
                 // set.
                 if(checkedItem && defaults.ItemsCheckWhenDown)
                 {
                     HatchBrush brush = new HatchBrush(HatchStyle.Percent50, highlightColor, Color.Transparent);
-                    item2.FillRectangle(brush, rect);
+                    g.FillRectangle(brush, rect);
                     brush.Dispose();
                     brush = null;
                 }
@@ -1274,10 +1271,10 @@ namespace GallaVio.Windows.Controls
                 // Checked items, checked items being hovered or pressed, and pressed items during
                 // dragging have their image shifted by the checked offset. Their text is shifted
                 // too when ItemTextMoves is set.
-                strSize.Offset(location);
+                imageBounds.Offset(checkedOffset);
 
                 if(defaults.ItemTextMoves)
-                    item.textBounds.Offset(location);
+                    item.textBounds.Offset(checkedOffset);
             }
 
             // draw a faded copy of the image and lift the image above it.
@@ -1285,10 +1282,10 @@ namespace GallaVio.Windows.Controls
             {
                 // On hover, a faded copy stays in place and the image is drawn 2 pixels up and
                 // left, appearing lifted.
-                GraphicsHelper.DrawFadedImage(item2, item.Image, strSize.X, strSize.Y);
+                GraphicsHelper.DrawFadedImage(g, item.Image, imageBounds.X, imageBounds.Y);
 
                 Point shadowOffset = new Point(-2, -2);
-                strSize.Offset(shadowOffset);
+                imageBounds.Offset(shadowOffset);
 
                 if(defaults.ItemTextMoves)
                     item.textBounds.Offset(shadowOffset);
@@ -1303,17 +1300,17 @@ namespace GallaVio.Windows.Controls
                 if(item.selected && renderStyle == ItemState.Hot && keepItemSelection)
                     mode = ThemeRenderer.ToolBarPart.HotChecked;
                 
-                ThemeRenderer.DrawToolBarPart(item2, this.Handle, mode, rect);
+                ThemeRenderer.DrawToolBarPart(g, this.Handle, mode, rect);
             }
             else
-                GraphicsHelper.DrawTwoToneBorder(item2, rect, borderColorTop, borderColorBottom);
+                GraphicsHelper.DrawTwoToneBorder(g, rect, borderColorTop, borderColorBottom);
 
 #region Text & Image drawing
             Image itemImage = item.Image;
             if(itemImage != null)
             {
                 if(item.Enabled == true)
-                    item2.DrawImage(itemImage, strSize);
+                    g.DrawImage(itemImage, imageBounds);
                 else
                 {
                     // A disabled image is rendered through a temporary greyed copy, which is
@@ -1324,12 +1321,12 @@ namespace GallaVio.Windows.Controls
                     ControlPaint.DrawImageDisabled(disabledGraphics, itemImage, 0, 0, Color.Transparent);
                     disabledGraphics.Dispose();
 
-                    item2.DrawImage(disabledImage, strSize);
+                    g.DrawImage(disabledImage, imageBounds);
                     disabledImage.Dispose();
                 }
             }
 
-            TextUtilities.DrawString(item2, 
+            TextUtilities.DrawString(g, 
                     item.Text, 
                     item.Font, 
                     textColor, 
@@ -1339,7 +1336,7 @@ namespace GallaVio.Windows.Controls
                     highlightColor,
                     shadowColor,
                     renderingHint);
-            item2.Dispose();
+            g.Dispose();
 
 #endregion
             /*
@@ -1364,25 +1361,25 @@ namespace GallaVio.Windows.Controls
             {
                 if(selectedGroupIndex > -1 && selectedGroupIndex < groupCollection.Count)
                 {
-                    Group whiteGroup = groupCollection[selectedGroupIndex];
+                    Group selectedGroup = groupCollection[selectedGroupIndex];
                     
                     // Without an items image there is nothing to redraw. Only the hover flags are
                     // cleared, so the next build draws the items in the normal state.
-                    if(whiteGroup.groupImage == null)
+                    if(selectedGroup.groupImage == null)
                     {
-                        foreach(Item item in whiteGroup.items)
+                        foreach(Item item in selectedGroup.items)
                             item.mouseOver = false;
                         return;
                     }
 
-                    if(hoverItemIndex < whiteGroup.items.Count)
+                    if(hoverItemIndex < selectedGroup.items.Count)
                     {
-                        Item itm = whiteGroup.items[hoverItemIndex];
+                        Item itm = selectedGroup.items[hoverItemIndex];
 
                         itm.mouseOver = false;
                         // The item is redrawn at its current bounds with its area cleared. This
                         // may replace the group's itemsImage through the ref parameter.
-                        PaintItem(itm, itm.bounds.Y, itm.bounds.Width, ItemState.Normal, true, ref whiteGroup.groupImage, true);
+                        PaintItem(itm, itm.bounds.Y, itm.bounds.Width, ItemState.Normal, true, ref selectedGroup.groupImage, true);
                     }
                 }
             }

@@ -243,9 +243,9 @@ namespace GallaVio.Windows.Controls
 					}
 					finally
 					{
-						// MoveGroup is in the finally block so the move from the old index to the
+						// SlideToGroup is in the finally block so the move from the old index to the
 						// new one still runs when a step above throws.
-						MoveGroup(newgroup, oldpos);
+						SlideToGroup(newgroup, oldpos);
 					}
 				}
 			}

@@ -658,7 +658,7 @@ namespace GallaVio.Windows.Controls
 			{
 				do
 				{
-					this.ScrollSelectedItem(true);
+					this.ScrollSelectedGroup(true);
 				} while (offsetIndex < this.firstVisibleIndex);
 			}
 			else
@@ -666,13 +666,13 @@ namespace GallaVio.Windows.Controls
 				Rectangle groupRectangle = this.GetScrollAreaBounds(false);
 				if ((item.bounds.Bottom - this.scrollBias) > groupRectangle.Height)
 				{
-					// Scrolling stops where ScrollSelectedItem can go no further, as when the items
+					// Scrolling stops where ScrollSelectedGroup can go no further, as when the items
 					// image is not built yet or the item is taller than the area.
 					int lastVisibleIndex;
 					do
 					{
 						lastVisibleIndex = this.firstVisibleIndex;
-						this.ScrollSelectedItem(false);
+						this.ScrollSelectedGroup(false);
 					}
 					while (this.firstVisibleIndex != lastVisibleIndex && (item.bounds.Bottom - this.scrollBias) > groupRectangle.Height);
 				}
@@ -825,7 +825,7 @@ namespace GallaVio.Windows.Controls
 				{
 					if (this.SelectedGroup.items.Count > 0)
 					{
-						this.ScrollSelectedItem((up < 0));
+						this.ScrollSelectedGroup((up < 0));
 						// Runs the mouse handling again so hover follows the item now under the
 						// pointer.
 						this.HandleMouseAction(MouseAction.MouseMove, e);
@@ -965,7 +965,7 @@ namespace GallaVio.Windows.Controls
 				if (this.CanScrollGroup(group, false))
 				{
 					g.Dispose();
-					this.ScrollSelectedItem(false);
+					this.ScrollSelectedGroup(false);
 					return;
 				}
 			}
@@ -975,7 +975,7 @@ namespace GallaVio.Windows.Controls
 				if (this.CanScrollGroup(group, true))
 				{
 					g.Dispose();
-					this.ScrollSelectedItem(true);
+					this.ScrollSelectedGroup(true);
 					return;
 				}
 			}

@@ -194,11 +194,11 @@ namespace GallaVio.Windows.Controls {
 				MouseButtons _mouseButtons = MouseButtons;
 				Point clientMousePoint = PointToClient(MousePosition);
 				// The call below scrolls up while the pointer is on the up arrow, down otherwise.
-				bool _inUpDownRect = downArrowBounds.Contains(clientMousePoint.X, clientMousePoint.Y);
-				bool _inUpDownRectDetail = upArrowBounds.Contains(clientMousePoint.X, clientMousePoint.Y);
-				if (_inUpDownRect || _inUpDownRectDetail) {
+				bool _inDownArrow = downArrowBounds.Contains(clientMousePoint.X, clientMousePoint.Y);
+				bool _inUpArrow = upArrowBounds.Contains(clientMousePoint.X, clientMousePoint.Y);
+				if (_inDownArrow || _inUpArrow) {
 					if (_mouseButtons == MouseButtons.Left) {
-						ScrollSelectedItem(_inUpDownRectDetail);
+						ScrollSelectedGroup(_inUpArrow);
 						return;
 					}
 				} else {
@@ -438,7 +438,6 @@ namespace GallaVio.Windows.Controls {
 		/// the selected group itself for empty body space, or null.
 		/// </summary>
 		private object FindHitObject(int x, int y, bool itemEditTest) {
-			int _groupSteal = defaults.PrimaryDrawingDistance;
 			if (groupCollection.Count == 0 || x < 0 || x > Width || y < 0 || y > Height)
 				return null;
 			for (int i = 0; i < groupCollection.Count; i++) {
@@ -456,7 +455,7 @@ namespace GallaVio.Windows.Controls {
 					} else {
 						// The last group's body runs to the control's bottom, less the space the
 						// defaults reserve for drawing.
-						_nextGroupTop = Height - _groupSteal;
+						_nextGroupTop = Height - defaults.PrimaryDrawingDistance;
 					}
 					// Points at or above the selected header's bottom are not part of its body, so
 					// the scan stops and null is returned.
@@ -517,7 +516,7 @@ namespace GallaVio.Windows.Controls {
 					SetToolTipText("");
 					if (e.Button == MouseButtons.Left) {
 						if (action == MouseAction.Down || action == MouseAction.Move) {
-							ScrollSelectedItem(_inUpArrow);
+							ScrollSelectedGroup(_inUpArrow);
 							if (action == MouseAction.Down) {
 								// The repeat timer starts only on press, so moves over the arrow
 								// scroll once without restarting it. Releasing the left button
@@ -532,22 +531,19 @@ namespace GallaVio.Windows.Controls {
 				} else {
 					if (_objectHit is Group) {
 						_hitGroup = (Group)_objectHit;
-						// The flag is true when the point lies outside the group's header
-						// rectangle, so for a Group hit it means "in the group's body", not "on
-						// the header".
-						bool _insideHit = !_hitGroup.cachedBounds.Contains(e.X, e.Y);
+						bool _inBody = !_hitGroup.cachedBounds.Contains(e.X, e.Y);
 						// With one group and its header hidden there is no header to press, so
 						// every point counts as body and the group never takes hover or pressed
 						// states.
-						if (!_insideHit && !showSingleGroupHeader && groupCollection.Count == 1) {
-							_insideHit = true;
+						if (!_inBody && !showSingleGroupHeader && groupCollection.Count == 1) {
+							_inBody = true;
 						}
 						switch (action)
 						{
 						case MouseAction.Move:
 							if (groupMouseMove != null)
 								groupMouseMove(this, new GroupMouseEventArgs(_hitGroup, e));
-							if (!_insideHit && e.Button != MouseButtons.None) { // Drag & Drop for groups
+							if (!_inBody && e.Button != MouseButtons.None) { // Drag & Drop for groups
 								// A drag begins only after the pointer moves more than 3 pixels on
 								// either axis from where the button went down. For example, a
 								// press at (10, 20) and a move to (14, 20) gives a distance of 4
@@ -566,11 +562,11 @@ namespace GallaVio.Windows.Controls {
 							// Skips the repaint when nothing visible changed. That covers a hover
 							// that stays on the same zone, or a left-button move while the header
 							// is already drawn pressed.
-							if ((e.Button == MouseButtons.None && _hitGroup.state == ItemState.Hover && _hitGroup.hoverOnHeader != _insideHit) || (e.Button == MouseButtons.Left && _hitGroup.state == ItemState.Pressed)) {
+							if ((e.Button == MouseButtons.None && _hitGroup.state == ItemState.Hover && _hitGroup.hoverOnHeader != _inBody) || (e.Button == MouseButtons.Left && _hitGroup.state == ItemState.Pressed)) {
 								graphics.Dispose();
 								return;
 							}
-							_hitGroup.hoverOnHeader = !_insideHit;
+							_hitGroup.hoverOnHeader = !_inBody;
 							itemState = ItemState.Hover;
 							break;
 						case MouseAction.Down:
@@ -588,7 +584,7 @@ namespace GallaVio.Windows.Controls {
 							// A click on the group that is already selected, a disabled group or
 							// the group body neither reselects it nor raises GroupClick.
 							// GroupMouseUp is still raised.
-							if (_hitGroup.Enabled && !_hitGroup.Selected && e.Button == MouseButtons.Left && !_insideHit) {
+							if (_hitGroup.Enabled && !_hitGroup.Selected && e.Button == MouseButtons.Left && !_inBody) {
 								if (playSounds && selectSoundPath.Length > 0)
 									PlaySoundA(selectSoundPath, IntPtr.Zero, SoundAsync | SoundNoDefault | SoundNoWait | SoundFileName);
 								_hitGroup.Selected = true;
@@ -603,10 +599,10 @@ namespace GallaVio.Windows.Controls {
 						}
 						// Disabled groups and body hits are drawn in the None state, whatever the
 						// action asked for.
-						if (!_hitGroup.Enabled || _insideHit) {
+						if (!_hitGroup.Enabled || _inBody) {
 							itemState = ItemState.None;
 						}
-						if (_insideHit) {
+						if (_inBody) {
 							base.Cursor = Cursors.Default;
 							_hitGroup = null;
 						} else {
@@ -712,13 +708,13 @@ namespace GallaVio.Windows.Controls {
 				hoverItemIndex = _newHoverItem;
 				// The selected group's items are redrawn into the back buffer and copied straight
 				// to the screen, so hover feedback appears without waiting for a paint message.
-				Group _group2 = SelectedGroup;
-				if (_group2 != null && _group2.groupImage != null && backBuffer == _buffer) {
-					RenderGroup(_group2);
+				Group _selectedGroup = SelectedGroup;
+				if (_selectedGroup != null && _selectedGroup.groupImage != null && backBuffer == _buffer) {
+					RenderGroup(_selectedGroup);
 					DrawFrame(graphics);
-					Graphics active2u = CreateGraphics();
-					active2u.DrawImage(backBuffer, 0, 0);
-					active2u.Dispose();
+					Graphics screen = CreateGraphics();
+					screen.DrawImage(backBuffer, 0, 0);
+					screen.Dispose();
 				}
 				graphics.Dispose();
 			}
