@@ -480,13 +480,13 @@ namespace GallaVio.Windows.Controls
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetGroupAlignment()
 		{
-			GroupAlignment = defaults.DrawingAlignment;
+			GroupAlignment = defaults.GroupAlignment;
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeGroupAlignment()
 		{
-			return (groupAlignment != defaults.DrawingAlignment);
+			return (groupAlignment != defaults.GroupAlignment);
 		}
 
 		/// <summary>

@@ -100,8 +100,7 @@ namespace GallaVio.Windows.Controls {
 						// The old selected index may not be valid in the list any more, for
 						// example -1 or beyond the end, so the lookup failure is ignored.
 						try {
-							ButtonBar.Group g = this[owner.selectedGroupIndex];
-							g.selected=false;
+							this[owner.selectedGroupIndex].selected=false;
 						} catch {}
 					// Set only when the selection moves to a different index.
 					owner.selectedGroupIndex=index;
@@ -394,7 +393,7 @@ namespace GallaVio.Windows.Controls {
 				if(Count==4) throw ex; // MAX
 				// Only 0..itemCount is accepted. Equal to itemCount appends.
 				if(index<0 || index>itemCount)
-					throw new ArgumentOutOfRangeException("index",(object)index,"Cannot Insert at the specified index because it was out of range.");
+					throw new ArgumentOutOfRangeException("index",index,"Cannot Insert at the specified index because it was out of range.");
 				if(index==itemCount)
 					items[index]=item;
 				else {
@@ -414,8 +413,7 @@ namespace GallaVio.Windows.Controls {
 				if(item.Selected) {
 					if(owner.selectedIndex!=index) { // change selected item
 						try {
-							ButtonBar.Item i = this[owner.selectedIndex];
-							i.selected=false;
+							this[owner.selectedIndex].selected=false;
 						} catch {}
 						owner.selectedIndex=index;
 					}
@@ -477,8 +475,7 @@ namespace GallaVio.Windows.Controls {
 				] int index) {
 				// The index is not checked against itemCount. A valid slot past the count holds
 				// null.
-				Item item=this[index];
-				Remove(item);
+				Remove(this[index]);
 			}
 			[
 			Description("Gets whether the collection is a fixed size.")
@@ -589,9 +586,9 @@ namespace GallaVio.Windows.Controls {
 			public virtual IEnumerator GetEnumerator() {
 				// Enumerates a snapshot of the used slots, so changing the collection during a
 				// foreach does not affect the loop.
-				Item[] i2=new Item[itemCount];
-				for(int i=0;i<itemCount;i++) i2[i]=items[i];
-				return i2.GetEnumerator();
+				Item[] snapshot=new Item[itemCount];
+				for(int i=0;i<itemCount;i++) snapshot[i]=items[i];
+				return snapshot.GetEnumerator();
 			}
 		}
 		internal partial class ButtonBarDefaults {
@@ -639,13 +636,13 @@ namespace GallaVio.Windows.Controls {
 			/// throws for a style it has no case for.
 			/// </summary>
 			internal ButtonBarDefaults(ButtonBarStyle style) {Style=style;}
-			internal void GetColorScheme(ButtonBar parent,ItemState state,out Color bg,out Color sel,out Color tbg,out Color tsel) {
+			internal void GetColorScheme(ButtonBar parent,ItemState state,out Color borderTop,out Color borderBottom,out Color innerBorderTop,out Color innerBorderBottom) {
 				// These are the defaults for the normal state. Hover and Pressed override all four
 				// colours for the Outlook and Office styles.
-				bg=parent.highlightColor;
-				sel=parent.shadowColor;
-				tbg=Color.Empty;
-				tsel=Color.Empty;
+				borderTop=parent.highlightColor;
+				borderBottom=parent.shadowColor;
+				innerBorderTop=Color.Empty;
+				innerBorderBottom=Color.Empty;
 				switch(Style) {
 					case ButtonBarStyle.OutlookXP:
 					case ButtonBarStyle.Outlook:
@@ -653,28 +650,28 @@ namespace GallaVio.Windows.Controls {
 					case ButtonBarStyle.Office:
 						switch(state) {
 							case ItemState.Hover:
-								bg=parent.highlightColor;
-								sel=parent.darkShadowColor;
-								tbg=parent.groupBackColor;
-								tsel=parent.shadowColor;
+								borderTop=parent.highlightColor;
+								borderBottom=parent.darkShadowColor;
+								innerBorderTop=parent.groupBackColor;
+								innerBorderBottom=parent.shadowColor;
 								break;
 							case ItemState.Pressed:
-								bg=parent.darkShadowColor;
-								sel=parent.highlightColor;
-								tbg=parent.shadowColor;
-								tsel=parent.groupBackColor;
+								borderTop=parent.darkShadowColor;
+								borderBottom=parent.highlightColor;
+								innerBorderTop=parent.shadowColor;
+								innerBorderBottom=parent.groupBackColor;
 								break;
 						}
 						break;
 					// -----------------------------------------------------------------------------
 					case ButtonBarStyle.VisualStudio:
 						// Visual Studio style only recolours the Pressed state. Hover keeps the
-						// normal-state values, with empty text colours.
+						// normal-state values, with empty inner border colours.
 						if(state==ItemState.Pressed) {
-							bg=parent.darkShadowColor;
-							sel=ControlPaint.Light(parent.groupBackColor);
-							tbg=parent.shadowColor;
-							tsel=parent.groupBackColor;
+							borderTop=parent.darkShadowColor;
+							borderBottom=ControlPaint.Light(parent.groupBackColor);
+							innerBorderTop=parent.shadowColor;
+							innerBorderBottom=parent.groupBackColor;
 						}
 						break;
 					// -----------------------------------------------------------------------------

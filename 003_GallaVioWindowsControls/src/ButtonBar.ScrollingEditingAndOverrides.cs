@@ -66,8 +66,8 @@ namespace GallaVio.Windows.Controls
 		#region RenderGroup
 
 		/// <summary>
-		/// Paints the group's background into the header area bounds. It then copies the visible
-		/// slice of the item image, starting at scrollBias, into the item area. Nothing is drawn
+		/// Paints the group's background into the area below its header. It then copies the
+		/// visible slice of the item image, starting at scrollBias, into the item area. Nothing is drawn
 		/// until both the item image and the back buffer exist.
 		/// </summary>
 		internal void RenderGroup(Group group)
@@ -81,14 +81,14 @@ namespace GallaVio.Windows.Controls
 			Boolean up = this.CanScrollGroup(group, true);
 			Boolean down = this.CanScrollGroup(group, false);
 			Boolean alwaysVisible = this.defaults.GetScrollArrowAlwaysVisible();
-			Rectangle groupHeaderRect = this.GetScrollAreaBounds(true);
+			Rectangle areaRect = this.GetScrollAreaBounds(true);
             
 			if (group.BackgroundImage != null)
             {
                 Brush textureBrush = new TextureBrush(group.BackgroundImage, System.Drawing.Drawing2D.WrapMode.Tile);
-				Bitmap image2 = new Bitmap(groupHeaderRect.Width,groupHeaderRect.Height);
+				Bitmap image2 = new Bitmap(areaRect.Width,areaRect.Height);
 				Graphics g2 = Graphics.FromImage(image2);
-                Rectangle rect2 = groupHeaderRect;
+                Rectangle rect2 = areaRect;
 				rect2.X = 0;
 				rect2.Y = 0;
                 g2.FillRectangle(textureBrush, rect2);
@@ -98,7 +98,7 @@ namespace GallaVio.Windows.Controls
 				g2.Dispose();
 				g2 = null;
 
-				g.DrawImage(image2,groupHeaderRect);
+				g.DrawImage(image2,areaRect);
 
 				image2.Dispose();
 				image2 = null;
@@ -108,11 +108,11 @@ namespace GallaVio.Windows.Controls
             {
                 if (group.backColor != Color.Empty && group.backColor != Color.Transparent)
                 {
-                    GraphicsHelper.FillGradient(g, groupHeaderRect, group.backFillStyle, group.backColor, group.backColorTo);
+                    GraphicsHelper.FillGradient(g, areaRect, group.backFillStyle, group.backColor, group.backColorTo);
                 }
                 else
                 {
-                    GraphicsHelper.FillGradient(g, groupHeaderRect, this.backFillStyle, this.backColor, this.backColorTo);
+                    GraphicsHelper.FillGradient(g, areaRect, this.backFillStyle, this.backColor, this.backColorTo);
                 }
             }
 
@@ -232,26 +232,26 @@ namespace GallaVio.Windows.Controls
 
 		/// <summary>
 		/// Slides imageTop by offset pixels, one redraw per step, with steps that shrink as the
-		/// target nears. Each step is a tenth of the remaining distance plus a fixed repeatCount,
-		/// which is offset/10, or offset/3 when persist is set. For example, offset 100 without
-		/// persist gives steps of 20, 18, 16 and so on. A negative offset gives negative steps, and
-		/// an offset of 0 ends after one pass. Any drawing exception ends the animation without
+		/// target nears. Each step is a tenth of the remaining distance plus a fixed minStep,
+		/// which is offset/10, or offset/3 when scrollingItems is set. For example, offset 100
+		/// without scrollingItems gives steps of 20, 18, 16 and so on. A negative offset gives
+		/// negative steps, and an offset of 0 ends after one pass. Any drawing exception ends the animation without
 		/// being reported.
 		/// </summary>
-		internal void DrawScrollAnimation(Graphics g, Rectangle rect, Image imageTop, Image imageBottom, int offset, int targetY, Rectangle selectRectangle, Brush brush, FillStyle backFillStyle, Color backColor, Color backColorTo, bool persist)
+		internal void DrawScrollAnimation(Graphics g, Rectangle rect, Image imageTop, Image imageBottom, int offset, int startY, Rectangle selectRectangle, Brush brush, FillStyle backFillStyle, Color backColor, Color backColorTo, bool scrollingItems)
 		{
-			// currentY starts at targetY, so currentY - targetY is the distance moved so far.
-			int currentY = targetY;
+			// currentY starts at startY, so currentY - startY is the distance moved so far.
+			int currentY = startY;
 			int animateValue = 0;
-			int repeatCount = offset/10;
+			int minStep = offset/10;
 
 			bool animate = true;
 			bool canOffsetUp = false;
 			bool canOffsetDown = false;
 
-			if (persist)
+			if (scrollingItems)
 			{
-				repeatCount = offset/3;
+				minStep = offset/3;
 			}
 
 			try
@@ -261,7 +261,7 @@ namespace GallaVio.Windows.Controls
 
 				g.DrawImage(imageTop, rect, new Rectangle(0, currentY, rect.Width, rect.Height), GraphicsUnit.Pixel);
 
-				if (persist)
+				if (scrollingItems)
 				{
 					Group group = this.SelectedGroup;
 					canOffsetUp = this.CanScrollGroup(group, true) && this.upArrowBounds != Rectangle.Empty;
@@ -270,22 +270,22 @@ namespace GallaVio.Windows.Controls
 
 				while(animate)
 				{
-					// The fixed repeatCount part keeps each step at least offset/10 (or offset/3)
+					// The fixed minStep part keeps each step at least offset/10 (or offset/3)
 					// pixels, and at least one pixel, so the loop always moves towards its end point.
-					animateValue = ((offset-(currentY-targetY))/10) + repeatCount;
+					animateValue = ((offset-(currentY-startY))/10) + minStep;
 					if (animateValue == 0) animateValue = Math.Sign(offset);
 					
 					currentY = currentY + animateValue;
 
 					// The end test depends on direction: a negative offset stops once currentY has
-					// gone below targetY + offset.
+					// gone below startY + offset.
 					if (offset < 0)
 					{
-						animate = currentY > (targetY + offset);
+						animate = currentY > (startY + offset);
 					}
 					else
 					{
-						animate = (currentY - targetY) < offset;
+						animate = (currentY - startY) < offset;
 					}
 
 					if (animate) 
@@ -313,7 +313,7 @@ namespace GallaVio.Windows.Controls
 							// While scrolling a group, the arrow buttons are redrawn on every step
 							// so the sliding image never covers them. Otherwise the frame is
 							// redrawn instead.
-							if (persist)
+							if (scrollingItems)
 							{
 								if (canOffsetUp)
 								{
@@ -648,18 +648,18 @@ namespace GallaVio.Windows.Controls
 				this.SelectedGroup = item.Parent;
 			}
 
-			int offsetIndex = item.Parent.items.IndexOf(item);
+			int itemIndex = item.Parent.items.IndexOf(item);
 
-			if (offsetIndex == this.firstVisibleIndex)
+			if (itemIndex == this.firstVisibleIndex)
 			{
 				return;
 			}
-			else if (offsetIndex < this.firstVisibleIndex)
+			else if (itemIndex < this.firstVisibleIndex)
 			{
 				do
 				{
 					this.ScrollSelectedGroup(true);
-				} while (offsetIndex < this.firstVisibleIndex);
+				} while (itemIndex < this.firstVisibleIndex);
 			}
 			else
 			{
@@ -668,13 +668,13 @@ namespace GallaVio.Windows.Controls
 				{
 					// Scrolling stops where ScrollSelectedGroup can go no further, as when the items
 					// image is not built yet or the item is taller than the area.
-					int lastVisibleIndex;
+					int previousFirstIndex;
 					do
 					{
-						lastVisibleIndex = this.firstVisibleIndex;
+						previousFirstIndex = this.firstVisibleIndex;
 						this.ScrollSelectedGroup(false);
 					}
-					while (this.firstVisibleIndex != lastVisibleIndex && (item.bounds.Bottom - this.scrollBias) > groupRectangle.Height);
+					while (this.firstVisibleIndex != previousFirstIndex && (item.bounds.Bottom - this.scrollBias) > groupRectangle.Height);
 				}
 			}
 		}
@@ -771,8 +771,8 @@ namespace GallaVio.Windows.Controls
 			try
 			{
 				base.OnMouseWheel (e);
-				int offsetBehaviourMouse = 0;
-				int up = 0;
+				int groupStep = 0;
+				int itemStep = 0;
 
 				if (this.groupCollection.Count == 0)
 				{
@@ -781,23 +781,23 @@ namespace GallaVio.Windows.Controls
 
 				if ((ModifierKeys & Keys.Control) == Keys.Control)
 				{
-					offsetBehaviourMouse = -1;
+					groupStep = -1;
 				}
 				else
 				{
-					up = -1;
+					itemStep = -1;
 				}
 
 				if (e.Delta < 0)
 				{
-					offsetBehaviourMouse = offsetBehaviourMouse * -1;
-					up = up * -1;
+					groupStep = groupStep * -1;
+					itemStep = itemStep * -1;
 				}
 
-				if (offsetBehaviourMouse != 0)
+				if (groupStep != 0)
 				{
 					Group[] groups;
-					if (offsetBehaviourMouse > 0)
+					if (groupStep > 0)
 					{
 						groups = this.GetVisibleGroupsAfter(this.selectedGroupIndex);
 					}
@@ -821,11 +821,11 @@ namespace GallaVio.Windows.Controls
 					}
 				}
 
-				if (up != 0)
+				if (itemStep != 0)
 				{
 					if (this.SelectedGroup.items.Count > 0)
 					{
-						this.ScrollSelectedGroup((up < 0));
+						this.ScrollSelectedGroup((itemStep < 0));
 						// Runs the mouse handling again so hover follows the item now under the
 						// pointer.
 						this.HandleMouseAction(MouseAction.MouseMove, e);
@@ -955,7 +955,7 @@ namespace GallaVio.Windows.Controls
 			// A bar without groups has nothing to scroll, select or mark.
 			if (group == null) { g.Dispose(); return; }
 			// Only dragged data that is not a Group gets an insertion mark between items.
-			bool sameGroup = !e.Data.GetDataPresent(typeof(Group));
+			bool isNonGroupDrag = !e.Data.GetDataPresent(typeof(Group));
 
 			// A 10-pixel band at the bottom of the item area scrolls down, and the same band under
 			// the header scrolls up. The handler returns early there, so no mark is drawn during
@@ -1009,31 +1009,31 @@ namespace GallaVio.Windows.Controls
 								
 							}
 						}
-						else if (sameGroup)
+						else if (isNonGroupDrag)
 						{
 							if (hitgroup.items.Count > 0)
 							{
-								Item item1 = hitgroup.items[0];
-								Item item2 = hitgroup.items[hitgroup.items.Count - 1];
-								Item item3 = null;
+								Item firstItem = hitgroup.items[0];
+								Item lastItem = hitgroup.items[hitgroup.items.Count - 1];
+								Item itemAbove = null;
 
 								try
 								{
 									// Hit-tests just above the pointer to find the item the mark
 									// should follow. If that lookup fails, the mark stays at the
 									// pointer Y.
-									item3 = (Item)this.FindHitObject(point.X, point.Y - this.defaults.DrawingIndent - 1, true);
+									itemAbove = (Item)this.FindHitObject(point.X, point.Y - this.defaults.DrawingIndent - 1, true);
 								}
 								catch
 								{
 								}
 
-								if (item3 != null)
+								if (itemAbove != null)
 								{
 									// Item areas are in item-image coordinates, so the mark's
 									// control Y adds the area top and subtracts scrollBias. It
 									// then adds half the indent to sit in the gap.
-									offsetTo = groupRect.Top + item3.bounds.Bottom - this.scrollBias + (this.defaults.DrawingIndent/2);
+									offsetTo = groupRect.Top + itemAbove.bounds.Bottom - this.scrollBias + (this.defaults.DrawingIndent/2);
 								}
 								else
 								{
@@ -1042,19 +1042,19 @@ namespace GallaVio.Windows.Controls
 
 								// Past the last item, the mark snaps under it and is drawn without
 								// its lower arrowheads.
-								if (item3 == item2 || point.Y > (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (item2.bounds.Bottom - this.scrollBias))
+								if (itemAbove == lastItem || point.Y > (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (lastItem.bounds.Bottom - this.scrollBias))
 								{
-									offsetTo = (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (item2.bounds.Bottom - this.scrollBias);
+									offsetTo = (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (lastItem.bounds.Bottom - this.scrollBias);
 									nearEnd = true;
 								}
 
-								if (item3 == null)
+								if (itemAbove == null)
 								{
 									// Above the first item, the mark snaps to the top of the list
 									// and is drawn without its upper arrowheads. With no gap, it
 									// moves down by the indent so it is not drawn on the header
 									// edge.
-									if (point.Y < (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (item1.bounds.Bottom - this.scrollBias))
+									if (point.Y < (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) + (firstItem.bounds.Bottom - this.scrollBias))
 									{
 										offsetTo = (hitgroup.cachedBounds.Bottom + this.defaults.DrawingGap) - this.scrollBias;
 										if (this.defaults.DrawingGap == 0)

@@ -659,7 +659,7 @@ namespace GallaVio.Windows.Controls
 			/// VisualStudio is the only style using Near alignment; together with its left image
 			/// alignment this gives a left-aligned list instead of centred icons.
 			/// </summary>
-			internal System.Drawing.StringAlignment DrawingAlignment
+			internal System.Drawing.StringAlignment GroupAlignment
 				{
 					get
 					{
@@ -858,137 +858,137 @@ namespace GallaVio.Windows.Controls
 			/// SystemColors.ControlDark to SystemColors.Control, but a BackColor the user set to
 			/// red stays red.
 			/// </summary>
-			internal void CopyStyleDefaults(ButtonBar b, ButtonBarStyle style)
+			internal void CopyStyleDefaults(ButtonBar b, ButtonBarStyle oldStyle)
 			{
-				ButtonBarDefaults style1;
+				ButtonBarDefaults oldDefaults;
 				// When the old style equals this instance's style, this instance is reused instead
 				// of building a second defaults object; the comparisons then match whatever still
 				// holds the current defaults.
-				if (style == Style)
+				if (oldStyle == Style)
 				{
-					style1 = this;
+					oldDefaults = this;
 				}
 				else
 				{
-					style1 = new ButtonBarDefaults(style);
+					oldDefaults = new ButtonBarDefaults(oldStyle);
 				}
 
 				// The Color.Empty test also catches values that were never assigned, so a fresh
 				// bar picks up every default on its first style application.
-				if (b.backColor == style1.BackColor || b.backColor == System.Drawing.Color.Empty)
+				if (b.backColor == oldDefaults.BackColor || b.backColor == System.Drawing.Color.Empty)
 					b.BackColor = this.BackColor;
 				
-				if (b.darkShadowColor == style1.DarkShadowColor || b.darkShadowColor == System.Drawing.Color.Empty)
+				if (b.darkShadowColor == oldDefaults.DarkShadowColor || b.darkShadowColor == System.Drawing.Color.Empty)
 					b.DarkShadowColor = this.DarkShadowColor;
 
-				if (b.highlightColor == style1.HighlightColor || b.highlightColor == System.Drawing.Color.Empty)
+				if (b.highlightColor == oldDefaults.HighlightColor || b.highlightColor == System.Drawing.Color.Empty)
 					b.HighlightColor = this.HighlightColor;
 
-				if (b.shadowColor == style1.ShadowColor || b.shadowColor == System.Drawing.Color.Empty)
+				if (b.shadowColor == oldDefaults.ShadowColor || b.shadowColor == System.Drawing.Color.Empty)
 					b.ShadowColor = this.ShadowColor;
 
-				if (b.groupForeColor == style1.GroupForeColor || b.groupForeColor == System.Drawing.Color.Empty)
+				if (b.groupForeColor == oldDefaults.GroupForeColor || b.groupForeColor == System.Drawing.Color.Empty)
 					b.GroupForeColor = this.GroupForeColor;
 
-				if (b.groupDownBackColor == style1.GroupBackColor || b.groupDownBackColor == System.Drawing.Color.Empty)
+				if (b.groupDownBackColor == oldDefaults.GroupBackColor || b.groupDownBackColor == System.Drawing.Color.Empty)
 					b.GroupDownBackColor = this.GroupBackColor;
 
-				if (b.groupDownBackColorTo == style1.GroupBackColor || b.groupDownBackColorTo == System.Drawing.Color.Empty)
+				if (b.groupDownBackColorTo == oldDefaults.GroupBackColor || b.groupDownBackColorTo == System.Drawing.Color.Empty)
 					b.GroupDownBackColorTo = this.GroupBackColor;
 
-				if (b.groupDownForeColor == style1.GroupForeColor || b.groupDownForeColor == System.Drawing.Color.Empty)
+				if (b.groupDownForeColor == oldDefaults.GroupForeColor || b.groupDownForeColor == System.Drawing.Color.Empty)
 					b.GroupDownForeColor = this.GroupForeColor;
 
-				if (b.groupHoverBackColor == style1.GroupBackColor || b.groupHoverBackColor == System.Drawing.Color.Empty)
+				if (b.groupHoverBackColor == oldDefaults.GroupBackColor || b.groupHoverBackColor == System.Drawing.Color.Empty)
 					b.GroupHoverBackColor = this.GroupBackColor;
 
-				if (b.groupHoverBackColorTo == style1.GroupBackColor || b.groupHoverBackColorTo == System.Drawing.Color.Empty)
+				if (b.groupHoverBackColorTo == oldDefaults.GroupBackColor || b.groupHoverBackColorTo == System.Drawing.Color.Empty)
 					b.GroupHoverBackColorTo = this.GroupBackColor;
 
-				if (b.groupHoverForeColor == style1.GroupForeColor || b.groupHoverForeColor == System.Drawing.Color.Empty)
+				if (b.groupHoverForeColor == oldDefaults.GroupForeColor || b.groupHoverForeColor == System.Drawing.Color.Empty)
 					b.GroupHoverForeColor = this.GroupForeColor;
 
-				if (b.groupBackColor == style1.GroupBackColor || b.groupBackColor == System.Drawing.Color.Empty)
+				if (b.groupBackColor == oldDefaults.GroupBackColor || b.groupBackColor == System.Drawing.Color.Empty)
 					b.GroupBackColor = this.GroupBackColor;
 
-				if (b.groupBackColorTo == style1.GroupBackColor || b.groupBackColorTo == System.Drawing.Color.Empty)
+				if (b.groupBackColorTo == oldDefaults.GroupBackColor || b.groupBackColorTo == System.Drawing.Color.Empty)
 					b.GroupBackColorTo = this.GroupBackColor;
 
-				if (b.itemBackColor == style1.ItemBackColor || b.itemBackColor == System.Drawing.Color.Empty)
+				if (b.itemBackColor == oldDefaults.ItemBackColor || b.itemBackColor == System.Drawing.Color.Empty)
 					b.ItemBackColor = this.ItemBackColor;
 
-				if (b.itemForeColor == style1.ItemForeColor || b.itemForeColor == System.Drawing.Color.Empty)
+				if (b.itemForeColor == oldDefaults.ItemForeColor || b.itemForeColor == System.Drawing.Color.Empty)
 					b.ItemForeColor = this.ItemForeColor;
 
-				if (b.itemDownBackColor == style1.ItemDownBackColor || b.itemDownBackColor == System.Drawing.Color.Empty)
+				if (b.itemDownBackColor == oldDefaults.ItemDownBackColor || b.itemDownBackColor == System.Drawing.Color.Empty)
 					b.ItemDownBackColor = this.ItemDownBackColor;
 
-				if (b.itemDownForeColor == style1.ItemDownForeColor || b.itemDownForeColor == System.Drawing.Color.Empty)
+				if (b.itemDownForeColor == oldDefaults.ItemDownForeColor || b.itemDownForeColor == System.Drawing.Color.Empty)
 					b.ItemDownForeColor = this.ItemDownForeColor;
 
-				if (b.itemHoverBackColor == style1.ItemHoverBackColor || b.itemHoverBackColor == System.Drawing.Color.Empty)
+				if (b.itemHoverBackColor == oldDefaults.ItemHoverBackColor || b.itemHoverBackColor == System.Drawing.Color.Empty)
 					b.ItemHoverBackColor = this.ItemHoverBackColor;
 
-				if (b.itemHoverForeColor == style1.ItemHoverForeColor || b.itemHoverForeColor == System.Drawing.Color.Empty)
+				if (b.itemHoverForeColor == oldDefaults.ItemHoverForeColor || b.itemHoverForeColor == System.Drawing.Color.Empty)
 					b.ItemHoverForeColor = this.ItemHoverForeColor;
 
-				if (b.itemHighlightColor == style1.ItemHighlightColor || b.itemHighlightColor == System.Drawing.Color.Empty)
+				if (b.itemHighlightColor == oldDefaults.ItemHighlightColor || b.itemHighlightColor == System.Drawing.Color.Empty)
 					b.ItemHighlightColor = this.ItemHighlightColor;
 
-				if (b.itemShadowColor == style1.ItemShadowColor || b.itemShadowColor == System.Drawing.Color.Empty)
+				if (b.itemShadowColor == oldDefaults.ItemShadowColor || b.itemShadowColor == System.Drawing.Color.Empty)
 					b.ItemShadowColor = this.ItemShadowColor;
 
 				// Cursors, enums, alignments, booleans and integers have no "unset" value, so they
 				// are replaced only when they equal the old style's default.
-				if (b.groupCursor == style1.GroupCursor)
+				if (b.groupCursor == oldDefaults.GroupCursor)
 					b.groupCursor = this.GroupCursor;
 
-				if (b.itemCursor == style1.ItemCursor)
+				if (b.itemCursor == oldDefaults.ItemCursor)
 					b.itemCursor = this.ItemCursor;
 
-				if (b.itemBorderStyle == style1.ItemBorder)
+				if (b.itemBorderStyle == oldDefaults.ItemBorder)
 					b.itemBorderStyle = this.ItemBorder;
 
 				// Equality with a boolean default means an explicitly set value that happens to
 				// match the old default is indistinguishable from an untouched one and is
 				// overwritten too.
-				if (b.itemsMoveWithClick == style1.ItemsMoveWithClick)
+				if (b.itemsMoveWithClick == oldDefaults.ItemsMoveWithClick)
 					b.itemsMoveWithClick = this.ItemsMoveWithClick;
 
-				if (b.itemsRaiseWithHover == style1.ItemsRaiseWithHover)
+				if (b.itemsRaiseWithHover == oldDefaults.ItemsRaiseWithHover)
 					b.itemsRaiseWithHover = this.ItemsRaiseWithHover;
 
-				if (b.keepItemSelection == style1.ItemsStayDownWithClick)
+				if (b.keepItemSelection == oldDefaults.ItemsStayDownWithClick)
 					b.keepItemSelection = this.ItemsStayDownWithClick;
 
-				if (b.groupAlignment == style1.DrawingAlignment)
-					b.groupAlignment = this.DrawingAlignment;
+				if (b.groupAlignment == oldDefaults.GroupAlignment)
+					b.groupAlignment = this.GroupAlignment;
 
-				if (b.largeItemAlignment == style1.LargeItemTextAlignment)
+				if (b.largeItemAlignment == oldDefaults.LargeItemTextAlignment)
 					b.largeItemAlignment = this.LargeItemTextAlignment;
 
-				if (b.largeItemImageAlignment == style1.LargeItemImageAlignment)
+				if (b.largeItemImageAlignment == oldDefaults.LargeItemImageAlignment)
 					b.largeItemImageAlignment = this.LargeItemImageAlignment;
 
-				if (b.largeItemTrimming == style1.LargeItemTextTrimming)
+				if (b.largeItemTrimming == oldDefaults.LargeItemTextTrimming)
 					b.largeItemTrimming = this.LargeItemTextTrimming;
 
-				if (b.largeItemMaxLines == style1.LargeItemTextMaxLines)
+				if (b.largeItemMaxLines == oldDefaults.LargeItemTextMaxLines)
 					b.largeItemMaxLines = this.LargeItemTextMaxLines;
 
-				if (b.smallItemAlignment == style1.SmallItemTextAlignment)
+				if (b.smallItemAlignment == oldDefaults.SmallItemTextAlignment)
 					b.smallItemAlignment = this.SmallItemTextAlignment;
 
-				if (b.smallItemImageAlignment == style1.SmallItemImageAlignment)
+				if (b.smallItemImageAlignment == oldDefaults.SmallItemImageAlignment)
 					b.smallItemImageAlignment = this.SmallItemImageAlignment;
 
-				if (b.smallItemTrimming == style1.SmallItemTextTrimming)
+				if (b.smallItemTrimming == oldDefaults.SmallItemTextTrimming)
 					b.smallItemTrimming = this.SmallItemTextTrimming;
 
-				if (b.smallItemMaxLines == style1.SmallItemTextMaxLines)
+				if (b.smallItemMaxLines == oldDefaults.SmallItemTextMaxLines)
 					b.smallItemMaxLines = this.SmallItemTextMaxLines;
 
-				if (b.showSingleGroupHeader == style1.ShowSingleGroup)
+				if (b.showSingleGroupHeader == oldDefaults.ShowSingleGroup)
 					b.showSingleGroupHeader = this.ShowSingleGroup;
 
 				// Circle through groups and change any views to match the new style
@@ -1024,12 +1024,12 @@ namespace GallaVio.Windows.Controls
 					// named after the enum value, so ButtonBarStyle.OutlookXP loads
 					// "StyleOutlookXP.bmp". Renaming an enum value requires renaming its bitmap.
 					ButtonBarStyle value = (ButtonBarStyle)pe.Value;
-					object o = new Bitmap(typeof(ButtonBar), "Style" + value + ".bmp");
+					Image o = new Bitmap(typeof(ButtonBar), "Style" + value + ".bmp");
 					// Any failure, including a missing resource, is swallowed, which leaves the
 					// swatch blank instead of breaking the property grid. The bitmap is disposed
 					// as soon as it has been drawn.
-					pe.Graphics.DrawImage((System.Drawing.Image)o, pe.Bounds);
-					((System.Drawing.Image)o).Dispose();
+					pe.Graphics.DrawImage(o, pe.Bounds);
+					o.Dispose();
 				}
 				catch
 				{

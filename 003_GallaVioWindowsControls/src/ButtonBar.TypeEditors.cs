@@ -51,9 +51,9 @@ namespace GallaVio.Windows.Controls
 
 				if (item == null) return;
 
-				int selectedNode = (int)pe.Value;
+				int imageIndex = (int)pe.Value;
 				// An index of -1 or below means no image, and nothing is drawn.
-				if (selectedNode > -1 && item.Parent != null)
+				if (imageIndex > -1 && item.Parent != null)
 				{
 					if (item.Parent.Parent == null)
 						return;
@@ -67,9 +67,9 @@ namespace GallaVio.Windows.Controls
 						il = item.Parent.Parent.smallImageList;
 
 					// An index beyond the list is skipped rather than throwing.
-					if (il != null && selectedNode < il.Images.Count)
+					if (il != null && imageIndex < il.Images.Count)
 					{
-						pe.Graphics.DrawImage(il.Images[selectedNode], pe.Bounds);
+						pe.Graphics.DrawImage(il.Images[imageIndex], pe.Bounds);
 					}
 				}
 			}

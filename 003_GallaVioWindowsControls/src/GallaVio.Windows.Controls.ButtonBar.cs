@@ -1327,14 +1327,13 @@ namespace GallaVio.Windows.Controls
 						throw new Exception("Unexpected Xml version attribute \""+fileVersion.ToString()+"\" - expecting at most \""+parent.Version.ToString()+"\"");
 					}
 
-					XmlDocument document=value;
 					XmlElement groupElement;
 
 					try
                     {
                         // Only the first "group" element anywhere in the document is read. Any
                         // further groups in the same document are ignored.
-                        groupElement = (XmlElement)document.SelectNodes("//group")[0];
+                        groupElement = (XmlElement)value.SelectNodes("//group")[0];
                     }
 					catch(Exception ex)
 					{
@@ -1777,57 +1776,57 @@ namespace GallaVio.Windows.Controls
 					// The control's font is cloned, so the caller owns the returned Font and
 					// should dispose it. A new Font is built only when the bold flag differs from
 					// the control font. Italic, Strikeout and Underline are kept in either case.
-					Font f1 = (Font)parent.Parent.ItemFont.Clone();
+					Font font = (Font)parent.Parent.ItemFont.Clone();
 
-					if(bold != f1.Bold)
+					if(bold != font.Bold)
 					{
-						FontStyle fs1 = FontStyle.Regular;
+						FontStyle style = FontStyle.Regular;
 
 						if(bold)
 						{
-							fs1 |= FontStyle.Bold;
+							style |= FontStyle.Bold;
 
-							if(f1.Italic)
+							if(font.Italic)
 							{
-								fs1 |= FontStyle.Italic;
+								style |= FontStyle.Italic;
 							}
 							
-							if(f1.Strikeout)
+							if(font.Strikeout)
 							{
-								fs1 |= FontStyle.Strikeout;
+								style |= FontStyle.Strikeout;
 							}
 							
-							if(f1.Underline)
+							if(font.Underline)
 							{
-								fs1 |= FontStyle.Underline;
+								style |= FontStyle.Underline;
 							}
 						}
 						else
 						{
-							if(f1.Italic)
+							if(font.Italic)
 							{
-								fs1 |= FontStyle.Italic;
+								style |= FontStyle.Italic;
 							}
 							
-							if(f1.Strikeout)
+							if(font.Strikeout)
 							{
-								fs1 |= FontStyle.Strikeout;
+								style |= FontStyle.Strikeout;
 							}
 							
-							if(f1.Underline)
+							if(font.Underline)
 							{
-								fs1 |= FontStyle.Underline;
+								style |= FontStyle.Underline;
 							}
 						}
 
 						// The clone only served as the prototype of the new font.
-						Font f2 = new Font(f1, fs1);
-						f1.Dispose();
-						return f2;
+						Font styledFont = new Font(font, style);
+						font.Dispose();
+						return styledFont;
 					}
 					else
 					{
-						return f1;
+						return font;
 					}
 				}
 			}
