@@ -491,14 +491,14 @@ namespace GallaVio.Windows.Controls
 							if (this.editTarget is Item) //...and an item is in edit mode..
 							{
 								Item item = (Item)this.editTarget;
-								if (this._itemRenamed == null)
+								if (this.itemRenamed == null)
 								{
 									item.Text = localEditor.Text;
 								}
 								else
 								{
 									ItemRenamedEventArgs itemRenamedEventArgs = new ItemRenamedEventArgs(item, localEditor.Text);
-									this._itemRenamed(this, itemRenamedEventArgs);
+									this.itemRenamed(this, itemRenamedEventArgs);
 									if (!itemRenamedEventArgs.CancelEdit)
 									{
 										item.Text = localEditor.Text;
@@ -596,14 +596,14 @@ namespace GallaVio.Windows.Controls
 					if (this.editTarget is Item) //...and an item is in edit mode..
 					{
 						Item item = (Item)this.editTarget;
-						if (this._itemRenamed == null)
+						if (this.itemRenamed == null)
 						{
 							item.Text = localEditor.Text;
 						}
 						else
 						{
 							ItemRenamedEventArgs itemRenamedEventArgs = new ItemRenamedEventArgs(item, localEditor.Text);
-							this._itemRenamed(this, itemRenamedEventArgs);
+							this.itemRenamed(this, itemRenamedEventArgs);
 							if (!itemRenamedEventArgs.CancelEdit)
 							{
 								item.Text = localEditor.Text;

@@ -52,7 +52,7 @@ namespace GallaVio.Windows.Controls {
 		private GroupMouseEventHandler groupMouseMove, groupMouseUp, groupMouseDown;
 		private GroupDragEventHandler groupDragDrop, groupDragOver;
 		private GroupDragStartEventHandler groupDragStart;
-		private ItemRenamedEventHandler _itemRenamed;
+		private ItemRenamedEventHandler itemRenamed;
 		private ItemMouseEventHandler itemMouseMove, itemMouseUp, itemMouseDown;
 		private ItemDragEventHandler itemDragDrop, itemDragOver;
 		private ItemDragStartEventHandler itemDragStart;
@@ -316,9 +316,9 @@ namespace GallaVio.Windows.Controls {
 		#region ItemRenamed
 		[Description("Occurs when an item is renamed."), Category("Action")]public event ItemRenamedEventHandler ItemRenamed {
 			[MethodImplAttribute(MethodImplOptions.Synchronized)]
-				add {_itemRenamed += value;}
+				add {itemRenamed += value;}
 			[MethodImplAttribute(MethodImplOptions.Synchronized)]
-				remove {_itemRenamed -= value;}
+				remove {itemRenamed -= value;}
 		}
 		#endregion
 		#region ItemMouseMove
